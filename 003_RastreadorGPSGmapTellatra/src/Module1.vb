@@ -85,7 +85,7 @@ Module Module1
 
             If DB_HST.EOF = True Then
                 ' Doubling backticks keeps the name inside the quoted identifier.
-                base_ver.Execute("create database `" & Replace(db_name, "`", "``") & "`;")
+                base_ver.Execute("create database `" & Strings.Replace(db_name, "`", "``") & "`;")
                 If carga_db(dbs1, db_name) = True Then
                     carga_hst_db = True
                 End If

@@ -16,7 +16,7 @@ Public Class lenguaje
         End If
     End Sub
     Public Sub lgj_frm_hst()
-        If idioma = " English" Then
+        If idioma = "English" Then
             frm_gps_hst.Text = "GPS History Tellatra"
             frm_gps_hst.Label1.Text = "Account"
             ' ListView1 must already have at least six columns, or Item throws.
@@ -29,7 +29,7 @@ Public Class lenguaje
         End If
     End Sub
     Public Sub lgj_frm_map_history()
-        If idioma = " English" Then
+        If idioma = "English" Then
             Frm_map_history.Text = "Hystory Map"
             Frm_map_history.SalirToolStripMenuItem.Text = "Exit"
         End If
