@@ -78,6 +78,7 @@ Public Class Frm_cuentas
         cmd.CommandText = "delete from accesso_php where id = ?"
         cmd.Parameters.Append(cmd.CreateParameter("id", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 255, id))
         cmd.Execute()
+        actualiza_lv1()
     End Sub
 
     Private Sub ContextMenuStrip1_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles ContextMenuStrip1.ItemClicked
