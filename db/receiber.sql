@@ -18,6 +18,12 @@ CREATE TABLE puerto (
   conectar6 BOOLEAN,
   conectar7 BOOLEAN,
   conectar8 BOOLEAN,
+  -- settings of serial ports 3-7 (005 frm_rec_serial conf_puertoN): device path, baud, data bits, Parity and StopBits names
+  puerto3 VARCHAR(255), velocidad3 INTEGER DEFAULT 9600, num_bits3 INTEGER DEFAULT 8, pariedad3 VARCHAR(10) DEFAULT 'None', bits3 VARCHAR(10) DEFAULT 'One',
+  puerto4 VARCHAR(255), velocidad4 INTEGER DEFAULT 9600, num_bits4 INTEGER DEFAULT 8, pariedad4 VARCHAR(10) DEFAULT 'None', bits4 VARCHAR(10) DEFAULT 'One',
+  puerto5 VARCHAR(255), velocidad5 INTEGER DEFAULT 9600, num_bits5 INTEGER DEFAULT 8, pariedad5 VARCHAR(10) DEFAULT 'None', bits5 VARCHAR(10) DEFAULT 'One',
+  puerto6 VARCHAR(255), velocidad6 INTEGER DEFAULT 9600, num_bits6 INTEGER DEFAULT 8, pariedad6 VARCHAR(10) DEFAULT 'None', bits6 VARCHAR(10) DEFAULT 'One',
+  puerto7 VARCHAR(255), velocidad7 INTEGER DEFAULT 9600, num_bits7 INTEGER DEFAULT 8, pariedad7 VARCHAR(10) DEFAULT 'None', bits7 VARCHAR(10) DEFAULT 'One',
   surgard3 BOOLEAN,
   surgard4 BOOLEAN,
   surgard5 BOOLEAN,

@@ -93,3 +93,15 @@ echo "$PNG_B64" | base64 -d > "$TELLATRA_DIR/modem_on.png"
 echo "$PNG_B64" | base64 -d > "$TELLATRA_DIR/modem_off.png"
 
 echo "tellatra setup done: $TELLATRA_DIR (lenguaje $LENGUAJE, justphone $JUSTPHONE)"
+
+# --- mysqldump.exe beside 001's exe (control.2 backup runs it as root with a placeholder password):
+# a shell script that runs Debian's mysqldump on the local MariaDB as tellatra, paths turned to Unix.
+cat > "$EXE_DIR/mysqldump.exe" <<'SH'
+#!/bin/sh
+for a do
+    shift
+    case "$a" in --host=*|--user=*|--password=*) ;; *) set -- "$@" "$(printf '%s' "$a" | tr '\\' '/')" ;; esac
+done
+exec mysqldump --host=127.0.0.1 --user=tellatra --password=tellatra "$@"
+SH
+chmod +x "$EXE_DIR/mysqldump.exe"

@@ -145,6 +145,19 @@ CREATE TABLE estaciones (
   numero VARCHAR(255)
 );
 
+-- events queued for WhatsApp/Telegram, loaded for the messaging app (001: Module2.3 carga_db_app)
+CREATE TABLE eventos_app (
+  fecha VARCHAR(255),
+  hora VARCHAR(255),
+  cuenta VARCHAR(255),
+  nom_cuenta VARCHAR(255),
+  num_part VARCHAR(255),
+  particion VARCHAR(255),
+  codigo VARCHAR(255),
+  tipo VARCHAR(255),
+  descripcion TEXT
+);
+
 -- holidays (001: control.5)
 CREATE TABLE feriado (
   fecha_fer VARCHAR(255)
@@ -478,7 +491,11 @@ CREATE TABLE sms_msj_group_tipo (
 
 -- SMS log; 001 control.vb deletes rows whose fecha is older than 90 days
 CREATE TABLE sms_msj_hst (
-  fecha DATE
+  id INT AUTO_INCREMENT PRIMARY KEY,
+  fecha DATE,
+  hora VARCHAR(255),
+  modem VARCHAR(255),
+  text TEXT
 );
 
 -- event types per account SMS recipient (001); id_sms is sms_msj_conf.id

@@ -79,14 +79,14 @@ Public Class Frm_pri
                                             ' this session.
                                             thread_correo = New Thread(AddressOf correo)
                                             thread_correo.Start()
-                                            PictureBox1.Load(Environ("appdata") & "\tellatra\modem_on.png")
+                                            PictureBox1.Load(Environ("appdata") & "/tellatra/modem_on.png")
                                         Else
                                             If idioma = "English" Then
                                                 ListBox1.Items.Add("Error Mail Server Configuration")
                                             Else
                                                 ListBox1.Items.Add("Error de Configuración de Servidor de Correo")
                                             End If
-                                            PictureBox1.Load(Environ("appdata") & "\tellatra\modem_off.png")
+                                            PictureBox1.Load(Environ("appdata") & "/tellatra/modem_off.png")
                                         End If
                                     Else
                                         If idioma = "English" Then
@@ -94,7 +94,7 @@ Public Class Frm_pri
                                         Else
                                             ListBox1.Items.Add("Error de Configuración de Servidor de Correo")
                                         End If
-                                        PictureBox1.Load(Environ("appdata") & "\tellatra\modem_off.png")
+                                        PictureBox1.Load(Environ("appdata") & "/tellatra/modem_off.png")
                                     End If
                                 Else
                                     If idioma = "English" Then
@@ -102,7 +102,7 @@ Public Class Frm_pri
                                     Else
                                         ListBox1.Items.Add("Error de Configuración de Servidor de Correo")
                                     End If
-                                    PictureBox1.Load(Environ("appdata") & "\tellatra\modem_off.png")
+                                    PictureBox1.Load(Environ("appdata") & "/tellatra/modem_off.png")
                                 End If
                             Else
                                 If idioma = "English" Then
@@ -110,7 +110,7 @@ Public Class Frm_pri
                                 Else
                                     ListBox1.Items.Add("Error de Configuración de Servidor de Correo")
                                 End If
-                                PictureBox1.Load(Environ("appdata") & "\tellatra\modem_off.png")
+                                PictureBox1.Load(Environ("appdata") & "/tellatra/modem_off.png")
                             End If
                         Else
                             If idioma = "English" Then
@@ -118,7 +118,7 @@ Public Class Frm_pri
                             Else
                                 ListBox1.Items.Add("Error de Configuración de Servidor de Correo")
                             End If
-                            PictureBox1.Load(Environ("appdata") & "\tellatra\modem_off.png")
+                            PictureBox1.Load(Environ("appdata") & "/tellatra/modem_off.png")
                         End If
                     Else
                         If idioma = "English" Then
@@ -126,7 +126,7 @@ Public Class Frm_pri
                         Else
                             ListBox1.Items.Add("Error de Configuración de Servidor de Correo")
                         End If
-                        PictureBox1.Load(Environ("appdata") & "\tellatra\modem_off.png")
+                        PictureBox1.Load(Environ("appdata") & "/tellatra/modem_off.png")
                     End If
                 Else
                     If idioma = "English" Then
@@ -134,7 +134,7 @@ Public Class Frm_pri
                     Else
                         ListBox1.Items.Add("Error de Configuración de Servidor de Correo")
                     End If
-                    PictureBox1.Load(Environ("appdata") & "\tellatra\modem_off.png")
+                    PictureBox1.Load(Environ("appdata") & "/tellatra/modem_off.png")
                 End If
             Else
                 If idioma = "English" Then
@@ -142,11 +142,11 @@ Public Class Frm_pri
                 Else
                     ListBox1.Items.Add("No Existe Servidor de Correo")
                 End If
-                PictureBox1.Load(Environ("appdata") & "\tellatra\modem_off.png")
+                PictureBox1.Load(Environ("appdata") & "/tellatra/modem_off.png")
             End If
 
         Catch ex As Exception
-            PictureBox1.Load(Environ("appdata") & "\tellatra\modem_off.png")
+            PictureBox1.Load(Environ("appdata") & "/tellatra/modem_off.png")
             errors_log(Err.Description.ToString, "Servidor - Correo - Frm_pri_Load")
             Err.Clear()
         End Try
@@ -176,9 +176,6 @@ Public Class Frm_pri
                                 ' Puerto is only checked for being non-empty at load. A
                                 ' non-numeric value makes CInt throw here on every pass.
                                 Dim f_correo As New SmtpClient(rst_correo.Fields("server").Value.ToString, CInt(rst_correo.Fields("Puerto").Value.ToString))
-                                ' The NetworkCredential assigned before each Send replaces these
-                                ' default credentials.
-                                f_correo.UseDefaultCredentials = True
 
 
                                 correo_msj = rst_correos.Fields("mail").Value.ToString
@@ -329,7 +326,7 @@ Public Class Frm_pri
                         End If
                     End If
                 Catch ex As Exception
-                    errors_log(Err.Description.ToString, "Servidor - Module2 - hist_dat_gps")
+                    errors_log(Err.Description.ToString, "Servidor - Correo - correo")
                     If idioma = "English" Then
                         appendText(Me, ListBox1, "Could not Send the Mail: " & correo_final & " - " & ex.Message)
                     Else
