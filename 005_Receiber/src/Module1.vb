@@ -489,7 +489,7 @@ creadb:
             Else
                 If idioma = "English" Then
                     ' The second argument receives the records-affected count; 1 is adCmdText.
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE IP 1 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE IP 1 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION IP 1" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -521,7 +521,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE INTERNET RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE INTERNET RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION INTERNET" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
 
@@ -555,7 +555,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE SERIES 1 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 1 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 1" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -591,7 +591,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE SERIES 2 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 2 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 2" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -624,7 +624,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE SERIES 3 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 3 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 3" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -657,7 +657,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE SERIES 4 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 4 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 4" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -690,7 +690,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE SERIES 5 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 5 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 5" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -724,7 +724,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE SERIES 6 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 6 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 6" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -757,7 +757,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE SERIES 7 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 7 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 7" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -790,7 +790,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE SERIES 8 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 8 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 8" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -823,7 +823,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE GPRS RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE GPRS RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION GPRS" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -855,7 +855,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE IP 2 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE IP 2 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION IP 2" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -888,7 +888,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE IP 3 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE IP 3 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION IP 3" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -920,7 +920,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "','FAILURE RISCO RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE RISCO RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION RISCO" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If
@@ -954,7 +954,7 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FRPI" & "',?,'001','0','','','01','000')", "FAILURE " & puerto & " RECEPTION PORT").Execute()
+                    comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "',?,'001','0','','','01','000')", "FAILURE " & puerto & " RECEPTION PORT").Execute()
                 Else
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "',?,'001','0','','','01','000')", "FALLA DE PUERTO DE RECEPCION " & puerto).Execute()
                 End If
@@ -1024,6 +1024,7 @@ creadb:
                 ElseIf Mid(trama, counter, 1) = Chr(14) Then
                 ElseIf Mid(trama, counter, 1) = Chr(13) Then
                 ElseIf Mid(trama, counter, 1) = Chr(20) Then
+                ElseIf Mid(trama, counter, 1) = Chr(19) Then
                 ElseIf Mid(trama, counter, 1) = " " Then
                 ElseIf Mid(trama, counter, 1) = "@" Then
                 ElseIf Mid(trama, counter, 1) = "/" Then

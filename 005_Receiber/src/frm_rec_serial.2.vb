@@ -248,7 +248,7 @@ siguiente5:
 
                             ' A Silent keep-alive is acknowledged and counted like the SIA one,
                             ' and the marker is written with tipo 4.
-                            If heart_b4(dataserial) = True Then
+                            If heart_b(dataserial) = True Then
                                 SerialPort4.Write(Chr(6))
                                 contador_serial4 = 0
                                 contador = contador + 1
@@ -290,7 +290,7 @@ siguiente6:
             contador_serial4 = contador_serial4 + 1
 
 
-            thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.escribe_lb_serial1)
+            thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.escribe_lb_SERIAL)
             ' The screen line looks like "<short date> <long time> <error message>".
             thread_escribe_lb_SERIAL.Start(FormatDateTime(Now, DateFormat.ShortDate) & " " & FormatDateTime(Now, DateFormat.LongTime) & " " & ex.Message)
             errors_log(ex.Message, "Receiber - frm_rec_serial - Serial_port4_Datareceibed")

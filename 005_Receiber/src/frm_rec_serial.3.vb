@@ -5,11 +5,11 @@ Partial Public Class frm_rec_serial
 
     ''' <summary>
     ''' Handles a message on port 5. DataReceived is raised on a thread other than the form's, so
-    ''' the text for the list is passed to escribe_trama on a separate thread. Each stored row gets
+    ''' the text for the list is passed to escribe_lb_SERIAL on a separate thread. Each stored row gets
     ''' canal 'S5' and a tipo that names the profile: 1 surgard, 3 fbi, 5 d6500, 7 sia, 2 ademco, 4
     ''' silent.
     ''' </summary>
-    Private Sub SerialPort5_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs)
+    Private Sub SerialPort5_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort5.DataReceived
 
         'Se la operazione richiede l'accesso a un thread con interfaccia utente (un thread diverso dal thread che ha creato il controllo), si sposta la chiamata su di un thread con interfaccia utente utilizzando il metodo Invoke.
 
@@ -62,7 +62,7 @@ edwin5:
                                 ' string literal.
                                 dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" + Replace(data5, "'", "''") + "','" + CStr(1) + "','S5')")
                                 ' Inicia el thread de consulta.
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_trama)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(data5)
                             End If
                             ' The ACK is sent whether or not valida_code accepted the frame.
@@ -106,7 +106,7 @@ fbi_5:
                             If valida_code(data5) Then
                                 dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" + Replace(data5, "'", "''") + "','" + CStr(3) + "','S5')")
                                 ' Inicia el thread de consulta.
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_trama)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(data5)
                             End If
                             contador_serial5 = 0
@@ -137,7 +137,7 @@ edwin5_d65005:
                             If valida_code(data5) Then
                                 dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" + Replace(data5, "'", "''") + "','" + CStr(5) + "','S5')")
                                 ' Inicia el thread de consulta.
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_trama)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(data5)
                             End If
                             SerialPort5.Write(Chr(6))
@@ -193,7 +193,7 @@ sia_5:
                             If valida_code(data5) Then
                                 dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" + Replace(data5, "'", "''") + "','" + CStr(7) + "','S5')")
                                 'Scrive sul listbox
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_trama)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(data5)
                             End If
                             ' The SIA reply is sent whether or not valida_code accepted the frame;
@@ -227,7 +227,7 @@ ademco_5:
                             If valida_code(data5) Then
                                 dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" + Replace(data5, "'", "''") + "','" + CStr(2) + "','S5')")
                                 'Scrive sul listbox
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_trama)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(data5)
                             End If
                             SerialPort5.Write(Chr(6))
@@ -266,10 +266,10 @@ ademco_5:
                                 'Si  fermato perch ci sono 21 carattere e NON ha trovato il carattere 13
                                 If InStr(data5, Chr(13)) > 0 Then Exit Do
                             Loop
-                            ' A heartbeat from heart_b5 is acknowledged and counted but never
+                            ' A heartbeat from heart_b is acknowledged and counted but never
                             ' stored or listed; on the 11th one a single '@' row of tipo 4 is
                             ' stored.
-                            If heart_b5(data5) Then
+                            If heart_b(data5) Then
                                 SerialPort5.Write(Chr(6))
                                 contador_serial5 = 0
                                 contador += 1
@@ -287,7 +287,7 @@ silent_5:
                             If valida_code(data5) Then
                                 dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" + Replace(data5, "'", "''") + "','" + CStr(4) + "','S5')")
                                 'Scrive sul listbox
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_trama)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(data5)
                             End If
                             SerialPort5.Write(Chr(6))
@@ -307,7 +307,7 @@ silent_5:
             ' writes an entry to the error log.
             Err.Clear()
             conf_puerto5()
-            thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_trama)
+            thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf escribe_lb_SERIAL)
             thread_escribe_lb_SERIAL.Start(FormatDateTime(Now(), DateFormat.ShortDate) + " " + FormatDateTime(Now(), DateFormat.LongTime) + " " + ex.Message)
             errors_log(ex.Message, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
             Err.Clear()

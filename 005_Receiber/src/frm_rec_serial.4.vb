@@ -45,7 +45,7 @@ Partial Public Class frm_rec_serial
 porfa4:
                                 If valida_code(trama6) = True Then
                                     inserta_trama_s6(trama6, 1)
-                                    thread_escribe_lb_SERIAL = New Thread(AddressOf write_lb_SERIAL1)
+                                    thread_escribe_lb_SERIAL = New Thread(AddressOf escribe_lb_SERIAL)
                                     thread_escribe_lb_SERIAL.Start(trama6)
 
                                 End If
@@ -84,7 +84,7 @@ porfa4:
 porfa3:
                                 If valida_code(trama6) = True Then
                                     inserta_trama_s6(trama6, 3)
-                                    thread_escribe_lb_SERIAL = New Thread(AddressOf write_lb_SERIAL3)
+                                    thread_escribe_lb_SERIAL = New Thread(AddressOf escribe_lb_SERIAL)
                                     thread_escribe_lb_SERIAL.Start(trama6)
 
                                 End If
@@ -115,7 +115,7 @@ porfa1:
 
                                 If valida_code(trama6) = True Then
                                     inserta_trama_s6(trama6, 5)
-                                    thread_escribe_lb_SERIAL = New Thread(AddressOf write_lb_SERIAL5)
+                                    thread_escribe_lb_SERIAL = New Thread(AddressOf escribe_lb_SERIAL)
                                     thread_escribe_lb_SERIAL.Start(trama6)
 
                                 End If
@@ -168,7 +168,7 @@ porfa2:
 
                                 If valida_code(trama6) = True Then
                                     inserta_trama_s6(trama6, 7)
-                                    thread_escribe_lb_SERIAL = New Thread(AddressOf write_lb_SERIAL7)
+                                    thread_escribe_lb_SERIAL = New Thread(AddressOf escribe_lb_SERIAL)
 
                                     thread_escribe_lb_SERIAL.Start(trama6)
 
@@ -205,7 +205,7 @@ porfa:
 
                                 If valida_code(trama6) = True Then
                                     inserta_trama_s6(trama6, 2)
-                                    thread_escribe_lb_SERIAL = New Thread(AddressOf write_lb_SERIAL2)
+                                    thread_escribe_lb_SERIAL = New Thread(AddressOf escribe_lb_SERIAL)
                                     thread_escribe_lb_SERIAL.Start(trama6)
 
                                 End If
@@ -244,7 +244,7 @@ porfa:
 
                                 Loop While InStr(trama6, Chr(13)) <= 0
 
-                                If heart_b6(trama6) = True Then
+                                If heart_b(trama6) = True Then
                                     SerialPort6.Write(Chr(6))
                                     contador_serial6 = 0
                                     contador = contador + 1
@@ -260,7 +260,7 @@ porfa:
 porfa5:
                                 If valida_code(trama6) = True Then
                                     inserta_trama_s6(trama6, 4)
-                                    thread_escribe_lb_SERIAL = New Thread(AddressOf write_lb_SERIAL8)
+                                    thread_escribe_lb_SERIAL = New Thread(AddressOf escribe_lb_SERIAL)
 
                                     thread_escribe_lb_SERIAL.Start(trama6)
 
@@ -283,7 +283,7 @@ porfa5:
             conf_puerto6()
             ' This counts consecutive failures; it is reset on every frame handled without error.
             contador_serial6 = contador_serial6 + 1
-            thread_escribe_lb_SERIAL = New Thread(AddressOf write_lb_SERIAL0)
+            thread_escribe_lb_SERIAL = New Thread(AddressOf escribe_lb_SERIAL)
             ' The error text goes to the display with the current date and time in front.
             thread_escribe_lb_SERIAL.Start(FormatDateTime(Now, DateFormat.ShortDate) & " " & FormatDateTime(Now, DateFormat.LongTime) & " " & ex.Message)
             errors_log(ex.Message, "Receiber - frm_rec_serial - Serial_port6_Datareceibed")

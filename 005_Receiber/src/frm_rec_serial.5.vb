@@ -27,7 +27,7 @@ Partial Public Class frm_rec_serial
     ''' ademco7, Silent7. Each branch ends the handler, so one event reads one message in one
     ''' format.
     ''' </summary>
-    Private Sub SerialPort7_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs)
+    Private Sub SerialPort7_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort7.DataReceived
 
         Dim trama As String
         Dim i As Integer
@@ -248,7 +248,7 @@ Partial Public Class frm_rec_serial
                                     If Len(trama) > 500 Then GoTo 20
                                 Next i
                             Loop Until InStr(trama, Chr(13)) > 0
-                            If heart_b7(trama) Then
+                            If heart_b(trama) Then
                                 SerialPort7.Write(Chr(6))
                                 contador_serial7 = 0
                                 contador = contador + 1
@@ -277,7 +277,7 @@ Partial Public Class frm_rec_serial
             conf_puerto7()
             ' contador_serial7 goes back to 0 after each read and goes up by one only here.
             contador_serial7 = contador_serial7 + 1
-            thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.Escribe_lb_error_serial)
+            thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.escribe_lb_SERIAL)
             ' The error text is shown with the date and time on its own thread. It is also written
             ' to the error log.
             thread_escribe_lb_SERIAL.Start(FormatDateTime(Now, DateFormat.ShortDate) & " " & FormatDateTime(Now, DateFormat.LongTime) & " " & ex.Message)
