@@ -3,14 +3,6 @@ Imports ADODB
 Partial Module Module2
 
     ''' <summary>
-    ''' Doubles single quotes so the value can sit inside a '...' SQL literal. For example, O'Neil
-    ''' becomes O''Neil.
-    ''' </summary>
-    Private Function sql_texto(ByVal valor As String) As String
-        Return Replace(valor, "'", "''")
-    End Function
-
-    ''' <summary>
     ''' Copies every pending row in temporales for the account, partition and up to three event
     ''' codes into the history through hist_dat_id. It does not delete them; elim_tmp does that
     ''' afterwards.
@@ -93,7 +85,7 @@ Partial Module Module2
         End Try
     End Function
 
-    Public Function elim_tmp(ByVal cuenta_mst As String, ByVal num_part As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal codigo1 As String, ByVal codigo2 As String, ByVal codigo3 As String) As Boolean
+    Public Function elim_tmp(ByVal cuenta_mst As String, ByVal num_part As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal codigo1 As String, Optional ByVal codigo2 As String = "", Optional ByVal codigo3 As String = "") As Boolean
 
         Try
             ' The two signatures order nom_cuenta and particion differently, so they are swapped

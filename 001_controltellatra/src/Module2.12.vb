@@ -102,6 +102,8 @@ Partial Module Module2
         Dim test_bool As Integer
 
         Try
+            fecha_mon = Format(Now, "dd/MM/yyyy")
+            hora_mon = Format(Now, "HH:mm:ss")
             'CUENTAS DE ESTACIONES
             rele2.Open(sql_param(dbs, "select cuenta,estacion from cliente where cuenta = ?", cuenta), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             ' estacion is "0" when the account is missing or its station is not in estaciones.
@@ -350,7 +352,7 @@ Partial Module Module2
 
             End Try
             Try
-                cone.Execute("alter table t_" & cuenta & "historia  add hora_ci1 VARCHAR(5) NULL")
+                cone.Execute("alter table t_" & cuenta & "historia  add hora_ci2 VARCHAR(5) NULL")
             Catch ex As Exception
 
             End Try
@@ -370,6 +372,45 @@ Partial Module Module2
             ' passed on rather than the one received.
             re_hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
             errors_log(Err.Description.ToString, "Servidor - Module2 - hist_dat_id")
+            Err.Clear()
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' Retries hist_dat_id with the same data, as re_hist_dat does for hist_dat.
+    ''' </summary>
+    Private Sub re_hist_dat_id(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As Integer, ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As Date, ByVal fecha_d As Date, ByVal comentario As String, ByVal receptor As String, ByVal linea As String)
+        hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the track of a GPS device as hist_dat_id keeps the history: one row per position in
+    ''' t_<account>gps of this month's schema hst_<M><yyyy>, both made on first use. Errors are logged.
+    ''' </summary>
+    Public Function hist_dat_gps(ByVal cuenta As String, ByVal num_part As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora As String, ByVal fecha As String, ByVal latitud As String, ByVal longitud As String, ByVal codigo As String, ByVal tipo As String, ByVal descripcion As String, ByVal prioridad As String, ByVal receptor As String, ByVal linea As String, ByVal id_disp As String) As Boolean
+        Dim cone As New ADODB.Connection
+        Dim recs As New ADODB.Recordset
+        Try
+            cuenta = val_cuenta_id(cuenta)
+            ' Dates and times are kept as hist_dat_id keeps them when they read as such; any other
+            ' text (a device's own layout) is kept as given.
+            If IsDate(fecha) Then fecha = Format(CDate(fecha), "dd/MM/yyyy")
+            If IsDate(hora) Then hora = Format(CDate(hora), "HH:mm:ss")
+            Dim schemaq As String = "hst_" & Format(Now, "Myyyy")
+            recs.Open(sql_param(base_ver, "select schema_name from schemata WHERE schema_name = ?", schemaq), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
+            If recs.EOF Then
+                crear_basdat(base_ver, schemaq)
+            End If
+            recs.Close()
+            carga_db(cone, schemaq)
+            cone.Execute("CREATE TABLE if not exists t_" & cuenta & "gps (fecha VARCHAR(255) NULL,hora VARCHAR(255) NULL,cuenta_mst VARCHAR(255) NULL,nom_cuenta VARCHAR(255) NULL,num_part VARCHAR(255) NULL,particion VARCHAR(255) NULL,latitud VARCHAR(255) NULL,longitud VARCHAR(255) NULL,codigo VARCHAR(255) NULL,tipo VARCHAR(255) NULL,descripcion VARCHAR(255) NULL,prioridad VARCHAR(255) NULL,receptor VARCHAR(255) NULL,linea VARCHAR(255) NULL,id_disp VARCHAR(255) NULL)")
+            sql_param(cone, "insert into t_" & cuenta & "gps (fecha,hora,cuenta_mst,nom_cuenta,num_part,particion,latitud,longitud,codigo,tipo,descripcion,prioridad,receptor,linea,id_disp) VALUES (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", fecha, hora, cuenta, nom_cuenta, num_part, particion, latitud, longitud, codigo, tipo, descripcion, prioridad, receptor, linea, id_disp).Execute()
+            cone.Close()
+            hist_dat_gps = True
+        Catch ex As Exception
+            If recs.State > 0 Then recs.Close()
+            If cone.State > 0 Then cone.Close()
+            errors_log(Err.Description.ToString, "Servidor - Module2 - hist_dat_gps")
             Err.Clear()
         End Try
     End Function

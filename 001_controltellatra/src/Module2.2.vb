@@ -28,6 +28,8 @@ Partial Module Module2
         Dim gps_reg As ADODB.Recordset
 
         Try
+            fecha_mon = Format(Now, "dd/MM/yyyy")
+            hora_mon = Format(Now, "HH:mm:ss")
             ' From here on every query and handler uses the normalized account value, not the one
             ' the receiver sent.
             cuenta = val_cuenta_id(cuenta)
@@ -189,7 +191,7 @@ Partial Module Module2
                             ' by MoveNext.
                             If reg_part.Fields("num_part").Value.ToString = num_part Then
                                 If IsDBNull(reg_part.Fields("fecha_inact").Value) = False AndAlso reg_part.Fields("fecha_inact").Value.ToString <> "" Then
-                                    If FormatDateTime(Now, DateFormat.ShortDate) > FormatDateTime(reg_part.Fields("fecha_inact").Value.ToString, DateFormat.ShortDate) Then
+                                    If CDate(FormatDateTime(Now, DateFormat.ShortDate)) > CDate(FormatDateTime(reg_part.Fields("fecha_inact").Value.ToString, DateFormat.ShortDate)) Then
                                         ' The value is written as text in "dd/MM/yyyy" form.
                                         dbs.Execute("update particiones  set fecha_inact = '" & Format(Now, "dd/MM/yyyy") & "'where cuenta_mst = '" & Replace(cuenta, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'")
                                     End If
@@ -629,6 +631,42 @@ fin_particiones:
             errors_log(Err.Description.ToString, "Servidor - Module2 - Event_CID")
             Err.Clear()
         End Try
+    End Function
+
+    ''' <summary>
+    ''' Keeps the letters of an event code: a Contact ID code "E130" gives "E", a SIA code "BA" gives
+    ''' "BA", "1130" gives "" and "APNR" gives "APNR". Handlers match a zone or user only when this is
+    ''' under three characters long.
+    ''' </summary>
+    Function Valor_text(ByVal codigo As String) As String
+        Dim texto As String = ""
+        Dim n As Integer
+        For n = 1 To Len(codigo)
+            If Char.IsLetter(Mid(codigo, n, 1), 0) Then
+                texto &= Mid(codigo, n, 1)
+            End If
+        Next
+        Valor_text = texto
+    End Function
+
+    ''' <summary>
+    ''' Second code lookup: a Contact ID code whose qualifier comes as a digit (1 new event, 3 restore,
+    ''' 6 repeated) matches the code tabla holds with the letter (E, R, P), so "1130" matches "E130"
+    ''' and "3401" matches "R401". Any other code must equal tabla's, ignoring case and outer spaces.
+    ''' </summary>
+    Private Function bus_cod1(ByVal codigo As String, ByVal codigo_tabla As String) As Boolean
+        codigo = UCase(Trim(codigo))
+        If Len(codigo) = 4 AndAlso IsNumeric(codigo) Then
+            Select Case Left(codigo, 1)
+                Case "1"
+                    codigo = "E" & Mid(codigo, 2)
+                Case "3"
+                    codigo = "R" & Mid(codigo, 2)
+                Case "6"
+                    codigo = "P" & Mid(codigo, 2)
+            End Select
+        End If
+        bus_cod1 = (codigo_tabla.Trim <> "" AndAlso codigo = UCase(Trim(codigo_tabla)))
     End Function
 
 End Module

@@ -336,4 +336,18 @@ Partial Module Module2
         End Try
     End Function
 
+    ''' <summary>
+    ''' Loads the event that was just queued for WhatsApp/Telegram into eventos_app, the table the
+    ''' messaging app reads, stamped with the monitor's date and time. Errors are logged.
+    ''' </summary>
+    Private Function carga_db_app(ByVal codigo As String, ByVal descripcion As String, ByVal cuenta As String, ByVal nom_cuenta As String, ByVal num_part As String, ByVal particion As String, ByVal tipo As String) As Boolean
+        Try
+            comando_sql("insert into eventos_app (fecha,hora,cuenta,nom_cuenta,num_part,particion,codigo,tipo,descripcion) values (?,?,?,?,?,?,?,?,?)", fecha_mon, hora_mon, cuenta, nom_cuenta, num_part, particion, codigo, tipo, descripcion).Execute()
+            carga_db_app = True
+        Catch ex As Exception
+            errors_log(Err.Description.ToString(), "Servidor - Module2 - carga_db_app")
+            Err.Clear()
+        End Try
+    End Function
+
 End Module

@@ -44,6 +44,21 @@ Partial Module Module2
         End Try
     End Function
     ''' <summary>
+    ''' Queues the alert of a named tracker for the account's own contacts and for its groups'
+    ''' contacts (mail, SMS, WhatsApp/Telegram), with the tracker's position as the map link.
+    ''' </summary>
+    Private Function send_sms_msj_whats_group_gps(ByVal cuenta As String, ByVal num_part As String, ByVal nom_cuenta As String, ByVal tag As String, ByVal longitud As String, ByVal latitud As String, ByVal fecha_g As String, ByVal hora_g As String, ByVal tipo As String, ByVal prioridad As String, ByVal codigo As String, ByVal descripcion As String, ByVal particion As String, ByVal us_zn As String, ByVal nombre As String) As Boolean
+        Try
+            Dim texto As String = descripcion & " - " & nombre & " - (" & us_zn & ")"
+            verifica_single_sms_mail_notify(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, texto, num_part, us_zn, longitud, latitud)
+            verifica_group_sms_mail_notify(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, texto, num_part, us_zn, longitud, latitud)
+            send_sms_msj_whats_group_gps = True
+        Catch ex As Exception
+            errors_log(Err.Description.ToString, "Servidor - Module2 - send_sms_msj_whats_group_gps")
+            Err.Clear()
+        End Try
+    End Function
+    ''' <summary>
     ''' Builds a text suffix from optional fields, where 0 or less means absent. A card id takes
     ''' precedence. Otherwise only the first positive field in ElseIf order is shown, with SDI
     ''' allowed after RG and VALUE or PATH after LEVEL. Example: id 0, rg 0, level 3, value 0, pa 2
@@ -298,7 +313,7 @@ salto_autotest:
     ''' Every value is sent as Unicode text through ToString, and Nothing becomes "". Example:
     ''' prioridad 3 becomes "3" and a Boolean becomes "True".
     ''' </summary>
-    Private Function comando_sql(ByVal sql As String, ByVal ParamArray valores() As Object) As ADODB.Command
+    Friend Function comando_sql(ByVal sql As String, ByVal ParamArray valores() As Object) As ADODB.Command
         Dim comando As New ADODB.Command
         comando.ActiveConnection = dbs
         comando.CommandText = sql

@@ -340,12 +340,4 @@ salir:
 			Err.Clear()
 		End Try
 	End Function
-	''' <summary>
-	''' Doubles each single quote so the value can sit inside a quoted SQL literal. For example,
-	''' it's becomes it''s. Every value concatenated into a query in this module passes through
-	''' here, except fecha_mon, hora_mon and the formatted dates.
-	''' </summary>
-	Private Function texto_sql(ByVal valor As String) As String
-		Return Replace(valor, "'", "''")
-	End Function
 End Module

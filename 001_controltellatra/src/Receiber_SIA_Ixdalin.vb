@@ -22,7 +22,7 @@ Module Receiber_SIA_Ixdalin
     ''' </summary>
     Public Sub start_ixdalin_sia()
         basedat_sia_ixdalin()
-        iniciaThreadReceibe()
+        ' conecte creates the UdpClient and starts the receive thread.
         conecte()
     End Sub
 
@@ -203,10 +203,10 @@ Module Receiber_SIA_Ixdalin
                     Response = Chr(9) & responde_ack(mensaje) & "[]"
                     Dim crc(2) As Integer
                     crc = crc16str_ixdalin(Response)
-                    str_crc_high = Hex(crc(0))
-                    str_crc_low = Hex(crc(1))
-                    ' The frame is LF, the two CRC values from crc16str_ixdalin as hex text with
-                    ' index 0 first, the TAB-led response, then CR.
+                    str_crc_high = Right("0000" & Hex(crc(0)), 4)
+                    str_crc_low = Right("0000" & Hex(crc(1)), 4)
+                    ' The frame is LF, the two values from crc16str_ixdalin (CRC, then length) as
+                    ' four hex digits each, index 0 first, the TAB-led response, then CR.
                     dataToSend = System.Text.Encoding.ASCII.GetBytes(Chr(10) & str_crc_high & str_crc_low & Response & Chr(13))
                     receivingUdpClient_sia_ixdalin.Client.SendTo(dataToSend, dataToSend.Length, SocketFlags.None, RemoteIpEndPoint)
                     contador_rec_SIA_ixdalin = 0

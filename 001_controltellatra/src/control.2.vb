@@ -268,10 +268,10 @@ Partial Module control
         Try
             Dim ejecucion1 As System.Diagnostics.Process
             ejecucion1 = New System.Diagnostics.Process()
-            ejecucion1.StartInfo.FileName = "mysqldump.exe"
-            ' Process.Start uses shell execute by default, and in that mode the working directory
-            ' is where the executable is searched for. mysqldump.exe is therefore expected in the
-            ' application folder passed as str_opt.
+            ' mysqldump.exe is expected in the application folder passed as str_opt. It is named
+            ' with its full path, because shell execute does not search the working directory on
+            ' every platform (Mono looks in the process's current folder and the PATH).
+            ejecucion1.StartInfo.FileName = str_opt & "mysqldump.exe"
             ejecucion1.StartInfo.WorkingDirectory = str_opt
             ejecucion1.StartInfo.Arguments = "--host=localhost --user=root --password=PASSWORD_PLACEHOLDER --database """ & db_nam & """ -r """ & str_dst & db_nam & ".sql"""
             ejecucion1.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
@@ -295,7 +295,7 @@ Partial Module control
     ''' If the first start throws, a second start is tried once. An exception from that retry is not
     ''' caught here.
     ''' </summary>
-    Private Function inicia_busca_falla_retardo_cierres() As Boolean
+    Friend Function inicia_busca_falla_retardo_cierres() As Boolean
         Try
             thread_busca_falla = New Thread(AddressOf busca_falla_retardo_cierres)
             thread_busca_falla.Start()

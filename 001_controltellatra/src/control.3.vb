@@ -244,16 +244,18 @@ Partial Module control
         End Try
     End Sub
     ''' <summary>
-    ''' Starts busca_evento_threa on a new thread with the alert data. Any error here, including a
+    ''' Starts busca_falto_dlg on a new thread with the alert data. Any error here, including a
     ''' failed start, is cleared without logging, and then no alert goes out.
     ''' </summary>
     Private Function inicia_thread_busca_falto_dlg(cuenta As String, nom_cuenta As String, particion As String, tipo As String, turno As String, codigo As String, prioridad As String, num_part As String) As Boolean
 
 
         Try
-            ' Every call writes into the same module-level array and hands that same array object
-            ' to the new thread. Slots 0 to 7 are read by busca_evento_threa by position, so the
-            ' order must stay as written.
+            ' Every call writes into the same module-level array, under a lock because several
+            ' threads raise alerts, and hands the new thread its own copy, so a later call cannot
+            ' change the alert of a thread that has not read it yet. Slots 0 to 7 are read by
+            ' busca_falto_dlg by position, so the order must stay as written.
+            SyncLock busca_falto_dlg_array
             busca_falto_dlg_array(0) = cuenta
             busca_falto_dlg_array(1) = nom_cuenta
             busca_falto_dlg_array(2) = particion
@@ -263,8 +265,9 @@ Partial Module control
             busca_falto_dlg_array(6) = prioridad
             busca_falto_dlg_array(7) = num_part
 
-            threa_busca_falto_dlg = New Thread(AddressOf busca_evento_threa)
-            threa_busca_falto_dlg.Start(busca_falto_dlg_array)
+            threa_busca_falto_dlg = New Thread(AddressOf busca_falto_dlg)
+            threa_busca_falto_dlg.Start(busca_falto_dlg_array.Clone())
+            End SyncLock
 
         Catch ex_thread As Exception
             Err.Clear()

@@ -3,7 +3,7 @@ Imports System.Threading
 Partial Module control
     '###################################################################################################################################################################
     '############################################################APERTURA Y CIERRE######################################################################################
-    Private Function inicia_crt_apt_cie() As Boolean
+    Friend Function inicia_crt_apt_cie() As Boolean
         ' If creating or starting the thread throws, it is tried once more. A second failure
         ' propagates to the caller.
         Try
@@ -17,7 +17,7 @@ Partial Module control
     End Function
     '###################################################################################################################################################################
     '############################################################AUTOTEST###############################################################################################
-    Private Function inicia_autotest() As Boolean
+    Friend Function inicia_autotest() As Boolean
         Try
             thread_autotest = New Thread(AddressOf autotest)
             thread_autotest.Start()
@@ -188,7 +188,7 @@ Partial Module control
             inicia_inactividad()
         End Try
     End Sub
-    Private Function inicia_inactividad() As Boolean
+    Friend Function inicia_inactividad() As Boolean
         Try
             thread_inactividad = New Thread(AddressOf inactividad)
             thread_inactividad.Start()

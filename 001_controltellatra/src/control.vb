@@ -186,7 +186,7 @@ Partial Module control
 
         End Try
     End Sub
-    Private Function inicia_elimina_aper_cie() As Boolean
+    Friend Function inicia_elimina_aper_cie() As Boolean
 
 
         Try
@@ -223,19 +223,19 @@ Partial Module control
                 ' The first attempt uses the yyyy-MM-dd text. If it throws, the same delete is
                 ' retried with the Date's default string form. If the retry also throws, the
                 ' remaining tables are skipped.
-                dbs.Execute("delete from correos_hst where fecha < " & fecha_select)
+                dbs.Execute("delete from correos_hst where fecha < '" & fecha_select & "'")
             Catch ex As Exception
                 Err.Clear()
                 dbs.Execute("delete from correos_hst where fecha < " & fecha_resta)
             End Try
             Try
-                dbs.Execute("delete from sms_msj_hst where fecha < " & fecha_select)
+                dbs.Execute("delete from sms_msj_hst where fecha < '" & fecha_select & "'")
             Catch ex As Exception
                 Err.Clear()
                 dbs.Execute("delete from sms_msj_hst where fecha < " & fecha_resta)
             End Try
             Try
-                dbs.Execute("delete from whats_msj_hst where fecha < " & fecha_select)
+                dbs.Execute("delete from whats_msj_hst where fecha < '" & fecha_select & "'")
             Catch ex As Exception
                 Err.Clear()
                 dbs.Execute("delete from whats_msj_hst where fecha < " & fecha_resta)

@@ -826,7 +826,7 @@ Module Module1
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now(), "dd/MM/yyyy") & "','" & Format(Now(), "HH:mm:ss") & "','0000','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','1','FRPI','FAILURE " & txt_sql(puerto) & " RECEPTION PORT','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now(), "dd/MM/yyyy") & "','" & Format(Now(), "HH:mm:ss") & "','0000','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','1','FPRI','FAILURE " & txt_sql(puerto) & " RECEPTION PORT','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 Else
                     dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now(), "dd/MM/yyyy") & "','" & Format(Now(), "HH:mm:ss") & "','0000','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','1','FPRI','FALLA DE PUERTO DE RECEPCION " & txt_sql(puerto) & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
                 End If

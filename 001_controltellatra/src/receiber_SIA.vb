@@ -217,7 +217,8 @@ Module receiber_SIA
                     ' This is the body the CRC covers. It excludes the leading LF, the CRC, the
                     ' length field and the trailing CR.
                     data_send = Chr(34) & "ACK" & Chr(34) & wstring & data_send2 & linea & numero_evento & "[]_" & Format(Now, "HH:mm:ss") & "," & Format(Now, "MM-dd-yyyy")
-                    tramahexa = Hex(calcuro_crc.crc16str(data_send))
+                    ' The CRC goes as four hex digits, zero-padded.
+                    tramahexa = Right("0000" & Hex(calcuro_crc.crc16str(data_send)), 4)
 
                     ' The length is sent as hex and padded to four digits. For example, a
                     ' 50-character body gives "32", which is sent as "0032".
@@ -232,10 +233,9 @@ Module receiber_SIA
                     End Select
 
 
-                    ' The frame on the wire is LF + CRC hex + length hex + body + CR. The body
-                    ' parts must stay in the same order as the CRC'd string above.
-                    tramacalc = Chr(10) + tramahexa + calculohex + Chr(34) + "ACK" + Chr(34) + wstring + data_send2 + linea + numero_evento + "[]" + "_" + Format(Now, "HH:mm:ss") + "," +
-                             Format(Now, "MM-dd-yyyy") + Chr(13)
+                    ' The frame on the wire is LF + CRC hex + length hex + body + CR, with the very
+                    ' body the CRC was taken on.
+                    tramacalc = Chr(10) + tramahexa + calculohex + data_send + Chr(13)
 
                     data_send = tramacalc
 
@@ -495,14 +495,14 @@ Module receiber_SIA
         Try
 
             ' Reloads the configuration so a changed port is picked up. With no row or an empty
-            ' puerto_ip3_sia, nothing is started or stopped.
+            ' puerto_ip3_sia, or with sia_ip3 empty or "False", nothing is started or stopped.
             rst_rec_sia.Requery()
 
             If rst_rec_sia.EOF = False Then
 
                 rst_rec_sia.MoveFirst()
 
-                If Not IsDBNull(rst_rec_sia.Fields("puerto_ip3_sia").Value) And rst_rec_sia.Fields("puerto_ip3_sia").Value.ToString <> "" Then
+                If Not IsDBNull(rst_rec_sia.Fields("puerto_ip3_sia").Value) And rst_rec_sia.Fields("puerto_ip3_sia").Value.ToString <> "" And rst_rec_sia.Fields("sia_ip3").Value.ToString <> "" And rst_rec_sia.Fields("sia_ip3").Value.ToString <> "False" Then
 
                     If My.Computer.Network.IsAvailable = True Then
 

@@ -74,7 +74,7 @@ Module receiber_zeus
                 thread_respuesta_zeus = New System.Threading.Thread(AddressOf responde_ack)
                 thread_respuesta_zeus.Start(arguments)
             Catch ex As Exception
-                Dim hilo_reinicio As New Thread(AddressOf receiber_SIA.reiniciar_conexion_rcb_SIA)
+                Dim hilo_reinicio As New Thread(AddressOf reiniciar_conexion_rcb_zeus)
                 hilo_reinicio.Start()
 
                 thread_listbox1_Zeus = New System.Threading.Thread(AddressOf listbox1_thread_zeus)
@@ -296,11 +296,11 @@ Module receiber_zeus
     Friend Sub escuchar_zeus()
         Try
             ' Requery picks up a changed port. Only the first row is used; with no rows or an
-            ' empty port, nothing is started or logged.
+            ' empty port, or with zeus_ena empty or "False", nothing is started or logged.
             rst_rec_zeus.Requery()
             If Not rst_rec_zeus.EOF Then
                 rst_rec_zeus.MoveFirst()
-                If Not IsDBNull(rst_rec_zeus.Fields("puerto_zeus").Value) And Not rst_rec_zeus.Fields("puerto_zeus").Value.ToString = "" Then
+                If Not IsDBNull(rst_rec_zeus.Fields("puerto_zeus").Value) And Not rst_rec_zeus.Fields("puerto_zeus").Value.ToString = "" And Not rst_rec_zeus.Fields("zeus_ena").Value.ToString = "" And Not rst_rec_zeus.Fields("zeus_ena").Value.ToString = "False" Then
                     ' Without a network only a message is logged, and listening is not retried
                     ' here.
                     If Not My.Computer.Network.IsAvailable Then
