@@ -2,8 +2,6 @@
 ' A Connection opens MySQL for the ODBC strings ("Driver={mysql odbc 5.1 driver}; Server=...")
 ' and a SQLite file for the Jet strings ("Provider = Microsoft.Jet.OLEDB.4.0; data source=...").
 
-Imports MySqlConnector
-Imports Mono.Data.Sqlite
 
 Public Class Connection
 

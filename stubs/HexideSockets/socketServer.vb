@@ -2,10 +2,6 @@
 ' (receiber_SIA, receiber_Zeus) use: a working server on System.Net.Sockets with the members and
 ' events they call. Each client gets a slot number 0 .. max-1 ("Sock"); text goes both ways as
 ' Latin-1, one char per byte. Events are raised on the server's own threads.
-Imports System.Net
-Imports System.Net.Sockets
-Imports System.Text
-Imports System.Threading
 
 Public Class socketServer
     Public Event Connected(ByVal Sock As Integer, ByVal RemoteAddress As String)

@@ -4,8 +4,6 @@
 ' A frame may hold \r, \n and \xHH (e.g. \x14 for Chr(20), \x13 for Chr(19)). After each frame it
 ' waits (ALARM_WAIT_MS, default 1500 ms) and prints "sent: ..." and "received: ...", bytes below
 ' 32 or above 126 shown as <HH>.
-Imports System.IO
-Imports System.Text.RegularExpressions
 
 Module Program
     Private ReadOnly recibido As New List(Of Byte)

@@ -1,7 +1,6 @@
 ' 005_Receiber: frames on serial port 3 (a socat pty pair, the alarm_receiver stand-in on the
 ' other end) stored, shown and answered; the menu windows; the FPRI failure code.
 ' The test host needs LD_PRELOAD=<repo>/stubs/ptylines/ptylines.so (see tests/run).
-Imports System.Text.RegularExpressions
 
 Public Class Puerto3
     Implements IDisposable

@@ -1,6 +1,5 @@
 ' Shared by the suite's test projects: prepares the databases and the settings files the programs
 ' read, with db/setup.sh, and gives the tests plain access to MariaDB to put rows and read them back.
-Imports MySqlConnector
 
 ' The programs keep their state in modules, so the tests of one assembly run one at a time.
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
