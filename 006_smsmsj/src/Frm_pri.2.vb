@@ -152,11 +152,11 @@ Partial Public Class Frm_pri
                     agrega_lb(serial, "Network timeout - Módem 1")
                     reset_modem(1)
                 ElseIf p1 = 32 Then
-                    carga_hst_db("Módem 1", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Network personalization PIN required")
+                    carga_hst_db("Módem 1", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Network not allowed, emergency calls only")
                     agrega_lb(serial, "Network not allowed, emergency calls only - Módem 1")
 
                 ElseIf p1 = 40 Then
-                    carga_hst_db("Módem 1", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Phone adapter link reserved")
+                    carga_hst_db("Módem 1", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Network personalization PIN required")
                     agrega_lb(serial, "Network personalization PIN required - Módem 1")
                 ElseIf p1 = 41 Then
                     carga_hst_db("Módem 1", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Network personalization PUK required")

@@ -63,12 +63,12 @@ Partial Public Class Frm_pri
                     carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Phone failure") 'Phone failure
                     agrega_lb(datos, "Phone failure - Módem 3")
                     ' The history row and log entry are written before the reset, so the cause is
-                    ' kept even if reset_modem throws. This handler passes 2 for Módem 3.
-                    reset_modem(2)
+                    ' kept even if reset_modem throws.
+                    reset_modem(3)
                 ElseIf err_int = 1 Then
                     carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - No connection to phone") 'No connection to phone"
                     agrega_lb(datos, "No connection to phone - Módem 3")
-                    reset_modem(2)
+                    reset_modem(3)
                 ElseIf err_int = 2 Then
                     carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error -Modem -  Phone adapter link reserved") 'Phone adapter link reserved
                     agrega_lb(datos, "Phone adapter link reserved - Módem 3")
@@ -145,10 +145,10 @@ Partial Public Class Frm_pri
                     carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Network timeout") 'Network timeout"
                     agrega_lb(datos, "Network timeout - Módem 3")
                 ElseIf err_int = 32 Then
-                    carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Network personalization PIN required") 'Network not allowed, emergency calls only"
+                    carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Network not allowed, emergency calls only") 'Network not allowed, emergency calls only"
                     agrega_lb(datos, "Network not allowed, emergency calls only - Módem 3")
                 ElseIf err_int = 40 Then
-                    carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Phone adapter link reserved") 'Network personalization PIN required"
+                    carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Network personalization PIN required") 'Network personalization PIN required"
                     agrega_lb(datos, "Network personalization PIN required - Módem 3")
                 ElseIf err_int = 41 Then
                     carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Network personalization PUK required") 'Network personalization PUK required"

@@ -84,13 +84,13 @@ Partial Public Class Frm_pri
                         ' therefore recorded even if reset_modem throws. If it does throw, the
                         ' Catch lists the exception text and the general "Módem 4" line at the end
                         ' is skipped for this reply.
-                        reset_modem(2)
+                        reset_modem(4)
                     ' Code 1 is the only other code that resets the modem. Every other CME and CMS
                     ' code below is only recorded and listed.
                     Case 1
                         carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - No connection to phone")
                         agrega_lb(data_mdm2, "No connection to phone - Módem 4")
-                        reset_modem(2)
+                        reset_modem(4)
                     ' From code 2 on, CME codes are recorded and listed only. The modem is left as
                     ' it is and the next reply is handled normally.
                     Case 2
@@ -169,10 +169,10 @@ Partial Public Class Frm_pri
                         carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Network timeout")
                         agrega_lb(data_mdm2, "Network timeout - Módem 4")
                     Case 32
-                        carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Network personalization PIN required")
+                        carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Network not allowed, emergency calls only")
                         agrega_lb(data_mdm2, "Network not allowed, emergency calls only - Módem 4")
                     Case 40
-                        carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Phone adapter link reserved")
+                        carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Network personalization PIN required")
                         agrega_lb(data_mdm2, "Network personalization PIN required - Módem 4")
                     Case 41
                         carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Network personalization PUK required")

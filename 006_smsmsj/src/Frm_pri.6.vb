@@ -363,6 +363,7 @@ Partial Public Class Frm_pri
             End While
             MiAplicacion.Phone.SendSMS(punbbt, txtSMS, IID)
             MiAplicacion.BeginDisconnect()
+            enviar_msg_7 = True
             PictureBox19.Image = My.Resources.verde_off
             MiAplicacion = Nothing
         Catch ex As Exception

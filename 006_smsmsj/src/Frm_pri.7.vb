@@ -315,15 +315,15 @@ Partial Public Class Frm_pri
                                     rst_sms_msj2.Close()
                                     Continue While
                                 End If
-                                cuenta = lea_text(rst_sms_msj2.Fields("cuenta").Value.ToString)
-                                nombre_cuenta = lea_text(rst_sms_msj2.Fields("nom_cuenta").Value.ToString)
-                                part_cuenta = lea_text(rst_sms_msj2.Fields("num_part").Value.ToString)
-                                part_cuentapart = lea_text(rst_sms_msj2.Fields("particion").Value.ToString)
-                                tipo = lea_text(rst_sms_msj2.Fields("tipo").Value.ToString)
-                                descr_cuenta = lea_text(rst_sms_msj2.Fields("descripcion").Value.ToString)
-                                fec_cuenta = lea_text(rst_sms_msj2.Fields("fecha").Value.ToString)
-                                hr_cuenta = lea_text(rst_sms_msj2.Fields("hora").Value.ToString)
-                                url = lea_text(rst_sms_msj2.Fields("url").Value.ToString)
+                                cuenta = valida_textbox(rst_sms_msj2.Fields("cuenta").Value.ToString)
+                                nombre_cuenta = valida_textbox(rst_sms_msj2.Fields("nom_cuenta").Value.ToString)
+                                part_cuenta = valida_textbox(rst_sms_msj2.Fields("num_part").Value.ToString)
+                                part_cuentapart = valida_textbox(rst_sms_msj2.Fields("particion").Value.ToString)
+                                tipo = valida_textbox(rst_sms_msj2.Fields("tipo").Value.ToString)
+                                descr_cuenta = valida_textbox(rst_sms_msj2.Fields("descripcion").Value.ToString)
+                                fec_cuenta = valida_textbox(rst_sms_msj2.Fields("fecha").Value.ToString)
+                                hr_cuenta = valida_textbox(rst_sms_msj2.Fields("hora").Value.ToString)
+                                url = valida_textbox(rst_sms_msj2.Fields("url").Value.ToString)
 
                                 ' Seven lines joined by CRLF: a header with empresa, date - time,
                                 ' account - name, partition number - partition, tipo, descripcion
@@ -428,15 +428,15 @@ Partial Public Class Frm_pri
                                     rst_sms_msj3.Close()
                                     Continue While
                                 End If
-                                cuenta = lea_text(rst_sms_msj3.Fields("cuenta").Value.ToString)
-                                nombre_cuenta = lea_text(rst_sms_msj3.Fields("nom_cuenta").Value.ToString)
-                                part_cuenta = lea_text(rst_sms_msj3.Fields("num_part").Value.ToString)
-                                part_cuentapart = lea_text(rst_sms_msj3.Fields("particion").Value.ToString)
-                                tipo = lea_text(rst_sms_msj3.Fields("tipo").Value.ToString)
-                                descr_cuenta = lea_text(rst_sms_msj3.Fields("descripcion").Value.ToString)
-                                fec_cuenta = lea_text(rst_sms_msj3.Fields("fecha").Value.ToString)
-                                hr_cuenta = lea_text(rst_sms_msj3.Fields("hora").Value.ToString)
-                                url = lea_text(rst_sms_msj3.Fields("url").Value.ToString)
+                                cuenta = valida_textbox(rst_sms_msj3.Fields("cuenta").Value.ToString)
+                                nombre_cuenta = valida_textbox(rst_sms_msj3.Fields("nom_cuenta").Value.ToString)
+                                part_cuenta = valida_textbox(rst_sms_msj3.Fields("num_part").Value.ToString)
+                                part_cuentapart = valida_textbox(rst_sms_msj3.Fields("particion").Value.ToString)
+                                tipo = valida_textbox(rst_sms_msj3.Fields("tipo").Value.ToString)
+                                descr_cuenta = valida_textbox(rst_sms_msj3.Fields("descripcion").Value.ToString)
+                                fec_cuenta = valida_textbox(rst_sms_msj3.Fields("fecha").Value.ToString)
+                                hr_cuenta = valida_textbox(rst_sms_msj3.Fields("hora").Value.ToString)
+                                url = valida_textbox(rst_sms_msj3.Fields("url").Value.ToString)
 
                                 datos = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & Chr(13) & Chr(10) & fec_cuenta & " - " & hr_cuenta & " " & Chr(13) & Chr(10) & cuenta & " - " & nombre_cuenta & " " & Chr(13) & Chr(10) & part_cuenta & " - " & part_cuentapart & " " & Chr(13) & Chr(10) & tipo & " " & Chr(13) & Chr(10) & descr_cuenta & " " & Chr(13) & Chr(10) & url
 

@@ -52,15 +52,15 @@ Partial Public Class Frm_pri
                                     ' at the end of the pass avoids closing it twice.
                                     Continue Do
                                 End If
-                                cuenta = lea_text(rst_sms_msj4.Fields("cuenta").Value.ToString())
-                                nom_cuenta = lea_text(rst_sms_msj4.Fields("nom_cuenta").Value.ToString())
-                                num_part = lea_text(rst_sms_msj4.Fields("num_part").Value.ToString())
-                                particion = lea_text(rst_sms_msj4.Fields("particion").Value.ToString())
-                                tipo = lea_text(rst_sms_msj4.Fields("tipo").Value.ToString())
-                                descripcion = lea_text(rst_sms_msj4.Fields("descripcion").Value.ToString())
-                                fecha = lea_text(rst_sms_msj4.Fields("fecha").Value.ToString())
-                                hora = lea_text(rst_sms_msj4.Fields("hora").Value.ToString())
-                                url = lea_text(rst_sms_msj4.Fields("url").Value.ToString())
+                                cuenta = valida_textbox(rst_sms_msj4.Fields("cuenta").Value.ToString())
+                                nom_cuenta = valida_textbox(rst_sms_msj4.Fields("nom_cuenta").Value.ToString())
+                                num_part = valida_textbox(rst_sms_msj4.Fields("num_part").Value.ToString())
+                                particion = valida_textbox(rst_sms_msj4.Fields("particion").Value.ToString())
+                                tipo = valida_textbox(rst_sms_msj4.Fields("tipo").Value.ToString())
+                                descripcion = valida_textbox(rst_sms_msj4.Fields("descripcion").Value.ToString())
+                                fecha = valida_textbox(rst_sms_msj4.Fields("fecha").Value.ToString())
+                                hora = valida_textbox(rst_sms_msj4.Fields("hora").Value.ToString())
+                                url = valida_textbox(rst_sms_msj4.Fields("url").Value.ToString())
 
                                 ' Message lines: company, date and time, account, partition, type,
                                 ' description, url.

@@ -179,7 +179,7 @@ Partial Public Class Frm_pri
     '############################## Aca se conecta la base de datos dbs ####### 
     '##########################################################################################################################
 
-    Private rst_sms_conf As Recordset
+    Private rst_sms_conf As New Recordset
     Private rst_sms_msj1 As Recordset
     Private rst_sms_msj5 As Recordset
     ''' <summary>
@@ -292,6 +292,7 @@ Partial Public Class Frm_pri
         Dim rows As Integer
         Try
             Do While True '################### siempre en ejecucion  (loop infinito)
+                num_sms = ""
                 Try
                     ' The configuration is re-read on every pass, so changes to sms_conf apply
                     ' without a restart. With no sms_conf row the pass does nothing and the loop
@@ -316,15 +317,15 @@ Partial Public Class Frm_pri
                                     rst_sms_msj1.Close()
                                     Continue Do
                                 End If
-                                cuenta = lea_text(rst_sms_msj1.Fields("cuenta").Value.ToString) 'esta función lee sin caracteres raros - fecha(19/07/2012)
-                                nom_cuenta = lea_text(rst_sms_msj1.Fields("nom_cuenta").Value.ToString)
-                                num_part = lea_text(rst_sms_msj1.Fields("num_part").Value.ToString)
-                                part = lea_text(rst_sms_msj1.Fields("particion").Value.ToString)
-                                tipo = lea_text(rst_sms_msj1.Fields("tipo").Value.ToString)
-                                descp = lea_text(rst_sms_msj1.Fields("descripcion").Value.ToString)
-                                fecha = lea_text(rst_sms_msj1.Fields("fecha").Value.ToString)
-                                hora = lea_text(rst_sms_msj1.Fields("hora").Value.ToString)
-                                r_url = lea_text(rst_sms_msj1.Fields("url").Value.ToString)
+                                cuenta = valida_textbox(rst_sms_msj1.Fields("cuenta").Value.ToString) 'esta función lee sin caracteres raros - fecha(19/07/2012)
+                                nom_cuenta = valida_textbox(rst_sms_msj1.Fields("nom_cuenta").Value.ToString)
+                                num_part = valida_textbox(rst_sms_msj1.Fields("num_part").Value.ToString)
+                                part = valida_textbox(rst_sms_msj1.Fields("particion").Value.ToString)
+                                tipo = valida_textbox(rst_sms_msj1.Fields("tipo").Value.ToString)
+                                descp = valida_textbox(rst_sms_msj1.Fields("descripcion").Value.ToString)
+                                fecha = valida_textbox(rst_sms_msj1.Fields("fecha").Value.ToString)
+                                hora = valida_textbox(rst_sms_msj1.Fields("hora").Value.ToString)
+                                r_url = valida_textbox(rst_sms_msj1.Fields("url").Value.ToString)
                                 ' The text is built as six CRLF-separated lines: company, date -
                                 ' time, account - account name, partition number - partition,
                                 ' type, description, then the url. An example is "ALERTA DE - X",
@@ -387,6 +388,7 @@ Partial Public Class Frm_pri
         Dim rows As Integer
         Try
             Do While True '################### siempre en ejecucion  (loop infinito)
+                num_sms = ""
                 Try
                     ' Without a network connection nothing is read or deleted, and a notice is
                     ' added to the list on every pass.
@@ -408,15 +410,15 @@ Partial Public Class Frm_pri
                                         rst_sms_msj5.Close()
                                         Continue Do
                                     End If
-                                    cuenta = lea_text(rst_sms_msj5.Fields("cuenta").Value.ToString) 'esta función lee sin caracteres raros - fecha(19/07/2012)
-                                    nom_cuenta = lea_text(rst_sms_msj5.Fields("nom_cuenta").Value.ToString)
-                                    num_part = lea_text(rst_sms_msj5.Fields("num_part").Value.ToString)
-                                    part = lea_text(rst_sms_msj5.Fields("particion").Value.ToString)
-                                    tipo = lea_text(rst_sms_msj5.Fields("tipo").Value.ToString)
-                                    descp = lea_text(rst_sms_msj5.Fields("descripcion").Value.ToString)
-                                    fecha = lea_text(rst_sms_msj5.Fields("fecha").Value.ToString)
-                                    hora = lea_text(rst_sms_msj5.Fields("hora").Value.ToString)
-                                    r_url = lea_text(rst_sms_msj5.Fields("url").Value.ToString)
+                                    cuenta = valida_textbox(rst_sms_msj5.Fields("cuenta").Value.ToString) 'esta función lee sin caracteres raros - fecha(19/07/2012)
+                                    nom_cuenta = valida_textbox(rst_sms_msj5.Fields("nom_cuenta").Value.ToString)
+                                    num_part = valida_textbox(rst_sms_msj5.Fields("num_part").Value.ToString)
+                                    part = valida_textbox(rst_sms_msj5.Fields("particion").Value.ToString)
+                                    tipo = valida_textbox(rst_sms_msj5.Fields("tipo").Value.ToString)
+                                    descp = valida_textbox(rst_sms_msj5.Fields("descripcion").Value.ToString)
+                                    fecha = valida_textbox(rst_sms_msj5.Fields("fecha").Value.ToString)
+                                    hora = valida_textbox(rst_sms_msj5.Fields("hora").Value.ToString)
+                                    r_url = valida_textbox(rst_sms_msj5.Fields("url").Value.ToString)
                                     mesj = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & vbCrLf & fecha & " - " & hora & " " & vbCrLf & cuenta & " - " & nom_cuenta & " " & vbCrLf & num_part & " - " & part & " " & vbCrLf & tipo & " " & vbCrLf & descp & " " & vbCrLf & r_url
                                     '#############################################################################################################################################
                                     dbs.Execute("delete from sms_msj_5 where id = " & "'" & id & "'") 'con esto borramos el mensaje aunque no se envie :p
