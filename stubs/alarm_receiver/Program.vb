@@ -14,7 +14,7 @@ Module Program
             Return 2
         End If
         Dim espera As Integer = If(Environment.GetEnvironmentVariable("ALARM_WAIT_MS"), "1500")
-        Dim linea As New FileStream(args(0), FileMode.Open, FileAccess.ReadWrite)
+        Dim linea As New FileStream(args(0), FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
         Dim lector As New Threading.Thread(Sub() Lee(linea))
         lector.IsBackground = True
         lector.Start()
