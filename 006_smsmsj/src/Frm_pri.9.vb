@@ -1,7 +1,3 @@
-Imports System.IO.Ports
-Imports System.Threading
-Imports ADODB
-
 Partial Public Class Frm_pri
     Inherits System.Windows.Forms.Form
 
@@ -141,7 +137,7 @@ Partial Public Class Frm_pri
     Private Function reinicia(ByVal hilo As Thread, ByVal rutina As ThreadStart) As Thread
         reinicia = hilo
         Try
-            If (Thread.CurrentThread.ThreadState And ThreadState.AbortRequested) = 0 Then
+            If (Thread.CurrentThread.ThreadState And Threading.ThreadState.AbortRequested) = 0 Then
                 reinicia = New Thread(rutina)
                 reinicia.Start()
             End If

@@ -1,7 +1,3 @@
-Imports System.IO.Ports
-Imports System.Reflection
-Imports System.Threading
-
 ''' <summary>
 ''' Mono's SerialPort never raises DataReceived (on Windows a thread of the port raises it), so the
 ''' modem handlers would never see a +CME/+CMS answer. Under Mono one background thread per port
