@@ -9,7 +9,7 @@ Public Module Suite
     Public ReadOnly AppData As String = IO.Path.Combine(IO.Path.GetTempPath(), "tellatra_tests_" & Process.GetCurrentProcess().Id)
 
     Private Function BuscaRaiz() As String
-        Dim dir As String = IO.Path.GetDirectoryName(GetType(Suite).Assembly.Location)
+        Dim dir As String = IO.Path.GetDirectoryName(New Uri(GetType(Suite).Assembly.CodeBase).LocalPath)
         Do Until IO.File.Exists(IO.Path.Combine(dir, "db", "setup.sh"))
             dir = IO.Path.GetDirectoryName(dir.TrimEnd(IO.Path.DirectorySeparatorChar))
         Loop
