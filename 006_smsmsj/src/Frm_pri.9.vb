@@ -129,6 +129,17 @@ Partial Public Class Frm_pri
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Deletes the row of id from a channel's queue table, with the id as a parameter.
+    ''' </summary>
+    Private Sub borra_fila(ByVal tabla As String, ByVal id As Double)
+        Dim comando As New ADODB.Command
+        comando.ActiveConnection = dbs
+        comando.CommandText = "delete from " & tabla & " where id = ?"
+        comando.Parameters.Append(comando.CreateParameter("id", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, id))
+        comando.Execute()
+    End Sub
+
 #Region "Threads"
     ''' <summary>
     ''' Starts a sender thread again after it failed. A thread aborted by reset_modem is not
@@ -187,12 +198,12 @@ Partial Public Class Frm_pri
                                     rst_sms_msj6.MoveFirst()
                                     id = rst_sms_msj6.Fields("id").Value.ToString
                                     If rst_sms_msj6.Fields("cuenta").Value.ToString = "@" Then
-                                        dbs.Execute("delete from sms_msj_6 where id = " & id)
+                                        borra_fila("sms_msj_6", id)
                                         rst_sms_msj6.Close()
                                         Continue Do
                                     End If
                                     mesj = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("fecha").Value.ToString) & " - " & valida_textbox(rst_sms_msj6.Fields("hora").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("cuenta").Value.ToString) & " - " & valida_textbox(rst_sms_msj6.Fields("nom_cuenta").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("num_part").Value.ToString) & " - " & valida_textbox(rst_sms_msj6.Fields("particion").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("tipo").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("descripcion").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("url").Value.ToString)
-                                    dbs.Execute("delete from sms_msj_6 where id = " & "'" & id & "'")
+                                    borra_fila("sms_msj_6", id)
                                     If rst_sms_msj6.Fields("num_sms1").Value.ToString <> "" Then num_sms = rst_sms_msj6.Fields("num_sms1").Value.ToString : enviar_msg_6(num_sms, valida_textbox(mesj))
                                     carga_hst_db("Web Service 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), num_sms & " - " & mesj)
                                     agrega_lb(Format(Now, "yyyy-MM-dd") & " " & FormatDateTime(Now, DateFormat.ShortTime) & " " & num_sms & " - " & mesj, "Web Service 2")
@@ -242,12 +253,12 @@ Partial Public Class Frm_pri
                                 rst_sms_msj7.MoveFirst()
                                 id = rst_sms_msj7.Fields("id").Value.ToString
                                 If rst_sms_msj7.Fields("cuenta").Value.ToString = "@" Then
-                                    dbs.Execute("delete from sms_msj_7 where id = " & id)
+                                    borra_fila("sms_msj_7", id)
                                     rst_sms_msj7.Close()
                                     Continue Do
                                 End If
                                 mesj = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("fecha").Value.ToString) & " - " & valida_textbox(rst_sms_msj7.Fields("hora").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("cuenta").Value.ToString) & " - " & valida_textbox(rst_sms_msj7.Fields("nom_cuenta").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("num_part").Value.ToString) & " - " & valida_textbox(rst_sms_msj7.Fields("particion").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("tipo").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("descripcion").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("url").Value.ToString)
-                                dbs.Execute("delete from sms_msj_7 where id = " & "'" & id & "'")
+                                borra_fila("sms_msj_7", id)
                                 If rst_sms_msj7.Fields("num_sms1").Value.ToString <> "" Then num_sms = rst_sms_msj7.Fields("num_sms1").Value.ToString : enviar_msg_7(num_sms, valida_textbox(mesj))
                                 carga_hst_db("Just Remote Phone", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), num_sms & " - " & mesj)
                                 agrega_lb(Format(Now, "yyyy-MM-dd") & " " & FormatDateTime(Now, DateFormat.ShortTime) & " " & num_sms & " - " & mesj, "Just Remote Phone")

@@ -8,11 +8,6 @@ Public Class frm_sms
     Private Sub frm_sms_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim dbs_hst As New ADODB.Connection
         Try
-            If idioma = "English" Then
-                Me.Text = "SMS History"
-            Else
-                Me.Text = "Historia de SMS"
-            End If
             ListBox1.Items.Clear()
             If carga_db(dbs_hst, "tellatra") Then
                 rst_hst = New ADODB.Recordset
