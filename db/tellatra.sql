@@ -306,8 +306,8 @@ CREATE TABLE particiones (
   fecha_inact VARCHAR(255)
 );
 
--- received frames: written by 005 (serial) and 001 (IP receivers); 001's reader (the decoder feeding
--- event_CID) is not among the present files, id keeps the arrival order
+-- received frames: written by 005 (serial) and 001 (IP receivers), read by 001's frame loop
+-- (Frm_pri.lee_tramas) in id order, which keeps the arrival order
 CREATE TABLE receiber_serial (
   id INT AUTO_INCREMENT PRIMARY KEY,
   trama TEXT,

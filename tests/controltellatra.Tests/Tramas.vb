@@ -35,6 +35,16 @@ Public Class Tramas
         Assert.Single(Filas("select id from correos"))
     End Sub
 
+    ' [X…] and [Y…] go on as signed degrees, the fix timed by the frame's stamp or else by now.
+    <Fact>
+    Public Sub Posicion_dc09_llega_al_recorrido_gps()
+        Toma("(@p0,'11','SIA'),(@p1,'12','SIA_Ixdalin')", """ADM-CID""0004R1L1#2001[#2001|1130 01 003][XW058.38][YS34.6]_10:20:30,12-15-2026", """ADM-CID""0005R1L1#2001[#2001|1130 01 003][X+58.5][Y-34.7]")
+        Dim recorrido = Filas("select fecha, hora, latitud, longitud from t_2001gps", "hst_" & Format(Now, "Myyyy"))
+        Assert.Equal("20261215|10:20.30|-34.6|-58.38", recorrido(0))
+        Assert.Matches("^" & Format(Now, "yyyyMMdd") & "\|\d\d:\d\d\.\d\d\|-34\.7\|58\.5$", recorrido(1))
+        Assert.Equal({"-34.7|58.5"}, Filas("select latitud, longitud from gps_reg where cuenta_mst = '2001'"))
+    End Sub
+
     <Fact>
     Public Sub En_orden_sin_latidos_y_la_ilegible_en_errors_log()
         Assert.Equal({"E130 - (S3)|PUERTA - (003)|001|01|1", "BA - (S3)|PUERTA - (03)|001||0"}, Toma("('@','7','S3'),('5011 182001E13001003','1','S3'),('basura','2','S3'),('1011           @    ','1','Zeus'),('""NULL""0001L0#2001[]','11','SIA'),('""SIA-DCS""0002L0#2001[#2001|Nri1/BA03]','7','S3')"))
