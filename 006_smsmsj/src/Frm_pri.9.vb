@@ -179,38 +179,45 @@ Partial Public Class Frm_pri
         thread_puerto_7 = reinicia(thread_puerto_7, AddressOf puerto_7)
     End Sub
 
-    '############# procedimiento que ejecuta el thread thread_puerto_6 - Web Service 2, as puerto_5 #############
-    Private Sub puerto_6()
-        Dim num_sms As String
+    ''' <summary>
+    ''' One pass of a queue channel, as puerto_5 makes it: the first row of sms_msj_<n> is deleted,
+    ''' and unless it is an '@' placeholder its alert goes through enviar to num_sms1 and into the
+    ''' history and the list under etiqueta. An empty table gets a placeholder.
+    ''' </summary>
+    Private Sub envia_fila(ByVal rst As Recordset, ByVal n As String, ByVal etiqueta As String, ByVal enviar As Func(Of String, String, Boolean))
+        Dim num_sms As String = ""
         Dim mesj As String
         Dim id As Double
+        rst.Open("select * from sms_msj_" & n, dbs, 2, 1)
+        If rst.EOF = False Then
+            rst.MoveFirst()
+            id = rst.Fields("id").Value.ToString
+            If rst.Fields("cuenta").Value.ToString = "@" Then
+                borra_fila("sms_msj_" & n, id)
+            Else
+                mesj = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & vbCrLf & valida_textbox(rst.Fields("fecha").Value.ToString) & " - " & valida_textbox(rst.Fields("hora").Value.ToString) & " " & vbCrLf & valida_textbox(rst.Fields("cuenta").Value.ToString) & " - " & valida_textbox(rst.Fields("nom_cuenta").Value.ToString) & " " & vbCrLf & valida_textbox(rst.Fields("num_part").Value.ToString) & " - " & valida_textbox(rst.Fields("particion").Value.ToString) & " " & vbCrLf & valida_textbox(rst.Fields("tipo").Value.ToString) & " " & vbCrLf & valida_textbox(rst.Fields("descripcion").Value.ToString) & " " & vbCrLf & valida_textbox(rst.Fields("url").Value.ToString)
+                borra_fila("sms_msj_" & n, id)
+                If rst.Fields("num_sms1").Value.ToString <> "" Then num_sms = rst.Fields("num_sms1").Value.ToString : enviar(num_sms, valida_textbox(mesj))
+                carga_hst_db(etiqueta, Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), num_sms & " - " & mesj)
+                agrega_lb(Format(Now, "yyyy-MM-dd") & " " & FormatDateTime(Now, DateFormat.ShortTime) & " " & num_sms & " - " & mesj, etiqueta)
+            End If
+        Else
+            dbs.Execute("insert into sms_msj_" & n & "(cuenta)values('@')")
+        End If
+        rst.Close()
+    End Sub
+
+    '############# procedimiento que ejecuta el thread thread_puerto_6 - Web Service 2, as puerto_5 #############
+    Private Sub puerto_6()
         Try
             Do While True
-                num_sms = ""
                 Try
                     If My.Computer.Network.IsAvailable Then
                         rst_sms_conf.Requery(-1)
                         If rst_sms_conf.EOF = False Then
                             If script1_1 <> "" Then
                                 rst_sms_msj6 = New Recordset
-                                rst_sms_msj6.Open("select * from sms_msj_6", dbs, 2, 1)
-                                If rst_sms_msj6.EOF = False Then
-                                    rst_sms_msj6.MoveFirst()
-                                    id = rst_sms_msj6.Fields("id").Value.ToString
-                                    If rst_sms_msj6.Fields("cuenta").Value.ToString = "@" Then
-                                        borra_fila("sms_msj_6", id)
-                                        rst_sms_msj6.Close()
-                                        Continue Do
-                                    End If
-                                    mesj = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("fecha").Value.ToString) & " - " & valida_textbox(rst_sms_msj6.Fields("hora").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("cuenta").Value.ToString) & " - " & valida_textbox(rst_sms_msj6.Fields("nom_cuenta").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("num_part").Value.ToString) & " - " & valida_textbox(rst_sms_msj6.Fields("particion").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("tipo").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("descripcion").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj6.Fields("url").Value.ToString)
-                                    borra_fila("sms_msj_6", id)
-                                    If rst_sms_msj6.Fields("num_sms1").Value.ToString <> "" Then num_sms = rst_sms_msj6.Fields("num_sms1").Value.ToString : enviar_msg_6(num_sms, valida_textbox(mesj))
-                                    carga_hst_db("Web Service 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), num_sms & " - " & mesj)
-                                    agrega_lb(Format(Now, "yyyy-MM-dd") & " " & FormatDateTime(Now, DateFormat.ShortTime) & " " & num_sms & " - " & mesj, "Web Service 2")
-                                Else
-                                    dbs.Execute("insert into sms_msj_6(cuenta)values('@')")
-                                End If
-                                rst_sms_msj6.Close()
+                                envia_fila(rst_sms_msj6, "6", "Web Service 2", AddressOf enviar_msg_6)
                             Else
                                 agrega_lb("No Está configurado el Servicio", "Web Service 2")
                             End If
@@ -237,35 +244,14 @@ Partial Public Class Frm_pri
 
     '############# procedimiento que ejecuta el thread thread_puerto_7 - Just Remote Phone, as puerto_5 #############
     Private Sub puerto_7()
-        Dim num_sms As String
-        Dim mesj As String
-        Dim id As Double
         Try
             Do While True
-                num_sms = ""
                 Try
                     rst_sms_conf.Requery(-1)
                     If rst_sms_conf.EOF = False Then
                         If telefono Then
                             rst_sms_msj7 = New Recordset
-                            rst_sms_msj7.Open("select * from sms_msj_7", dbs, 2, 1)
-                            If rst_sms_msj7.EOF = False Then
-                                rst_sms_msj7.MoveFirst()
-                                id = rst_sms_msj7.Fields("id").Value.ToString
-                                If rst_sms_msj7.Fields("cuenta").Value.ToString = "@" Then
-                                    borra_fila("sms_msj_7", id)
-                                    rst_sms_msj7.Close()
-                                    Continue Do
-                                End If
-                                mesj = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("fecha").Value.ToString) & " - " & valida_textbox(rst_sms_msj7.Fields("hora").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("cuenta").Value.ToString) & " - " & valida_textbox(rst_sms_msj7.Fields("nom_cuenta").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("num_part").Value.ToString) & " - " & valida_textbox(rst_sms_msj7.Fields("particion").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("tipo").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("descripcion").Value.ToString) & " " & vbCrLf & valida_textbox(rst_sms_msj7.Fields("url").Value.ToString)
-                                borra_fila("sms_msj_7", id)
-                                If rst_sms_msj7.Fields("num_sms1").Value.ToString <> "" Then num_sms = rst_sms_msj7.Fields("num_sms1").Value.ToString : enviar_msg_7(num_sms, valida_textbox(mesj))
-                                carga_hst_db("Just Remote Phone", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), num_sms & " - " & mesj)
-                                agrega_lb(Format(Now, "yyyy-MM-dd") & " " & FormatDateTime(Now, DateFormat.ShortTime) & " " & num_sms & " - " & mesj, "Just Remote Phone")
-                            Else
-                                dbs.Execute("insert into sms_msj_7(cuenta)values('@')")
-                            End If
-                            rst_sms_msj7.Close()
+                            envia_fila(rst_sms_msj7, "7", "Just Remote Phone", AddressOf enviar_msg_7)
                         Else
                             agrega_lb("No Está configurado el Servicio", "Just Remote Phone")
                         End If
