@@ -5,11 +5,12 @@ Partial Module Module2
     ''' <summary>
     ''' Copies every pending row in temporales for the account, partition and up to three event
     ''' codes into the history through hist_dat_id. It does not delete them; elim_tmp does that
-    ''' afterwards.
+    ''' afterwards, and only when this returns True: every row was read and written to history.
     ''' </summary>
     Public Function reg_lv1_tmp_id(ByVal cuenta_mst As String, ByVal num_part As String, ByVal particion As String, ByVal nom_cuenta As String, ByVal codigo1 As String, ByVal codigo2 As String, ByVal codigo3 As String) As Boolean
 
         Dim tmp As New Recordset
+        Dim copiadas As Boolean = True
 
         Try
             tmp = New Recordset
@@ -22,10 +23,11 @@ Partial Module Module2
                     ' row's own hora and fecha are kept, so the history shows when the event
                     ' arrived, not when it was moved.
                     If idioma = "English" Then
-                        If hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, "Automatic Registration System", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString) Then
+                        If Not hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, "Automatic Registration System", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString) Then
+                            copiadas = False
                         End If
                     Else
-                        hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, " Registro Automático del Sistema", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString)
+                        If Not hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, " Registro Automático del Sistema", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString) Then copiadas = False
                     End If
 
                     ' Without MoveNext the loop would never reach EOF.
@@ -43,10 +45,11 @@ Partial Module Module2
 
                     Do While Not .EOF = True
                         If idioma = "English" Then
-                            If hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, "Automatic Registration System", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString) Then
+                            If Not hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, "Automatic Registration System", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString) Then
+                                copiadas = False
                             End If
                         Else
-                            hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, " Registro Automático del Sistema", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString)
+                            If Not hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, " Registro Automático del Sistema", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString) Then copiadas = False
                         End If
                         .MoveNext()
                     Loop
@@ -61,10 +64,11 @@ Partial Module Module2
 
                     Do While Not .EOF = True
                         If idioma = "English" Then
-                            If hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, "Automatic Registration System", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString) Then
+                            If Not hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, "Automatic Registration System", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString) Then
+                                copiadas = False
                             End If
                         Else
-                            hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, " Registro Automático del Sistema", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString)
+                            If Not hist_dat_id(.Fields("cuenta_mst").Value.ToString, .Fields("num_part").Value.ToString, .Fields("codigo").Value.ToString, .Fields("tipo").Value.ToString, .Fields("prioridad").Value.ToString, .Fields("descripcion").Value.ToString, .Fields("nom_cuenta").Value.ToString, .Fields("particion").Value.ToString, .Fields("hora").Value.ToString, .Fields("fecha").Value.ToString, " Registro Automático del Sistema", .Fields("receptor").Value.ToString, .Fields("linea").Value.ToString) Then copiadas = False
                         End If
                         .MoveNext()
                     Loop
@@ -72,14 +76,15 @@ Partial Module Module2
                 End With
             End If
             tmp = Nothing
+            reg_lv1_tmp_id = copiadas
         Catch ex As Exception
             ' State > 0 means the recordset is still open. It is closed before logging so the
             ' connection is not left holding it.
             If tmp.State > 0 Then
                 tmp.Close()
             End If
-            ' Err is filled from the caught exception. The error is logged and swallowed, so
-            ' callers never see the failure.
+            ' Err is filled from the caught exception. The error is logged and the result stays
+            ' False, so elim_tmp keeps the rows.
             errors_log(Err.Description.ToString, "Servidor - Module2 - reg_lv1_tmp_id")
             Err.Clear()
         End Try
@@ -91,11 +96,14 @@ Partial Module Module2
             ' The two signatures order nom_cuenta and particion differently, so they are swapped
             ' here on purpose to match reg_lv1_tmp_id; keep them swapped if either signature
             ' changes.
-            reg_lv1_tmp_id(cuenta_mst, num_part, particion, nom_cuenta, codigo1, codigo2, codigo3)
-            ' The rows are copied into history first and deleted only afterwards, so swapping
-            ' these two calls would lose the pending events. AND binds tighter than OR, so the
-            ' filter is three separate account, partition and code groups.
-            dbs.Execute("delete from temporales where cuenta_mst = '" & sql_texto(cuenta_mst) & "' and num_part = '" & sql_texto(num_part) & "' and codigo = '" & sql_texto(codigo1) & "' or cuenta_mst = '" & sql_texto(cuenta_mst) & "' and num_part = '" & sql_texto(num_part) & "' and codigo = '" & sql_texto(codigo2) & "' or cuenta_mst = '" & sql_texto(cuenta_mst) & "' and num_part = '" & sql_texto(num_part) & "' and codigo = '" & sql_texto(codigo3) & "'")
+            ' The rows are copied into history first and deleted only when every copy went
+            ' through, so a failed copy loses no pending event. AND binds
+            ' tighter than OR, so the filter is separate account, partition and code groups, one
+            ' for each code that reg_lv1_tmp_id copied (an empty second or third code is skipped
+            ' there, so it is left out here too).
+            If reg_lv1_tmp_id(cuenta_mst, num_part, particion, nom_cuenta, codigo1, codigo2, codigo3) Then
+                dbs.Execute("delete from temporales where cuenta_mst = '" & sql_texto(cuenta_mst) & "' and num_part = '" & sql_texto(num_part) & "' and codigo = '" & sql_texto(codigo1) & "'" & If(codigo2 <> "", " or cuenta_mst = '" & sql_texto(cuenta_mst) & "' and num_part = '" & sql_texto(num_part) & "' and codigo = '" & sql_texto(codigo2) & "'", "") & If(codigo3 <> "", " or cuenta_mst = '" & sql_texto(cuenta_mst) & "' and num_part = '" & sql_texto(num_part) & "' and codigo = '" & sql_texto(codigo3) & "'", ""))
+            End If
         Catch ex As Exception
             errors_log(Err.Description.ToString, "Servidor - Module2 - elim_tmp")
             Err.Clear()

@@ -75,6 +75,7 @@ Partial Module Module2
                 rele2.Close()
                 rele2 = Nothing
             End If
+            If rec_part IsNot Nothing AndAlso rec_part.State > 0 Then rec_part.Close()
             errors_log(Err.Description.ToString, "Servidor - Module2 - cuenta_desh")
             Err.Clear()
         End Try
@@ -247,14 +248,15 @@ Partial Module Module2
     ''' <summary>
     ''' Records the event in the account history and in the account's table in this month's archive
     ''' schema, creating the schema and table if they are missing. On failure it hands the same data
-    ''' to re_hist_dat_id.
+    ''' to re_hist_dat_id once (reintento marks that retry). Returns True when the row was written.
     ''' </summary>
-    Public Function hist_dat_id(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As Integer, ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As Date, ByVal fecha_d As Date, ByVal comentario As String, ByVal receptor As String, ByVal linea As String) As Boolean
+    Public Function hist_dat_id(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As Integer, ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As Date, ByVal fecha_d As Date, ByVal comentario As String, ByVal receptor As String, ByVal linea As String, Optional ByVal reintento As Boolean = False) As Boolean
         Dim cone As ADODB.Connection
         Dim schemaq As String
         Dim recs As ADODB.Recordset = Nothing
         Dim listing As String
         Dim erre As String
+        Dim reconecta As Boolean = False
         Dim fecha_back As String = Format(fecha_d, "dd/MM/yyyy")
         Dim hora_back As String = Format(hora_d, "HH:mm:ss")
 
@@ -268,9 +270,9 @@ Partial Module Module2
             ' leading zero. March 2024 gives "hst_32024" and November 2024 gives "hst_112024".
             schemaq = "hst_" & Format(Now, "Myyyy")
 
-            ' The loop ends only through Exit Do, after a pass that gets through the schema check.
-            ' Each failure resets base_ver and calls base_datver before the next pass, and there
-            ' is no retry count.
+            ' The loop ends through Exit Do, after a pass that gets through the schema check. A
+            ' failure resets base_ver and calls base_datver before one more pass; a second failure
+            ' goes to the outer handler, so an unreachable server does not hold the caller here.
             Do
                 Try
                     recs = New ADODB.Recordset
@@ -299,6 +301,8 @@ Partial Module Module2
                             recs = Nothing
                         End If
                     End If
+                    If reconecta Then Throw
+                    reconecta = True
                     Err.Clear()
 
                     If base_ver IsNot Nothing Then
@@ -362,6 +366,7 @@ Partial Module Module2
 
             cone.Close()
             cone = Nothing
+            hist_dat_id = True
 
         Catch ex As Exception
             If cone.State > 0 Then
@@ -369,19 +374,22 @@ Partial Module Module2
                 cone = Nothing
             End If
             ' By this point cuenta may already hold the val_cuenta_id result, so that value is
-            ' passed on rather than the one received.
-            re_hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
+            ' passed on rather than the one received. The retry itself is not retried, so a
+            ' lasting failure (e.g. a value too long for its column) ends here instead of
+            ' recursing without end.
+            If Not reintento Then hist_dat_id = re_hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
             errors_log(Err.Description.ToString, "Servidor - Module2 - hist_dat_id")
             Err.Clear()
         End Try
     End Function
 
     ''' <summary>
-    ''' Retries hist_dat_id with the same data, as re_hist_dat does for hist_dat.
+    ''' Retries hist_dat_id once with the same data, as re_hist_dat does for hist_dat, and gives
+    ''' back whether the retry wrote the row.
     ''' </summary>
-    Private Sub re_hist_dat_id(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As Integer, ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As Date, ByVal fecha_d As Date, ByVal comentario As String, ByVal receptor As String, ByVal linea As String)
-        hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
-    End Sub
+    Private Function re_hist_dat_id(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As Integer, ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As Date, ByVal fecha_d As Date, ByVal comentario As String, ByVal receptor As String, ByVal linea As String) As Boolean
+        Return hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea, True)
+    End Function
 
     ''' <summary>
     ''' Keeps the track of a GPS device as hist_dat_id keeps the history: one row per position in
