@@ -84,7 +84,8 @@ Partial Module Module2
                                     GoTo sigue
                                 End If
                             End If
-                            ' This early return skips the Close at the end of the Try block.
+                            ' This early return skips the Close at the end of the Try block; the
+                            ' Finally closes the recordset instead.
                             fuera_apert = True
                             Exit Function
                         End If
@@ -278,9 +279,12 @@ Partial Module Module2
                             Exit Function
                         End If
                     End If
+                    ' Falling through here means now is inside the first window, so it is within
+                    ' schedule whatever the second window says.
+                    GoTo dentro
                 End If
-' This label is reached three ways: by the jumps above, when activo1 is not "True", and by falling
-' through whenever the first-window check did not return.
+' This label is reached two ways: by the jumps above, when now is past the first closing, and when
+' activo1 is not "True".
 sigue:
                 ' When activo2 is not "True", nothing is checked here and the result falls to
                 ' False below.
@@ -483,6 +487,7 @@ sigue:
             End If
             ' This is reached only when no window check returned True, including when neither flag
             ' is active.
+dentro:
             rHorario.Close()
             rHorario = Nothing
             fuera_apert = False
@@ -491,11 +496,10 @@ sigue:
             ' malformed time, is reported as within schedule.
             fuera_apert = False
 
-            rHorario.Filter = ""
-
             ' The recordset is closed only if it was opened; State 0 means closed. An exception
-            ' thrown before Open leaves it closed.
+            ' thrown before Open leaves it closed, and a closed recordset takes no Filter.
             If rHorario.State > 0 Then
+                rHorario.Filter = ""
                 rHorario.Close()
                 rHorario = Nothing
             End If
@@ -503,6 +507,9 @@ sigue:
             ' gets logged.
             errors_log(Err.Description.ToString, "Servidor - Module2 - fuera_apert")
             Err.Clear()
+        Finally
+            ' The early returns above leave the recordset open; it is closed here.
+            If rHorario IsNot Nothing AndAlso rHorario.State > 0 Then rHorario.Close()
         End Try
     End Function
 
