@@ -257,6 +257,7 @@ salir:
 				End If
 				rs1 = Nothing
 			End If
+			If rs_desh IsNot Nothing AndAlso rs_desh.State > 0 Then rs_desh.Close()
 			' The exception is logged and swallowed, so the caller gets the default False and no
 			' rethrow.
 			errors_log(Err.Description.ToString, "Servidor - Module2 - apertura_CID")
@@ -324,16 +325,17 @@ salir:
 			rs_4.Close()
 			rs_4 = Nothing
 		Catch ex As Exception
-			If rs.State > 0 Then
+			' Each recordset is set to Nothing once it is done with, so that is checked first.
+			If rs IsNot Nothing AndAlso rs.State > 0 Then
 				rs.Close()
 			End If
-			If rs_2.State > 0 Then
+			If rs_2 IsNot Nothing AndAlso rs_2.State > 0 Then
 				rs_2.Close()
 			End If
-			If rs_3.State > 0 Then
+			If rs_3 IsNot Nothing AndAlso rs_3.State > 0 Then
 				rs_3.Close()
 			End If
-			If rs_4.State > 0 Then
+			If rs_4 IsNot Nothing AndAlso rs_4.State > 0 Then
 				rs_4.Close()
 			End If
 			errors_log(Err.Description.ToString, "Servidor - Module2 - varios_apertura")
