@@ -277,8 +277,8 @@ Partial Module Module2
                                                     hist_dat_id(cuenta, num_part, codigo, tabla.Fields("tipo").Value.ToString, tabla.Fields("prioridad").Value.ToString, tabla.Fields("descripcion").Value.ToString, reg_part.Fields("nom_cuenta").Value.ToString, reg_part.Fields("particion").Value.ToString, hora_mon, fecha_mon, "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor, linea)
                                                 End If
                                             End If
-                                            ' Only this branch closes tabla before jumping.
-                                            ' fin_particiones closes reg_part alone.
+                                            ' This branch closes tabla before jumping; for the
+                                            ' others fin_particiones closes it.
                                             If tabla IsNot Nothing Then
                                                 If tabla.State > 0 Then
                                                     tabla.Close()
@@ -606,8 +606,10 @@ Partial Module Module2
                 Err.Clear()
             End Try
 
-' Every routed branch and the normal fall-through meet here.
+' Every routed branch and the normal fall-through meet here. The routed branches jump here with
+' tabla still open, so it is closed here too.
 fin_particiones:
+            If tabla IsNot Nothing AndAlso tabla.State > 0 Then tabla.Close()
             reg_part.Close()
         Catch ex As Exception
             ' State > 0 means the recordset is open. Only open recordsets are closed, because the

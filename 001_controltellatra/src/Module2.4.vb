@@ -20,6 +20,7 @@ Partial Module Module2
                         ' path.
                         temp_dat_id(cuenta, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & canal & ")", descripcion & " - " & tag_gprs.Fields("nombre").Value.ToString & " - (" & us_zn & ")", num_part, num_est, "", procedimiento, receptor, linea)
                         send_sms_msj_whats_group_gps(cuenta, num_part, nom_cuenta, tag, longitud, latitud, fecha_g, hora_g, tipo, prioridad, codigo, descripcion, particion, us_zn, tag_gprs.Fields("nombre").Value.ToString)
+                        deshab.Close()
                         tag_gprs.Close()
                         Return True
                     Else
@@ -195,7 +196,7 @@ Partial Module Module2
                         deshab = New ADODB.Recordset
                         deshab.Open(comando_sql("select * from deshabilita_est where numero = ?", num_est), , 2, 1)
                         If deshab.EOF Then
-                            If temp_dat_id(cuenta, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & canal & ")", descripcion & " - (" & us_zn & ")", num_part, num_est, "", procedimiento, receptor, linea) = True Then
+                            If temp_dat_id(cuenta, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & canal & ")", descripcion & mensaje & " - (" & us_zn & ")", num_part, num_est, "", procedimiento, receptor, linea) = True Then
 
                             End If
                         Else

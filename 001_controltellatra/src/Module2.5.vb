@@ -195,8 +195,10 @@ Partial Module Module2
             sms.Close()
             sms = Nothing
         Catch e2 As Exception
-            ' Any failure opening or reading the configuration, or inserting, is discarded. The
-            ' channel 7 block below still runs because it has its own Try.
+            ' Any failure opening or reading the configuration, or inserting, is logged and the
+            ' recordset closed. The channel 7 block below still runs because it has its own Try.
+            If sms IsNot Nothing AndAlso sms.State > 0 Then sms.Close()
+            errors_log(Err.Description.ToString, "Servidor - Module2 - sms_msj")
             Err.Clear()
         End Try
         '********************************************************************************
@@ -215,7 +217,8 @@ Partial Module Module2
                 End If
             End If
         Catch e2 As Exception
-            ' A failed channel 7 insert is discarded, and the function still returns normally.
+            ' A failed channel 7 insert is logged, and the function still returns normally.
+            errors_log(Err.Description.ToString, "Servidor - Module2 - sms_msj")
             Err.Clear()
         End Try
     End Function

@@ -10,10 +10,11 @@ Partial Module Module2
     ''' no active schedule flags the day, or any error occurs; errors are logged.
     ''' </summary>
     Function pasada_apert(ByVal cuenta As String, ByVal num_part As String) As Boolean
-        ' hora_perm1 and hora_perm2 start at the default Date, midnight, and are not reset between
-        ' the schedule 1 and schedule 2 blocks.
+        ' hora_perm1 starts at the default Date, midnight, and hora_perm2 at 23:59, so a day with
+        ' no closing set is never past its closing. Neither is reset between the schedule 1 and
+        ' schedule 2 blocks.
         Dim hora_perm1 As Date
-        Dim hora_perm2 As Date
+        Dim hora_perm2 As Date = #11:59:00 PM#
         Dim var As Integer
         ' reg is created at declaration, so the Catch block has an object to inspect even when the
         ' failure comes before the query opens.
@@ -337,10 +338,10 @@ Partial Module Module2
             reg = Nothing
             res = False
         Catch ex As Exception
-            reg.Filter = ""
-            ' A State above zero means the recordset is open. Only an open recordset is closed and
-            ' released here.
+            ' A State above zero means the recordset is open. Only an open recordset is filtered,
+            ' closed and released here.
             If reg.State > 0 Then
+                reg.Filter = ""
                 reg.Close()
                 reg = Nothing
             End If
@@ -349,6 +350,9 @@ Partial Module Module2
             ' source.
             errors_log(Err.Description.ToString, "Servidor - Module2 - pasada_apert")
             Err.Clear()
+        Finally
+            ' The early True returns above leave the recordset open; it is closed here.
+            If reg IsNot Nothing AndAlso reg.State > 0 Then reg.Close()
         End Try
         ' On an exception res is still False, because every place that sets it True returns at
         ' once. An error therefore reads the same as "inside the window".

@@ -800,10 +800,10 @@ Partial Module Module2
 
             Return False
         Catch ex As Exception
-            RecBusq.Filter = ""
             ' The recordset is closed only if it is open, so a failure before or during Open does
-            ' not raise a second error here.
+            ' not raise a second error here; a closed recordset takes no Filter either.
             If RecBusq.State > 0 Then
+                RecBusq.Filter = ""
                 RecBusq.Close()
                 RecBusq = Nothing
             End If
@@ -811,6 +811,9 @@ Partial Module Module2
             ' failure from a closing that has not passed.
             errors_log(Err.Description.ToString(), "Servidor - Module2 - pasada_cierre")
             Err.Clear()
+        Finally
+            ' The early returns above leave the recordset open; it is closed here.
+            If RecBusq IsNot Nothing AndAlso RecBusq.State > 0 Then RecBusq.Close()
         End Try
     End Function
 
