@@ -22,6 +22,16 @@ Public Class Reglas
         Assert.Equal({"1002|CINR"}, Hilos.Codigos())
     End Sub
 
+    ' Inside the first of two windows, before the second opens: an opening in schedule.
+    <Fact>
+    Public Sub Apertura_en_la_primera_de_dos_ventanas_no_queda_fuera_de_horario()
+        Eventos.Arranca()
+        Dim dia As String = Split("lun mar mie jue vie sab dom")(Weekday(Now, FirstDayOfWeek.Monday) - 1)
+        Ejecuta("insert into horario (cuenta_mst,num_part,nom_cuenta,particion,apertura,cierre,activo1,activo2," & dia & "_ap1," & dia & "_ci1," & dia & "_ap2," & dia & "_ci2,ret_ing_" & dia & ",ret_ape_" & dia & ") values ('2001','001','JOYERIA','TIENDA','0','1','True','True',@p0,@p1,@p2,@p3,'00:00:00','00:10:00')", Hilos.Hora(-5), Hilos.Hora(5), Hilos.Hora(30), Hilos.Hora(60))
+        Eventos.Evento("2001", "1", "E401", "001")
+        Assert.Equal({"APERTURA|E401 - (SIA)"}, Filas("select tipo, codigo from temporales"))
+    End Sub
+
     <Fact>
     Public Sub Particion_de_una_cifra_se_rellena_a_tres()
         Eventos.Arranca()
