@@ -21,7 +21,7 @@ Partial Public Class frm_rec_serial
                 ' Only the first format whose flag is set is used, checked in the order surgard4,
                 ' fbi4, d65004, sia4, ademco4, Silent4. A flag counts as set only when it is not
                 ' null, not empty and not False.
-                If Not IsDBNull(rst_serial.Fields("surgard4").Value) And rst_serial.Fields("surgard4").Value.ToString <> "" And Not rst_serial.Fields("surgard4").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("surgard4").Value) AndAlso rst_serial.Fields("surgard4").Value.ToString <> "" AndAlso Not rst_serial.Fields("surgard4").Value = False Then
 
                     Try
                         If SerialPort4.BytesToRead > 0 Then
@@ -61,13 +61,13 @@ siguiente1:
                             contador_serial4 = 0
                         End If
                     Catch ex As Exception
-                        ' If this Write also fails, the outer Catch counts and logs the error.
-                        SerialPort4.Write(Chr(6))
+                        ' A frame not stored is not acknowledged, so the panel sends it again.
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port4_Datareceibed")
                         Err.Clear()
                         conf_puerto4()
                     End Try
 
-                ElseIf Not IsDBNull(rst_serial.Fields("fbi4").Value) And rst_serial.Fields("fbi4").Value.ToString <> "" And Not rst_serial.Fields("fbi4").Value = False Then
+                ElseIf Not IsDBNull(rst_serial.Fields("fbi4").Value) AndAlso rst_serial.Fields("fbi4").Value.ToString <> "" AndAlso Not rst_serial.Fields("fbi4").Value = False Then
                     Try
                         If SerialPort4.BytesToRead > 0 Then
 
@@ -99,7 +99,7 @@ siguiente2:
 
 
 
-                ElseIf Not IsDBNull(rst_serial.Fields("d65004").Value) And rst_serial.Fields("d65004").Value.ToString <> "" And Not rst_serial.Fields("d65004").Value = False Then
+                ElseIf Not IsDBNull(rst_serial.Fields("d65004").Value) AndAlso rst_serial.Fields("d65004").Value.ToString <> "" AndAlso Not rst_serial.Fields("d65004").Value = False Then
 
                     Try
                         If SerialPort4.BytesToRead > 0 Then
@@ -125,7 +125,7 @@ siguiente3:
                             contador_serial4 = 0
                         End If
                     Catch ex As Exception
-                        SerialPort4.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port4_Datareceibed")
                         Err.Clear()
                         conf_puerto4()
                     End Try
@@ -133,7 +133,7 @@ siguiente3:
 
 
 
-                ElseIf Not IsDBNull(rst_serial.Fields("sia4").Value) And rst_serial.Fields("sia4").Value.ToString <> "" And Not rst_serial.Fields("sia4").Value = False Then
+                ElseIf Not IsDBNull(rst_serial.Fields("sia4").Value) AndAlso rst_serial.Fields("sia4").Value.ToString <> "" AndAlso Not rst_serial.Fields("sia4").Value = False Then
 
                     Try
                         If SerialPort4.BytesToRead > 0 Then
@@ -178,15 +178,15 @@ siguiente4:
                         End If
                     Catch ex As Exception
 
-                        ' trama_sia1 gets only what was read before the error.
-                        SerialPort4.Write(trama_sia1(dataserial))
+                        ' A frame not stored is not acknowledged, so the panel sends it again.
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port4_Datareceibed")
                         Err.Clear()
 
                         conf_puerto4()
                     End Try
 
 
-                ElseIf Not IsDBNull(rst_serial.Fields("ademco4").Value) And rst_serial.Fields("ademco4").Value.ToString <> "" And Not rst_serial.Fields("ademco4").Value = False Then
+                ElseIf Not IsDBNull(rst_serial.Fields("ademco4").Value) AndAlso rst_serial.Fields("ademco4").Value.ToString <> "" AndAlso Not rst_serial.Fields("ademco4").Value = False Then
 
                     Try
                         If SerialPort4.BytesToRead > 0 Then
@@ -211,14 +211,14 @@ siguiente5:
                             contador_serial4 = 0
                         End If
                     Catch ex As Exception
-                        SerialPort4.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port4_Datareceibed")
                         Err.Clear()
 
                         conf_puerto4()
                     End Try
 
 
-                ElseIf Not IsDBNull(rst_serial.Fields("Silent4").Value) And rst_serial.Fields("Silent4").Value.ToString <> "" And Not rst_serial.Fields("Silent4").Value = False Then
+                ElseIf Not IsDBNull(rst_serial.Fields("Silent4").Value) AndAlso rst_serial.Fields("Silent4").Value.ToString <> "" AndAlso Not rst_serial.Fields("Silent4").Value = False Then
 
                     Try
                         If SerialPort4.BytesToRead > 0 Then
@@ -269,7 +269,7 @@ siguiente6:
                             contador_serial4 = 0
                         End If
                     Catch ex As Exception
-                        SerialPort4.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port4_Datareceibed")
                         Err.Clear()
 
                         conf_puerto4()
@@ -284,8 +284,8 @@ siguiente6:
         Catch ex As Exception
             Err.Clear()
 
-            ' An error outside the format branches, including a failed acknowledgement,
-            ' reconfigures the port and adds one to contador_serial4.
+            ' An error outside the format branches reconfigures the port and adds one to
+            ' contador_serial4.
             conf_puerto4()
             contador_serial4 = contador_serial4 + 1
 

@@ -27,7 +27,7 @@ Partial Public Class frm_rec_serial
                 ' A profile is active only when its flag is non-null, non-empty and not False. The
                 ' first active flag in the order surgard5, fbi5, d65005, sia5, ademco5, Silent5
                 ' decides how the port is read.
-                If Not IsDBNull(rst_serial.Fields.Item("surgard5").Value()) And rst_serial.Fields("surgard5").Value().ToString <> "" And Not rst_serial.Fields("surgard5").Value = False Then
+                If Not IsDBNull(rst_serial.Fields.Item("surgard5").Value()) AndAlso rst_serial.Fields("surgard5").Value().ToString <> "" AndAlso Not rst_serial.Fields("surgard5").Value = False Then
                     'PORTA SERIALE DEFINITA 
                     Try
                         'Carattere CHR(6) (ACK)
@@ -72,14 +72,13 @@ edwin5:
                             contador_serial5 = 0
                         End If
                     Catch ex2 As Exception
-                        ' The ACK also goes out before the port is reconfigured; if this Write
-                        ' fails, the outer Catch reconfigures again and logs the error.
-                        SerialPort5.Write(Chr(6))
+                        ' A frame not stored is not acknowledged, so the panel sends it again.
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
                         Err.Clear()
                         conf_puerto5()
                     End Try
 
-                ElseIf Not IsDBNull(rst_serial.Fields.Item("fbi5").Value()) And rst_serial.Fields("fbi5").Value().ToString <> "" And Not rst_serial.Fields("fbi5").Value = False Then
+                ElseIf Not IsDBNull(rst_serial.Fields.Item("fbi5").Value()) AndAlso rst_serial.Fields("fbi5").Value().ToString <> "" AndAlso Not rst_serial.Fields("fbi5").Value = False Then
                     Try
                         'Carattere CHR(6)
                         'Rileva eventuali pacchetti ricevuti sulla seriale
@@ -116,7 +115,7 @@ fbi_5:
                         conf_puerto5()
                     End Try
 
-                ElseIf Not IsDBNull(rst_serial.Fields.Item("d65005").Value()) And rst_serial.Fields("d65005").Value().ToString <> "" And Not rst_serial.Fields("d65005").Value = False Then
+                ElseIf Not IsDBNull(rst_serial.Fields.Item("d65005").Value()) AndAlso rst_serial.Fields("d65005").Value().ToString <> "" AndAlso Not rst_serial.Fields("d65005").Value = False Then
                     Try
                         If SerialPort5.BytesToRead() > 0 Then
                             data5 = ""
@@ -144,12 +143,12 @@ edwin5_d65005:
                             contador_serial5 = 0
                         End If
                     Catch ex10 As Exception
-                        SerialPort5.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
                         Err.Clear()
                         conf_puerto5()
                     End Try
 
-                ElseIf Not IsDBNull(rst_serial.Fields.Item("sia5").Value()) And rst_serial.Fields("sia5").Value().ToString <> "" And Not rst_serial.Fields("sia5").Value = False Then
+                ElseIf Not IsDBNull(rst_serial.Fields.Item("sia5").Value()) AndAlso rst_serial.Fields("sia5").Value().ToString <> "" AndAlso Not rst_serial.Fields("sia5").Value = False Then
                     Try
                         If SerialPort5.BytesToRead() > 0 Then
                             data5 = ""
@@ -202,12 +201,12 @@ sia_5:
                             contador_serial5 = 0
                         End If
                     Catch ex13 As Exception
-                        SerialPort5.Write(trama_sia1(data5))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
                         Err.Clear()
                         conf_puerto5()
                     End Try
 
-                ElseIf Not IsDBNull(rst_serial.Fields.Item("ademco5").Value()) And rst_serial.Fields("ademco5").Value().ToString <> "" And Not rst_serial.Fields("ademco5").Value = False Then
+                ElseIf Not IsDBNull(rst_serial.Fields.Item("ademco5").Value()) AndAlso rst_serial.Fields("ademco5").Value().ToString <> "" AndAlso Not rst_serial.Fields("ademco5").Value = False Then
                     Try
                         If SerialPort5.BytesToRead() > 0 Then
                             data5 = ""
@@ -234,12 +233,12 @@ ademco_5:
                             contador_serial5 = 0
                         End If
                     Catch ex14 As Exception
-                        SerialPort5.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
                         Err.Clear()
                         conf_puerto5()
                     End Try
 
-                ElseIf Not IsDBNull(rst_serial.Fields.Item("Silent5").Value()) And rst_serial.Fields("Silent5").Value().ToString <> "" And Not rst_serial.Fields("Silent5").Value = False Then
+                ElseIf Not IsDBNull(rst_serial.Fields.Item("Silent5").Value()) AndAlso rst_serial.Fields("Silent5").Value().ToString <> "" AndAlso Not rst_serial.Fields("Silent5").Value = False Then
                     Try
                         If SerialPort5.BytesToRead() > 0 Then
                             data5 = ""
@@ -294,7 +293,7 @@ silent_5:
                             contador_serial5 = 0
                         End If
                     Catch ex14 As Exception
-                        SerialPort5.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
                         Err.Clear()
                         conf_puerto5()
                     End Try

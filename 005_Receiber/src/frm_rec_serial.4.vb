@@ -22,7 +22,7 @@ Partial Public Class frm_rec_serial
 
                 ' The first protocol flag that is non-null, non-empty and not False wins, so the
                 ' order of these branches decides which protocol this port uses.
-                If rst_serial.Fields.Item("surgard6").Value IsNot DBNull.Value And rst_serial.Fields.Item("surgard6").Value.ToString <> "" And Not rst_serial.Fields.Item("surgard6").Value = False Then
+                If rst_serial.Fields.Item("surgard6").Value IsNot DBNull.Value AndAlso rst_serial.Fields.Item("surgard6").Value.ToString <> "" AndAlso Not rst_serial.Fields.Item("surgard6").Value = False Then
                     Try
                         With SerialPort6
                             If .BytesToRead > 0 Then
@@ -59,14 +59,13 @@ porfa4:
 
                         End With
                     Catch ex As Exception
-                        SerialPort6.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port6_Datareceibed")
                         Err.Clear()
-                        ' Even after a read failure the panel still gets its ACK before
-                        ' conf_puerto6 runs.
+                        ' After a read failure the panel gets no ACK, so it sends the frame again.
                         conf_puerto6()
                     End Try
 
-                ElseIf rst_serial.Fields.Item("fbi6").Value IsNot DBNull.Value And rst_serial.Fields.Item("fbi6").Value.ToString <> "" And Not rst_serial.Fields.Item("fbi6").Value = False Then
+                ElseIf rst_serial.Fields.Item("fbi6").Value IsNot DBNull.Value AndAlso rst_serial.Fields.Item("fbi6").Value.ToString <> "" AndAlso Not rst_serial.Fields.Item("fbi6").Value = False Then
 
                     Try
                         With SerialPort6
@@ -97,7 +96,7 @@ porfa3:
                         Err.Clear()
                         conf_puerto6()
                     End Try
-                ElseIf rst_serial.Fields.Item("d65006").Value IsNot DBNull.Value And rst_serial.Fields.Item("d65006").Value.ToString <> "" And Not rst_serial.Fields.Item("d65006").Value = False Then
+                ElseIf rst_serial.Fields.Item("d65006").Value IsNot DBNull.Value AndAlso rst_serial.Fields.Item("d65006").Value.ToString <> "" AndAlso Not rst_serial.Fields.Item("d65006").Value = False Then
                     Try
                         With SerialPort6
                             If .BytesToRead > 0 Then
@@ -124,11 +123,11 @@ porfa1:
                             End If
                         End With
                     Catch ex As Exception
-                        SerialPort6.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port6_Datareceibed")
                         Err.Clear()
                         conf_puerto6()
                     End Try
-                ElseIf rst_serial.Fields.Item("sia6").Value IsNot DBNull.Value And rst_serial.Fields.Item("sia6").Value.ToString <> "" And Not rst_serial.Fields.Item("sia6").Value = False Then
+                ElseIf rst_serial.Fields.Item("sia6").Value IsNot DBNull.Value AndAlso rst_serial.Fields.Item("sia6").Value.ToString <> "" AndAlso Not rst_serial.Fields.Item("sia6").Value = False Then
                     Try
                         With SerialPort6
                             If .BytesToRead > 0 Then
@@ -180,12 +179,12 @@ porfa2:
                             End If
                         End With
                     Catch ex As Exception
-                        SerialPort6.Write(trama_sia1(trama6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port6_Datareceibed")
                         Err.Clear()
                         conf_puerto6()
                     End Try
 
-                ElseIf rst_serial.Fields.Item("ademco6").Value IsNot DBNull.Value And rst_serial.Fields.Item("ademco6").Value.ToString <> "" And Not rst_serial.Fields.Item("ademco6").Value = False Then
+                ElseIf rst_serial.Fields.Item("ademco6").Value IsNot DBNull.Value AndAlso rst_serial.Fields.Item("ademco6").Value.ToString <> "" AndAlso Not rst_serial.Fields.Item("ademco6").Value = False Then
 
                     Try
                         With SerialPort6
@@ -214,11 +213,11 @@ porfa:
                             End If
                         End With
                     Catch ex As Exception
-                        SerialPort6.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port6_Datareceibed")
                         Err.Clear()
                         conf_puerto6()
                     End Try
-                ElseIf rst_serial.Fields.Item("Silent6").Value IsNot DBNull.Value And rst_serial.Fields.Item("Silent6").Value.ToString <> "" And Not rst_serial.Fields.Item("Silent6").Value = False Then
+                ElseIf rst_serial.Fields.Item("Silent6").Value IsNot DBNull.Value AndAlso rst_serial.Fields.Item("Silent6").Value.ToString <> "" AndAlso Not rst_serial.Fields.Item("Silent6").Value = False Then
                     Try
                         With SerialPort6
                             If .BytesToRead > 0 Then
@@ -272,7 +271,7 @@ porfa5:
                             End If
                         End With
                     Catch ex As Exception
-                        SerialPort6.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port6_Datareceibed")
                         Err.Clear()
                         conf_puerto6()
                     End Try

@@ -40,7 +40,7 @@ Partial Public Class frm_rec_serial
             rst_serial.Requery()
             If Not rst_serial.EOF Then
 
-                If Not IsDBNull(rst_serial.Fields("surgard7").Value) And Not rst_serial.Fields("surgard7").Value.ToString = "" And Not rst_serial.Fields("surgard7").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("surgard7").Value) AndAlso Not rst_serial.Fields("surgard7").Value.ToString = "" AndAlso Not rst_serial.Fields("surgard7").Value = False Then
                     Try
                         If SerialPort7.BytesToRead > 0 Then
                             trama = ""
@@ -74,9 +74,9 @@ Partial Public Class frm_rec_serial
                         End If
                         Exit Sub
                     Catch ex As Exception
-                        ' The panel is still acknowledged before the port is reset, and then the
-                        ' handler ends.
-                        SerialPort7.Write(Chr(6))
+                        ' The panel is not acknowledged, so it sends the message again; the port
+                        ' is reset and the handler ends.
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port7_Datareceibed")
                         Err.Clear()
                         conf_puerto7()
 
@@ -85,7 +85,7 @@ Partial Public Class frm_rec_serial
                 End If
 
 
-                If Not IsDBNull(rst_serial.Fields("fbi7").Value) And Not rst_serial.Fields("fbi7").Value.ToString = "" And Not rst_serial.Fields("fbi7").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("fbi7").Value) AndAlso Not rst_serial.Fields("fbi7").Value.ToString = "" AndAlso Not rst_serial.Fields("fbi7").Value = False Then
                     Try
                         If SerialPort7.BytesToRead > 0 Then
                             trama = ""
@@ -116,7 +116,7 @@ Partial Public Class frm_rec_serial
                 End If
 
 
-                If Not IsDBNull(rst_serial.Fields("d65007").Value) And Not rst_serial.Fields("d65007").Value.ToString = "" And Not rst_serial.Fields("d65007").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("d65007").Value) AndAlso Not rst_serial.Fields("d65007").Value.ToString = "" AndAlso Not rst_serial.Fields("d65007").Value = False Then
                     Try
                         If SerialPort7.BytesToRead > 0 Then
                             trama = ""
@@ -141,7 +141,7 @@ Partial Public Class frm_rec_serial
                         End If
                         Exit Sub
                     Catch ex As Exception
-                        SerialPort7.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port7_Datareceibed")
                         Err.Clear()
                         conf_puerto7()
                     End Try
@@ -149,7 +149,7 @@ Partial Public Class frm_rec_serial
                 End If
 
 
-                If Not IsDBNull(rst_serial.Fields("sia7").Value) And Not rst_serial.Fields("sia7").Value.ToString = "" And Not rst_serial.Fields("sia7").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("sia7").Value) AndAlso Not rst_serial.Fields("sia7").Value.ToString = "" AndAlso Not rst_serial.Fields("sia7").Value = False Then
                     Try
                         If SerialPort7.BytesToRead > 0 Then
                             trama = ""
@@ -187,8 +187,8 @@ Partial Public Class frm_rec_serial
                             contador_serial7 = 0
                         End If
                     Catch ex As Exception
-                        ' trama may hold only part of a message here.
-                        SerialPort7.Write(trama_sia1(trama))
+                        ' A message not stored is not acknowledged, so the panel sends it again.
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port7_Datareceibed")
                         Err.Clear()
                         conf_puerto7()
                     End Try
@@ -196,7 +196,7 @@ Partial Public Class frm_rec_serial
                 End If
 
 
-                If Not IsDBNull(rst_serial.Fields("ademco7").Value) And Not rst_serial.Fields("ademco7").Value.ToString = "" And Not rst_serial.Fields("ademco7").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("ademco7").Value) AndAlso Not rst_serial.Fields("ademco7").Value.ToString = "" AndAlso Not rst_serial.Fields("ademco7").Value = False Then
                     Try
                         If SerialPort7.BytesToRead > 0 Then
                             trama = ""
@@ -219,14 +219,14 @@ Partial Public Class frm_rec_serial
                         End If
                         Exit Sub
                     Catch ex As Exception
-                        SerialPort7.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port7_Datareceibed")
                         Err.Clear()
                         conf_puerto7()
                     End Try
                     Exit Sub
                 End If
 
-                If Not IsDBNull(rst_serial.Fields("Silent7").Value) And Not rst_serial.Fields("Silent7").Value.ToString = "" And Not rst_serial.Fields("Silent7").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("Silent7").Value) AndAlso Not rst_serial.Fields("Silent7").Value.ToString = "" AndAlso Not rst_serial.Fields("Silent7").Value = False Then
                     Try
                         If SerialPort7.BytesToRead > 0 Then
                             trama = ""
@@ -266,7 +266,7 @@ Partial Public Class frm_rec_serial
                             contador_serial7 = 0
                         End If
                     Catch ex As Exception
-                        SerialPort7.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port7_Datareceibed")
                         Err.Clear()
                         conf_puerto7()
                     End Try

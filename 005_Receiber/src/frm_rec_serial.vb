@@ -15,7 +15,7 @@ Partial Public Class frm_rec_serial
             If Not rst_serial.EOF Then
 
 
-                If Not IsDBNull(rst_serial.Fields("surgard3").Value) And Not rst_serial.Fields("surgard3").Value.ToString = "" And Not rst_serial.Fields("surgard3").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("surgard3").Value) AndAlso Not rst_serial.Fields("surgard3").Value.ToString = "" AndAlso Not rst_serial.Fields("surgard3").Value = False Then
                     Try
                         If SerialPort3.BytesToRead > 0 Then
                             cadena = ""
@@ -39,7 +39,7 @@ Partial Public Class frm_rec_serial
                         End If
                         Exit Sub
                     Catch ex As Exception
-                        SerialPort3.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port3_Datareceibed")
 
                         Err.Clear()
                         conf_puerto3()
@@ -49,7 +49,7 @@ Partial Public Class frm_rec_serial
                 End If
 
 
-                If Not IsDBNull(rst_serial.Fields("fbi3").Value) And Not rst_serial.Fields("fbi3").Value.ToString = "" And Not rst_serial.Fields("fbi3").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("fbi3").Value) AndAlso Not rst_serial.Fields("fbi3").Value.ToString = "" AndAlso Not rst_serial.Fields("fbi3").Value = False Then
                     Try
                         If SerialPort3.BytesToRead > 0 Then
                             cadena = ""
@@ -83,7 +83,7 @@ Partial Public Class frm_rec_serial
 
 
 
-                If Not IsDBNull(rst_serial.Fields("d65003").Value) And Not rst_serial.Fields("d65003").Value.ToString = "" And Not rst_serial.Fields("d65003").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("d65003").Value) AndAlso Not rst_serial.Fields("d65003").Value.ToString = "" AndAlso Not rst_serial.Fields("d65003").Value = False Then
                     Try
                         If SerialPort3.BytesToRead > 0 Then
                             cadena = ""
@@ -108,7 +108,7 @@ Partial Public Class frm_rec_serial
                         End If
                         Exit Sub
                     Catch ex As Exception
-                        SerialPort3.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port3_Datareceibed")
                         Err.Clear()
                         conf_puerto3()
                         Exit Sub
@@ -117,7 +117,7 @@ Partial Public Class frm_rec_serial
                 End If
 
 
-                If Not IsDBNull(rst_serial.Fields("sia3").Value) And Not rst_serial.Fields("sia3").Value.ToString = "" And Not rst_serial.Fields("sia3").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("sia3").Value) AndAlso Not rst_serial.Fields("sia3").Value.ToString = "" AndAlso Not rst_serial.Fields("sia3").Value = False Then
                     Try
                         If SerialPort3.BytesToRead > 0 Then
 
@@ -158,7 +158,7 @@ valida_sia3:
                         Exit Sub
 
                     Catch ex As Exception
-                        SerialPort3.Write(trama_sia1(cadena))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port3_Datareceibed")
                         Err.Clear()
                         conf_puerto3()
                         Exit Sub
@@ -167,7 +167,7 @@ valida_sia3:
                 End If
 
 
-                If Not IsDBNull(rst_serial.Fields("ademco3").Value) And Not rst_serial.Fields("ademco3").Value.ToString = "" And Not rst_serial.Fields("ademco3").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("ademco3").Value) AndAlso Not rst_serial.Fields("ademco3").Value.ToString = "" AndAlso Not rst_serial.Fields("ademco3").Value = False Then
                     Try
                         If SerialPort3.BytesToRead > 0 Then
                             cadena = ""
@@ -193,7 +193,7 @@ valida_sia3:
 
                         Exit Sub
                     Catch ex As Exception
-                        SerialPort3.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port3_Datareceibed")
 
                         Err.Clear()
                         conf_puerto3()
@@ -201,7 +201,7 @@ valida_sia3:
                     End Try
                 End If
 
-                If Not IsDBNull(rst_serial.Fields("Silent3").Value) And Not rst_serial.Fields("Silent3").Value.ToString = "" And Not rst_serial.Fields("Silent3").Value = False Then
+                If Not IsDBNull(rst_serial.Fields("Silent3").Value) AndAlso Not rst_serial.Fields("Silent3").Value.ToString = "" AndAlso Not rst_serial.Fields("Silent3").Value = False Then
                     Try
                         If SerialPort3.BytesToRead > 0 Then
                             cadena = ""
@@ -251,7 +251,7 @@ valida_silent3:
                     Catch ex As Exception
 
 
-                        SerialPort3.Write(Chr(6))
+                        errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port3_Datareceibed")
 
 
                         Err.Clear()
