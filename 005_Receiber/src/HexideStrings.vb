@@ -20,7 +20,7 @@ Public Module HexideStrings
     End Function
 
     Public Function getBytesFromRealString(ByRef Input As String) As Byte()
-        If Input.Length = 0 Then
+        If Input Is Nothing OrElse Input.Length = 0 Then
             Return Nothing
         End If
 

@@ -84,7 +84,8 @@ Module Module1
     ''' <summary>
     ''' Opens the given connection on the named MySQL database, using the server, port, user and
     ''' password fields of server_rst's current row. server_rst must be open and positioned on a
-    ''' row. Returns False and logs on any failure.
+    ''' row. Returns False on any failure, and logs it unless the database is errors_log itself,
+    ''' which errors_log opens through here.
     ''' </summary>
     Public Function carga_db(ByVal conecction As ADODB.Connection, ByVal db_file As String) As Boolean
 
@@ -93,7 +94,7 @@ Module Module1
             carga_db = True
         Catch ex As Exception
             carga_db = False
-            errors_log(Err.Description.ToString, "Receiber - Module1 - carga_db")
+            If db_file <> "errors_log" Then errors_log(Err.Description.ToString, "Receiber - Module1 - carga_db")
             Err.Clear()
         End Try
     End Function
@@ -275,8 +276,8 @@ Module Module1
     ''' <summary>
     ''' Writes an ACCOUNT DISABLED event at priority 9 into the account's history. The account and
     ''' partition names come from particiones, or are "NO FOUND" / "NO ENCONTRADO" when the
-    ''' partition is not listed. Time and date are passed as formatted text and converted to Date on
-    ''' the way into hist_dat.
+    ''' partition is not listed. Time and date are passed as Date values (TimeOfDay and Today), so
+    ''' no text is read back through the regional settings on the way into hist_dat.
     ''' </summary>
     Private Function cuenta_desh(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal us_zn As String, ByVal canal As String, ByVal receptor As String, ByVal linea As String) As Boolean
         Dim rst_cta_deshabilitada As New ADODB.Recordset
@@ -284,21 +285,21 @@ Module Module1
             rst_cta_deshabilitada.Open(comando_sql(dbs, "select * from particiones where cuenta_mst = ? and num_part = ?", cuenta, num_part), , 2, 1)
             If rst_cta_deshabilitada.EOF = False Then
                 If idioma = "English" Then
-                    If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rst_cta_deshabilitada.Fields("nom_cuenta").Value.ToString, rst_cta_deshabilitada.Fields("particion").Value.ToString, Format(Now, "HH:mm:ss"), _
-                    Format(Now, "dd/MM/yyyy"), "Automatic Dispatch System", receptor, linea) = True Then
+                    If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rst_cta_deshabilitada.Fields("nom_cuenta").Value.ToString, rst_cta_deshabilitada.Fields("particion").Value.ToString, TimeOfDay, _
+                    Today, "Automatic Dispatch System", receptor, linea) = True Then
                     End If
                 Else
-                    hist_dat(cuenta, num_part, codigo, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rst_cta_deshabilitada.Fields("nom_cuenta").Value.ToString, rst_cta_deshabilitada.Fields("particion").Value.ToString, Format(Now, "HH:mm:ss"), _
-                   Format(Now, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea)
+                    hist_dat(cuenta, num_part, codigo, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rst_cta_deshabilitada.Fields("nom_cuenta").Value.ToString, rst_cta_deshabilitada.Fields("particion").Value.ToString, TimeOfDay, _
+                   Today, "Despacho Automático del Sistema", receptor, linea)
                 End If
             Else
                 If idioma = "English" Then
                     If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", _
-                    Format(Now, "HH:mm:ss"), Format(Now, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea) = True Then
+                    TimeOfDay, Today, "Despacho Automático del Sistema", receptor, linea) = True Then
                     End If
                 Else
                     hist_dat(cuenta, num_part, codigo, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", _
-                   Format(Now, "HH:mm:ss"), Format(Now, "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea)
+                   TimeOfDay, Today, "Despacho Automático del Sistema", receptor, linea)
                 End If
             End If
             rst_cta_deshabilitada.Close()
@@ -324,7 +325,7 @@ Module Module1
     ''' </summary>
     Public Function hist_dat(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As Integer, _
     ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As Date, ByVal fecha_d As Date, _
-    ByVal comentario As String, ByVal receptor As String, ByVal linea As String) As Boolean
+    ByVal comentario As String, ByVal receptor As String, ByVal linea As String, Optional ByVal reintento As Boolean = False) As Boolean
         Dim db As New ADODB.Connection
         Dim Nombre_Db As String
         Dim opr As String
@@ -410,36 +411,36 @@ creadb:
             ' nombre, particion, tipo, codigo, descripcion and num_part, then comentario, opr,
             ' receptor and linea. hora_d and fecha_d sit between them as literals. The fecha and
             ' hora columns get the fecha_d and hora_d arguments. The hora_d and fecha_d columns
-            ' get the current time and date. Dates become text through CStr and FormatDateTime, so
-            ' their shape follows the current culture.
-            comando_sql(db, "insert into " & tabla_historia(cuenta) & " (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea) VALUES (?,?,?,?,?,?,?,?,?,?,'" & FormatDateTime(Now, DateFormat.LongTime) & "','" & FormatDateTime(Now, DateFormat.ShortDate) & "',?,?,?,?)", _
-                cuenta, CStr(fecha_d), CStr(prioridad), CStr(hora_d), nom_cuenta, particion, tipo, codigo, descripcion, num_part, comentario, opr, receptor, linea).Execute()
+            ' get the current time and date. Dates become text as dd/MM/yyyy and HH:mm:ss, as 001
+            ' writes these tables, whatever the regional settings.
+            comando_sql(db, "insert into " & tabla_historia(cuenta) & " (cuenta_mst,fecha,prioridad,hora,nombre,particion,tipo,codigo,descripcion,num_part,hora_d,fecha_d,comentario,opr,receptor,linea) VALUES (?,?,?,?,?,?,?,?,?,?,'" & Format(Now, "HH:mm:ss") & "','" & Format(Now, "dd/MM/yyyy") & "',?,?,?,?)", _
+                cuenta, Format(fecha_d, "dd/MM/yyyy"), CStr(prioridad), Format(hora_d, "HH:mm:ss"), nom_cuenta, particion, tipo, codigo, descripcion, num_part, comentario, opr, receptor, linea).Execute()
             db.Close()
             db = Nothing
 
         Catch ex As Exception
             ' Any failure in the steps above lands here: the connection is closed if open, the
-            ' error is logged, and the whole write is attempted again through re_hist_dat. There
-            ' is no attempt limit, so each failure adds one level of nesting.
+            ' error is logged, and the whole write is attempted once more through re_hist_dat.
+            ' A failure of that second attempt is logged and not retried.
             If db.State > 0 Then
                 db.Close()
                 db = Nothing
             End If
             errors_log(Err.Description.ToString, "Receiber - Module1 - hist_dat")
             Err.Clear()
-            Call re_hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
+            If Not reintento Then Call re_hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
         End Try
 
     End Function
 
     ''' <summary>
-    ''' Calls hist_dat again with the same arguments. hist_dat calls this from its own Catch, so the
-    ''' two call each other until one write succeeds.
+    ''' Calls hist_dat again with the same arguments, as its retry. hist_dat calls this from its own
+    ''' Catch once; the retry does not call it again.
     ''' </summary>
     Private Sub re_hist_dat(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As Integer, _
     ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As Date, ByVal fecha_d As Date, _
     ByVal comentario As String, ByVal receptor As String, ByVal linea As String)
-        Call hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
+        Call hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea, True)
     End Sub
 
     ''' <summary>

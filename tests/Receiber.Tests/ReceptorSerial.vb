@@ -1,5 +1,6 @@
 ' 005_Receiber: frames on serial port 3 (a socat pty pair, the alarm_receiver stand-in on the
-' other end) stored, shown and answered; the menu windows; the FPRI failure code.
+' other end) stored, shown and answered; the menu windows; the FPRI failure code; the error log
+' and the history when the server refuses new connections; a disabled account's event.
 ' The test host needs LD_PRELOAD=<repo>/stubs/ptylines/ptylines.so (see tests/run).
 
 Public Class Puerto3
@@ -79,6 +80,25 @@ Public Class ReceptorSerial
     End Sub
 
     <Fact>
+    Public Sub BanderaNulaNoImpideElFormatoActivo()
+        puerto.Sqlite("update puerto set surgard3 = NULL, fbi3 = 0, d65003 = 0, sia3 = 0, ademco3 = 1, Silent3 = 0")
+        Assert.Equal("<06>", puerto.Dispositivo("1234 18 1131 01 003\r"))
+        Assert.Equal({"1234 18 1131 01 003" & vbCr & "|2|S3"}, Filas("select trama, tipo, canal from receiber_serial"))
+    End Sub
+
+    <Fact>
+    Public Sub TramaQueNoSeGuardaNoSeRespondeYSeRegistra()
+        Ejecuta("delete from errors_log.errors_hst")
+        Ejecuta("rename table receiber_serial to receiber_serial_0")
+        Try
+            Assert.Equal("", Formato("surgard3", "5011 18 E13001003\x14"))
+        Finally
+            Ejecuta("rename table receiber_serial_0 to receiber_serial")
+        End Try
+        Assert.Equal({"Receiber - frm_rec_serial - Serial_port3_Datareceibed"}, Filas("select evento from errors_hst", "errors_log"))
+    End Sub
+
+    <Fact>
     Public Sub MenuAbreCadaVentanaEnInglesYSalirLaCierra()
         Assert.Equal("Receiver Tellatra 2.0", f.frm_load.Text)
         Assert.Equal("Serial Port Receiver", f.frm_rec_serial.Text)
@@ -102,5 +122,56 @@ Public Class ReceptorSerial
         Ejecuta("delete from temporales")
         Receiber.Module1.registra_falla_serial3()
         Assert.Equal({"FPRI|FAILURE SERIES 3 RECEPTION PORT"}, Filas("select codigo, descripcion from temporales"))
+    End Sub
+
+    ''' <summary>The server keeps the open connections but refuses new ones: the settings' password no longer matches.</summary>
+    Private Sub ClaveDelServidor(ByVal clave As String)
+        Process.Start("sqlite3", AppData & "/tellatra/server.dll ""update serv_com set campo_psw = '" & clave & "'""").WaitForExit()
+        Receiber.Module1.server_rst.Requery()
+    End Sub
+
+    Private Function Termina(ByVal accion As Action) As Boolean
+        Dim hilo As New Threading.Thread(Sub() accion())
+        hilo.IsBackground = True
+        hilo.Start()
+        Return hilo.Join(10000)
+    End Function
+
+    <Fact>
+    Public Sub BaseDeErroresRechazadaNoSeLlamaSinFin()
+        ClaveDelServidor("otra")
+        Try
+            Assert.True(Termina(Sub() Receiber.Module1.errors_log("prueba", "prueba")))
+        Finally
+            ClaveDelServidor("tellatra")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub HistoriaSinConexionNoSeReintentaSinFin()
+        ClaveDelServidor("otra")
+        Try
+            Assert.True(Termina(Sub() Receiber.Module1.hist_dat("1234", "001", "E130", "ROBO", 1, "ALARMA", "FARMACIA", "LOCAL", TimeOfDay, Today, "", "01", "000")))
+        Finally
+            ClaveDelServidor("tellatra")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CuentaDeshabilitadaGuardaLaFechaDeHoyEnCualquierRegion()
+        Dim region As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Ejecuta("insert into deshabilitada (cuenta_mst) values ('4321')")
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Assert.True(Receiber.Module1.cuenta_deshabilita("4321", "001", "E130", "003", "S3", "01", "000"))
+            Assert.Equal({Format(Today, "dd/MM/yyyy") & "|ACCOUNT DISABLED"}, Filas("select fecha, tipo from t_4321historia", "hst_" & Format(Now, "Myyyy")))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = region
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DatosVaciosVanYVuelvenSinError()
+        Assert.Null(Receiber.HexideStrings.getBytesFromRealString(Receiber.HexideStrings.getRealStringFromBytes(New Byte() {})))
     End Sub
 End Class
