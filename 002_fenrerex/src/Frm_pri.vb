@@ -170,7 +170,7 @@ Public Class Frm_pri
 
                         If rst_correos.EOF = False Then
                             ' Only the first row is handled per pass. A first row with an empty
-                            ' cuenta is neither sent nor deleted.
+                            ' cuenta is deleted without sending.
                             If IsDBNull(rst_correos.Fields("cuenta").Value) = False And rst_correos.Fields("cuenta").Value.ToString <> "" Then
 
                                 ' Puerto is only checked for being non-empty at load. A
@@ -205,7 +205,7 @@ Public Class Frm_pri
                                 'Variables
 
                                 'cargar mail
-                                dbs.Execute("delete from correos where id = '" & ident & "'")
+                                borra_correo(ident)
                                 ' "mail" holds a ';'-separated recipient list. With "a@x;b@y;c@z",
                                 ' nPos = 4 and the first address is "a@x". Without a ';', the
                                 ' whole string is the only address.
@@ -301,6 +301,10 @@ Public Class Frm_pri
                                 End If
                                 f_correo.Credentials = New System.Net.NetworkCredential(rst_correo.Fields("Usuario").Value.ToString, rst_correo.Fields("clave").Value.ToString)
                                 f_correo.Send(mail)
+                            Else
+                                borra_correo(rst_correos.Fields("id").Value)
+                                rst_correos.Close()
+                                Continue While
                             End If
 
                             If idioma = "English" Then
@@ -356,6 +360,17 @@ Public Class Frm_pri
     Private Shared Function ValidarCertificado(ByVal sender As Object, ByVal certificate As System.Security.Cryptography.X509Certificates.X509Certificate, ByVal chain As System.Security.Cryptography.X509Certificates.X509Chain, ByVal sslPolicyErrors As System.Net.Security.SslPolicyErrors) As Boolean
         Return sslPolicyErrors = System.Net.Security.SslPolicyErrors.None
     End Function
+
+    ''' <summary>
+    ''' Deletes the row of id from correos, with the id as a parameter.
+    ''' </summary>
+    Private Sub borra_correo(ByVal id As Double)
+        Dim comando As New ADODB.Command
+        comando.ActiveConnection = dbs
+        comando.CommandText = "delete from correos where id = ?"
+        comando.Parameters.Append(comando.CreateParameter("id", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, id))
+        comando.Execute()
+    End Sub
 
     Private Sub inicializa_correo()
         thread_correo = New Thread(AddressOf correo)

@@ -116,6 +116,19 @@ Public Class FenrerexTests
     End Sub
 
     <Fact>
+    Public Sub Una_fila_sin_cuenta_se_borra_sin_enviar_y_la_cola_sigue()
+        Prepara()
+        Dim smtp As New ServidorSmtp
+        ConfiguraSmtp(smtp.Puerto)
+        Encola("", "nadie@x.com")
+        Encola("1234", "b@y.com")
+        Assert.Equal({"Correo Enviado Dirección(s): b@y.com"}, Corre())
+        Assert.Empty(Filas("select id from correos where mail is not null"))
+        Assert.Equal(1, smtp.Correos.Count)
+        Assert.DoesNotContain("nadie@x.com", smtp.Correos.Single())
+    End Sub
+
+    <Fact>
     Public Sub Sin_servidor_smtp_registra_que_no_pudo_enviar()
         Prepara()
         Dim smtp As New ServidorSmtp
