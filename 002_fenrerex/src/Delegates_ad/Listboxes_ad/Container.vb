@@ -32,9 +32,13 @@ Public Module Container
                 If Box.Items.Count > 200 Then Box.Items.RemoveAt(0)
             End If
         Catch ex As Exception
-            ' Errors go into the list instead of being raised, and skip the history database.
-            Box.Items.Add(FormatDateTime(Now(), DateFormat.ShortDate) & "  " & FormatDateTime(Now(), DateFormat.ShortTime) + " " + ex.Message)
-            If Box.Items.Count > 200 Then Box.Items.RemoveAt(0)
+            ' Errors go into the list instead of being raised, and skip the history database. When
+            ' Invoke itself fails (the form is closing), this runs off the form's thread and the
+            ' list is left alone.
+            If Not Box.InvokeRequired Then
+                Box.Items.Add(FormatDateTime(Now(), DateFormat.ShortDate) & "  " & FormatDateTime(Now(), DateFormat.ShortTime) + " " + ex.Message)
+                If Box.Items.Count > 200 Then Box.Items.RemoveAt(0)
+            End If
             Err.Clear()
         End Try
     End Sub
