@@ -174,6 +174,8 @@ Public Class Frm_pri
             If rst_look_acclist.State > 0 Then
                 rst_look_acclist.Close()
             End If
+            MsgBox(ex.Message)
+            Err.Clear()
         End Try
     End Sub
     Private Sub TextBox1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)

@@ -220,7 +220,6 @@ Public Class frm_acceso_web
             Do While rst_tipos.EOF = False
                 Dim item As ListViewItem
                 item = Me.ListView2.Items.Add(rst_tipos.Fields("nombre").Value.ToString)
-                item = Nothing
 
                 ' Requery rewinds the granted rows for each category, so the work is categories
                 ' times granted rows.
@@ -231,10 +230,11 @@ Public Class frm_acceso_web
                         ' event skip the database. The handler then resets it to 0, so each
                         ' assignment silences exactly one event.
                         val_check = 1
-                        Me.ListView2.Items.Item(Me.ListView2.Items.Count - 1).Checked = True
+                        item.Checked = True
                     End If
                     rst_tipos_sms.MoveNext()
                 Loop
+                item = Nothing
 
                 rst_tipos.MoveNext()
             Loop
