@@ -28,10 +28,13 @@ Partial Public Class Frm_pri
                 contador1 = 0
             End If
             ' ReadExisting returns whatever bytes are buffered at this moment. That can be part of
-            ' a reply or several replies, and each chunk is parsed on its own without joining it
-            ' to the previous one. Trim strips the line breaks the modem sends around replies. If
-            ' the port is closed, ReadExisting throws and the catch block shows the message.
-            serial = SerialPort1.ReadExisting.Trim().ToString()
+            ' a reply or several replies, so the text after the last line break, a reply not ended
+            ' yet, waits in resto1 and is joined to the next read. Trim strips the line breaks the
+            ' modem sends around replies. If the port is closed, ReadExisting throws and the catch
+            ' block shows the message.
+            serial = resto1 & SerialPort1.ReadExisting
+            resto1 = Mid(serial, InStrRev(serial, vbLf) + 1)
+            serial = Strings.Left(serial, InStrRev(serial, vbLf)).Trim()
             ' InStr is 1-based and returns 0 when the text is absent, so "> 0" means the prefix
             ' occurs somewhere in the chunk, not necessarily at its start.
             If InStr(serial, "+CME ERROR:") > 0 Then
@@ -177,7 +180,7 @@ Partial Public Class Frm_pri
                     carga_hst_db("Módem 1", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Corporate personalization PIN required")
                     agrega_lb(serial, "Corporate personalization PIN required - Módem 1")
                 ElseIf p1 = 47 Then
-                    carga_hst_db("Módem 1", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Corporate personalization PUK require")
+                    carga_hst_db("Módem 1", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Corporate personalization PUK required")
                     agrega_lb(serial, "Corporate personalization PUK required - Módem 1")
                 ElseIf p1 = 48 Then
                     carga_hst_db("Módem 1", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - PH-SIM PUK required")

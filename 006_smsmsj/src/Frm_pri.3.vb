@@ -35,18 +35,18 @@ Partial Public Class Frm_pri
             End If
 
             ' ReadExisting returns only what is buffered when the event fires. One modem reply can
-            ' therefore span several events, and one event can hold several replies. An error is
-            ' recognised only when the prefix and its code arrive in the same read. Trim strips
-            ' the surrounding CR/LF, so a read of only whitespace becomes an empty string, which
-            ' still reaches the list entry at the end.
-            mensage2 = Me.SerialPort2.ReadExisting.Trim.ToString
+            ' therefore span several events, and one event can hold several replies: the text
+            ' after the last line break, a reply not ended yet, waits in resto2 and is joined to
+            ' the next read. Trim strips the surrounding CR/LF, so a read of only whitespace
+            ' becomes an empty string, which still reaches the list entry at the end.
+            mensage2 = resto2 & Me.SerialPort2.ReadExisting
+            resto2 = Mid(mensage2, InStrRev(mensage2, vbLf) + 1)
+            mensage2 = Strings.Left(mensage2, InStrRev(mensage2, vbLf)).Trim()
             If InStr(mensage2, "+CME ERROR:") > 0 Then
 
-                ' InStr is 1-based and searches the whole read, so pi is the first colon anywhere
-                ' in mensage2, not necessarily the one in "+CME ERROR:". The number parsed below
-                ' is the error code only when no other colon comes before that prefix in the same
-                ' read.
-                pi = InStr(mensage2, ":")
+                ' InStr is 1-based. The search for ":" starts at the prefix itself, so pi is the
+                ' colon that ends "+CME ERROR:", not an earlier colon elsewhere in the read.
+                pi = InStr(InStr(mensage2, "+CME ERROR:"), mensage2, ":")
 
                 ' Val reads the leading number from at most four characters after the colon and
                 ' skips spaces. For example, in "+CME ERROR: 772" the colon is character 11, so
@@ -199,7 +199,7 @@ Partial Public Class Frm_pri
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Corporate personalization PIN required")
                     agrega_lb(mensage2, "Corporate personalization PIN required - Módem 2")
                 ElseIf val_err = 47 Then
-                    carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Corporate personalization PUK require")
+                    carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Corporate personalization PUK required")
                     agrega_lb(mensage2, "Corporate personalization PUK required - Módem 2")
                 ElseIf val_err = 48 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - PH-SIM PUK required")
@@ -240,10 +240,10 @@ Partial Public Class Frm_pri
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Service option temporary out of order")
                     agrega_lb(mensage2, "Service option temporary out of order - Módem 2")
                 ElseIf val_err = 148 Then
-                    carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Unspecified GPRS erro")
+                    carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Unspecified GPRS error")
                     agrega_lb(mensage2, "Unspecified GPRS error - Módem 2")
                 ElseIf val_err = 149 Then
-                    carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - PDP authentication failur")
+                    carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - PDP authentication failure")
                     agrega_lb(mensage2, "PDP authentication failure - Módem 2")
                 ElseIf val_err = 150 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Invalid mobile class")
@@ -285,11 +285,11 @@ Partial Public Class Frm_pri
             End If
 
             ' This is a separate If rather than an ElseIf, so a read that holds both prefixes is
-            ' handled by both blocks. pi2 is again the first colon in the whole read, so when a
-            ' +CME error comes first, pi2 equals pi and both blocks parse the same number.
+            ' handled by both blocks. pi2 is the colon that ends "+CMS ERROR:", so each block
+            ' parses its own code.
             If InStr(mensage2, "+CMS ERROR:") > 0 Then
 
-                pi2 = InStr(mensage2, ":")
+                pi2 = InStr(InStr(mensage2, "+CMS ERROR:"), mensage2, ":")
 
                 ' The +CMS codes handled here go up to 538, three digits, so with the leading
                 ' space they fit in the four characters Mid takes.

@@ -11,7 +11,9 @@ Partial Public Class Frm_pri
     ''' <summary>
     ''' Handles one DataReceived event for the third modem's port. Each event sees only what
     ''' ReadExisting returns at that moment, so one reply can arrive split over two events, or
-    ''' several replies can arrive in one. Parsing works on each chunk as a whole, not line by line.
+    ''' several replies can arrive in one. The text after the chunk's last line break, a reply not
+    ''' ended yet, waits in resto3 for the next event. Parsing works on each chunk as a whole, not
+    ''' line by line.
     ''' Known +CME codes write a history row and a described log entry, and codes 0 and 1 also reset
     ''' the modem. Known +CMS codes write a row and an entry with no reset. Every chunk is then
     ''' logged raw.
@@ -38,14 +40,16 @@ Partial Public Class Frm_pri
             End If
             ' Trim strips the CR/LF and spaces around the chunk. Line breaks between several
             ' replies inside one chunk remain.
-            datos = SerialPort3.ReadExisting().Trim().ToString
+            datos = resto3 & SerialPort3.ReadExisting()
+            resto3 = Mid(datos, InStrRev(datos, vbLf) + 1)
+            datos = Strings.Left(datos, InStrRev(datos, vbLf)).Trim()
             ' InStr is 1-based and returns 0 when the text is absent, so > 0 means the chunk
             ' contains a +CME error anywhere, not only at its start.
             If InStr(datos, "+CME ERROR:") > 0 Then
                 'error en el modem
-                pos_err = InStr(datos, ":")
-                ' The colon found is the first one in the whole chunk, which is the error's own
-                ' colon only if no earlier reply in the chunk contains one. Four characters after
+                pos_err = InStr(InStr(datos, "+CME ERROR:"), datos, ":")
+                ' The search for the colon starts at the prefix, so it is the error's own colon
+                ' even when an earlier reply in the chunk contains one. Four characters after
                 ' it are read, and Val skips the leading space and stops at the first non-digit.
                 ' For example, "+CME ERROR: 10" gives " 10", which reads as 10, and "+CME ERROR:
                 ' 772" gives " 772", which reads as 772. With the space, at most three digits fit,
@@ -169,7 +173,7 @@ Partial Public Class Frm_pri
                     carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Corporate personalization PIN required") 'Corporate personalization PIN required"
                     agrega_lb(datos, "Corporate personalization PIN required - Módem 3")
                 ElseIf err_int = 47 Then
-                    carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Corporate personalization PUK require") 'Corporate personalization PUK required"
+                    carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Corporate personalization PUK required") 'Corporate personalization PUK required"
                     agrega_lb(datos, "Corporate personalization PUK required - Módem 3")
                 ElseIf err_int = 48 Then
                     carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - PH-SIM PUK required") 'PH-SIM PUK required"
@@ -208,10 +212,10 @@ Partial Public Class Frm_pri
                     carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Service option temporary out of order") 'Service option temporary out of order"
                     agrega_lb(datos, "Service option temporary out of order - Módem 3")
                 ElseIf err_int = 148 Then
-                    carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Unspecified GPRS erro") 'Unspecified GPRS error"
+                    carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Unspecified GPRS error") 'Unspecified GPRS error"
                     agrega_lb(datos, "Unspecified GPRS error - Módem 3")
                 ElseIf err_int = 149 Then
-                    carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - PDP authentication failur") 'PDP authentication failure"
+                    carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - PDP authentication failure") 'PDP authentication failure"
                     agrega_lb(datos, "PDP authentication failure - Módem 3")
                 ElseIf err_int = 150 Then
                     carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), "Error - Modem - Invalid mobile class") 'Invalid mobile class"
@@ -249,9 +253,9 @@ Partial Public Class Frm_pri
             ' both strings goes through both chains.
             If InStr(datos, "+CMS ERROR:") > 0 Then
                 'error en destino
-                pos_err2 = InStr(datos, ":")
-                ' This uses the same parse as the +CME code, again from the first colon in the
-                ' chunk. When both error strings are present, both chains therefore read the same
+                pos_err2 = InStr(InStr(datos, "+CMS ERROR:"), datos, ":")
+                ' This uses the same parse as the +CME code, from the colon that ends "+CMS
+                ' ERROR:", so when both error strings are present each chain reads its own
                 ' number. Non-numeric text gives 0, and 0 has no branch here, so such a +CMS reply
                 ' writes no history row.
                 err_int2 = Val(Mid(datos, pos_err2 + 1, 4))

@@ -42,20 +42,18 @@ Partial Public Class Frm_pri
 
             ' ReadExisting returns only what is in the receive buffer at this moment. One modem
             ' reply can be split across several events, and several replies can arrive in one. The
-            ' prefix checks below only match when the prefix, the colon and the code all arrive in
-            ' the same read. Trim only strips the ends of the read, so line breaks inside a
+            ' text after the last line break, a reply not ended yet, waits in resto4 and is joined
+            ' to the next read. Trim only strips the ends of the read, so line breaks inside a
             ' combined read stay in the text.
-            data_mdm2 = SerialPort4.ReadExisting().Trim.ToString
+            data_mdm2 = resto4 & SerialPort4.ReadExisting()
+            resto4 = Mid(data_mdm2, InStrRev(data_mdm2, vbLf) + 1)
+            data_mdm2 = Strings.Left(data_mdm2, InStrRev(data_mdm2, vbLf)).Trim()
 
-            ' The match needs the full prefix, colon included. A reply that breaks off before the
-            ' colon does not enter this block.
+            ' The match needs the full prefix, colon included.
             If InStr(data_mdm2, "+CME ERROR:") > 0 Then
-                ' The code is read after the first colon anywhere in the buffer, not after the
-                ' colon of "+CME ERROR:". This only works when the error prefix is the first text
-                ' in the read that holds a colon. If an earlier reply line with its own colon
-                ' arrives in the same read, the number parsed here is whatever follows that
-                ' earlier colon.
-                v1 = InStr(data_mdm2, ":", CompareMethod.Binary)
+                ' The code is read after the colon of "+CME ERROR:": the search starts at the
+                ' prefix, so an earlier reply line with its own colon in the same read is passed.
+                v1 = InStr(InStr(data_mdm2, "+CME ERROR:"), data_mdm2, ":", CompareMethod.Binary)
                 ' Four characters after the colon are handed to Val, and the result is converted
                 ' to Integer. For "+CME ERROR: 10" the colon is at position 11, so Mid(…, 12, 4)
                 ' gives " 10" and Val gives 10. Val drops the leading space and stops at the first
@@ -193,7 +191,7 @@ Partial Public Class Frm_pri
                         carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Corporate personalization PIN required")
                         agrega_lb(data_mdm2, "Corporate personalization PIN required - Módem 4")
                     Case 47
-                        carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Corporate personalization PUK require")
+                        carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Corporate personalization PUK required")
                         agrega_lb(data_mdm2, "Corporate personalization PUK required - Módem 4")
                     Case 48
                         carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - PH-SIM PUK required")
@@ -237,7 +235,7 @@ Partial Public Class Frm_pri
                         carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Unspecified GPRS error")
                         agrega_lb(data_mdm2, "Unspecified GPRS error - Módem 4")
                     Case 149
-                        carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - PDP authentication failur")
+                        carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - PDP authentication failure")
                         agrega_lb(data_mdm2, "PDP authentication failure - Módem 4")
                     Case 150
                         carga_hst_db("Módem 4", Format(Now(), "yyyy-MM-dd"), FormatDateTime(Now(), DateFormat.ShortTime), "Error - Modem - Invalid mobile class")
@@ -277,12 +275,11 @@ Partial Public Class Frm_pri
             End If
 
             ' This check does not depend on the CME block above, and no Else joins them. If one
-            ' read holds both prefixes, both blocks run, and v1_cms finds the same first colon as
-            ' v1. Both tables would then be looked up with the same number.
+            ' read holds both prefixes, both blocks run, each with the code after its own prefix.
             If InStr(data_mdm2, "+CMS ERROR:") > 0 Then
-                v1_cms = InStr(data_mdm2, ":", CompareMethod.Binary)
+                v1_cms = InStr(InStr(data_mdm2, "+CMS ERROR:"), data_mdm2, ":", CompareMethod.Binary)
                 ' The parse is the same as in the CME block and has the same limits. The code must
-                ' follow the first colon in the read, only three digits fit after the space, and
+                ' follow the colon of the prefix, only three digits fit after the space, and
                 ' text that is not a number reads as 0. There is no Case 0 in the CMS table, so a
                 ' CMS reply with an unreadable code writes no history row.
                 v2_cms = Val(Mid(data_mdm2, v1_cms + 1, 4))

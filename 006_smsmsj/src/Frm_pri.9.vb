@@ -5,6 +5,11 @@ Partial Public Class Frm_pri
     ''' Receive events of each modem port; every 101 events the handler queues one '@' row.
     ''' </summary>
     Private contador1, contador2, contador3, contador4 As Integer
+    ''' <summary>
+    ''' What each modem port's handler read after its last line break: a reply line not ended yet,
+    ''' joined to the next read so that a reply split across two events is decoded whole.
+    ''' </summary>
+    Private resto1, resto2, resto3, resto4 As String
     Dim rst_sms_msj6 As Recordset
     Dim rst_sms_msj7 As Recordset
 
@@ -227,7 +232,7 @@ Partial Public Class Frm_pri
                                    "Not Connected Network Service, Verify Connections", "Web Service 2")
                     End If
                 Catch ex As Exception
-                    If rst_sms_msj6.State > 0 Then rst_sms_msj6.Close()
+                    If rst_sms_msj6 IsNot Nothing AndAlso rst_sms_msj6.State > 0 Then rst_sms_msj6.Close()
                     agrega_lb(ex.Message, "Webservice 2")
                     Call errors_log(Err.Description.ToString, "SMS Mesaje - frm_pri - Web Service 2")
                     Err.Clear()
@@ -257,7 +262,7 @@ Partial Public Class Frm_pri
                         End If
                     End If
                 Catch ex As Exception
-                    If rst_sms_msj7.State > 0 Then rst_sms_msj7.Close()
+                    If rst_sms_msj7 IsNot Nothing AndAlso rst_sms_msj7.State > 0 Then rst_sms_msj7.Close()
                     agrega_lb(ex.Message, "Just Remote Phone")
                     Call errors_log(Err.Description.ToString, "SMS Mesaje - frm_pri - Just Remote Phone")
                     Err.Clear()
