@@ -274,16 +274,16 @@ Partial Public Class Frm_pri
 #End Region
 #Region "Envio WS"
     ''' <summary>
-    ''' Sends through HTTP gateway 1 as a GET. The URL is plain concatenation: only borra_space is
-    ''' applied to the text, and the number is inserted as given. The result is True once the
-    ''' response is downloaded; the body goes to the list box but is not inspected.
+    ''' Sends through HTTP gateway 1 as a GET. The URL is the script pieces with the number and the
+    ''' text URL-encoded into them (spaces as '+'), so each value arrives whole. The result is True
+    ''' once the response is downloaded; the body goes to the list box but is not inspected.
     ''' </summary>
     Private Function enviar_msg_5(ByVal numero As String, ByVal txtSMS As String) As Boolean
         enviar_msg_5 = False
         Dim sURL As WebClient = New WebClient()
         Try
             Dim mensaje_ws As String = ""
-            mensaje_ws = script1 + numero + script2 + script3 + borra_space(txtSMS)
+            mensaje_ws = script1 + WebUtility.UrlEncode(numero) + script2 + script3 + WebUtility.UrlEncode(txtSMS)
             sURL.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
             Dim strResultado As String = ""
             ' An HTTP error status or a network failure throws here and ends in the Catch, which
@@ -317,7 +317,7 @@ Partial Public Class Frm_pri
         Dim sURL As WebClient = New WebClient()
         Try
             Dim mensaje_ws As String = ""
-            mensaje_ws = script1_1 + numero + script2_1 + script3_1 + borra_space(txtSMS)
+            mensaje_ws = script1_1 + WebUtility.UrlEncode(numero) + script2_1 + script3_1 + WebUtility.UrlEncode(txtSMS)
             sURL.Headers.Add("user-agent", "Mozilla/4.0 (compatible; MSIE 6.0; Windows NT 5.2; .NET CLR 1.0.3705;)")
             Dim strResultado As String = ""
             strResultado = sURL.DownloadString(mensaje_ws)

@@ -99,6 +99,33 @@ Public Class SmsTests
     End Sub
 
     <Fact>
+    Public Sub Error_CME_partido_en_dos_lecturas_se_lee_entero()
+        Prepara()
+        Dim f As Frm_pri = Configura("puerto1", "")
+        Dim pty As String = Path.Combine(AppData, "p")
+        Dim par As Process = Process.Start(New ProcessStartInfo("socat", "pty,link=" & pty & ",raw,echo=0 pty,link=" & pty & ".dev,raw,echo=0") With {.UseShellExecute = False})
+        Espera(Function() File.Exists(pty & ".dev"), 10)
+        Using linea As New FileStream(pty & ".dev", FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite, 1)
+            For n As Integer = 1 To 4
+                Dim puerto As IO.Ports.SerialPort = {f.SerialPort1, f.SerialPort2, f.SerialPort3, f.SerialPort4}(n - 1)
+                Dim recibe As MethodInfo = GetType(Frm_pri).GetMethod("SerialPort" & n & "_DataReceived", BindingFlags.NonPublic Or BindingFlags.Instance)
+                puerto.PortName = pty
+                puerto.Open()
+                ' "+CME ERROR: 21" arrives in two reads, cut inside the code.
+                For Each parte As String In {vbCrLf & "+CME ERROR: 2", "1" & vbCrLf}
+                    linea.Write(Text.Encoding.ASCII.GetBytes(parte), 0, parte.Length) : linea.Flush()
+                    Espera(Function() puerto.BytesToRead = parte.Length, 10)
+                    recibe.Invoke(f, New Object() {puerto, Nothing})
+                Next
+                puerto.Close()
+            Next
+        End Using
+        Dim hst As List(Of String) = Filas("select modem, text from sms_msj_hst order by id")
+        Termina(f, par.Id)
+        Assert.Equal({1, 2, 3, 4}.Select(Function(n) "Módem " & n & "|Error - Modem - Invalid index"), hst)
+    End Sub
+
+    <Fact>
     Public Sub Web_services_envian_por_GET_y_Historia_los_muestra()
         Prepara()
         Dim pedidos As New List(Of String)
@@ -119,8 +146,8 @@ Public Class SmsTests
                                              End Sub)
         atiende.IsBackground = True
         atiende.Start()
-        Ejecuta(String.Format(Fila, 5), "50", "zona 5", "5555")
-        Ejecuta(String.Format(Fila, 6), "60", "zona 6", "5556")
+        Ejecuta(String.Format(Fila, 5), "50", "zona 5 #1 100% +ñ", "5555")
+        Ejecuta(String.Format(Fila, 6), "60", "zona 6 #2 50% +é", "+5556")
         Dim f As Frm_pri = Configura("script1, script2, script3, script1_1, script2_1, script3_1", "http://127.0.0.1:18096/a?n=", "&u=x", "&t=", "http://127.0.0.1:18096/b?n=", "&u=y", "&t=")
         Dim ok As Boolean = Espera(Function() Filas("select modem from sms_msj_hst").Count = 2, 60)
         Dim historia As New frm_sms
@@ -131,12 +158,14 @@ Public Class SmsTests
         escucha.Stop()
         Assert.True(ok)
         pedidos.Sort()
-        ' Spaces as "+", the number and the text after the configured pieces (the URL drops the final line break).
-        Assert.Equal({"/a?n=5555&u=x&t=" & Uri.EscapeUriString(Replace(Texto("50", "zona 5"), " ", "+").TrimEnd()),
-                      "/b?n=5556&u=y&t=" & Uri.EscapeUriString(Replace(Texto("60", "zona 6"), " ", "+").TrimEnd())}, pedidos)
+        ' The number and the text after the configured pieces, each arriving whole as the gateway decodes the query.
+        Dim consulta = Function(url As String) url.Split("?"c)(0) & " " & String.Join(" ", url.Substring(url.IndexOf("?"c) + 1).Split("&"c).Select(Function(v) v.Split("="c)(0) & "=" & WebUtility.UrlDecode(v.Substring(v.IndexOf("="c) + 1)).Replace(vbCrLf, "|")))
+        Assert.Equal({"/a n=5555 u=x t=" & Texto("50", "zona 5 #1 100% +ñ").Replace(vbCrLf, "|"),
+                      "/b n=+5556 u=y t=" & Texto("60", "zona 6 #2 50% +é").Replace(vbCrLf, "|")}, pedidos.Select(consulta))
+        Assert.Contains("&t=ALERTA+DE+-+ACME+", pedidos(0))
         ' Newest first.
-        Dim ultima As String = Filas("select modem from sms_msj_hst order by id desc")(0)
-        Assert.Contains(" " & ultima & " - 55", primera)
+        Dim ultima As String = Filas("select modem, text from sms_msj_hst order by id desc")(0)
+        Assert.Contains(" " & ultima.Replace("|", " - "), primera)
     End Sub
 
     <Fact>
