@@ -369,7 +369,7 @@ Partial Public Class Frm_pri
                 Catch ex As Exception
                     ' State 0 is adStateClosed. The check avoids calling Close on a recordset that
                     ' is already closed.
-                    If rst_sms_msj2.State > 0 Then rst_sms_msj2.Close()
+                    If rst_sms_msj2 IsNot Nothing AndAlso rst_sms_msj2.State > 0 Then rst_sms_msj2.Close()
                     agrega_lb(ex.Message, "Módem 2")
                     errors_log(Err.Description.ToString, "SMS Mesaje - frm_pri - puerto_2")
                     Err.Clear()
@@ -468,7 +468,7 @@ Partial Public Class Frm_pri
                         End If
                     End If
                 Catch ex As Exception
-                    If rst_sms_msj3.State > 0 Then rst_sms_msj3.Close()
+                    If rst_sms_msj3 IsNot Nothing AndAlso rst_sms_msj3.State > 0 Then rst_sms_msj3.Close()
                     agrega_lb(ex.Message, "Módem 3")
                     errors_log(Err.Description.ToString, "SMS Mesaje - frm_pri - puerto_3")
                 End Try

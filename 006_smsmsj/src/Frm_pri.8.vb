@@ -46,7 +46,7 @@ Partial Public Class Frm_pri
                                 ' inserts. It is deleted without sending, and the next pass reads
                                 ' the queue again.
                                 If rst_sms_msj4.Fields("cuenta").Value.ToString = "@" Then
-                                    dbs.Execute("delete from sms_msj_4 where id = " & id)
+                                    borra_fila("sms_msj_4", id)
                                     rst_sms_msj4.Close()
                                     ' The recordset is already closed here, so skipping the Close
                                     ' at the end of the pass avoids closing it twice.
@@ -67,7 +67,7 @@ Partial Public Class Frm_pri
                                 mensaje = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString() & " " & vbNewLine & fecha & " - " & hora & " " & vbNewLine & cuenta & " - " & nom_cuenta & " " & vbNewLine & num_part & " - " & particion & " " & vbNewLine & tipo & " " & vbNewLine & descripcion & " " & vbNewLine & url
 
                                 'elimina el registro
-                                Module1.dbs.Execute("delete from sms_msj_4 where id = '" & id & "'")
+                                borra_fila("sms_msj_4", id)
 
                                 num_cont = 0
                                 ' An SMS goes out only when num_sms1 is neither null nor empty.
@@ -95,7 +95,7 @@ Partial Public Class Frm_pri
 
                     ' State > 0 means the recordset is still open. Closing it lets the next pass
                     ' open a new one.
-                    If rst_sms_msj4.State > 0 Then rst_sms_msj4.Close()
+                    If rst_sms_msj4 IsNot Nothing AndAlso rst_sms_msj4.State > 0 Then rst_sms_msj4.Close()
                     agrega_lb(ex.Message, "Módem 4")
                     errors_log(Err.Description.ToString(), "SMS Mesaje - frm_pri - puerto_4")
                     Err.Clear()

@@ -313,7 +313,7 @@ Partial Public Class Frm_pri
                                 ' deleted without sending, history or list entry, and Continue Do
                                 ' goes straight to the next pass.
                                 If rst_sms_msj1.Fields("cuenta").Value.ToString = "@" Then 'si la cuenta es '@' es por que este fué borrado por el usuario no tiene sentido enviarlo - fecha([06-10-11])
-                                    dbs.Execute("delete from sms_msj_1 where id = " & id)
+                                    borra_fila("sms_msj_1", id)
                                     rst_sms_msj1.Close()
                                     Continue Do
                                 End If
@@ -333,7 +333,7 @@ Partial Public Class Frm_pri
                                 ' "".
                                 mesj = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & vbCrLf & fecha & " - " & hora & " " & vbCrLf & cuenta & " - " & nom_cuenta & " " & vbCrLf & num_part & " - " & part & " " & vbCrLf & tipo & " " & vbCrLf & descp & " " & vbCrLf & r_url
                                 '#############################################################################################################################################
-                                dbs.Execute("delete from sms_msj_1 where id = " & "'" & id & "'") 'con esto borramos el mensaje aunque no se envie :p
+                                borra_fila("sms_msj_1", id) 'con esto borramos el mensaje aunque no se envie :p
                                 rows = 0
                                 If Not IsDBNull(rst_sms_msj1.Fields("num_sms1").Value) Then 'si no es nulo el numero envia el mensaje
                                     ' Only num_sms1 is used as the destination. The message goes
@@ -358,7 +358,7 @@ Partial Public Class Frm_pri
                 Catch ex As Exception
                     ' The inner Catch closes the queue recordset so the next pass can open it
                     ' again. The loop then continues, so one bad row does not stop the thread.
-                    If rst_sms_msj1.State > 0 Then rst_sms_msj1.Close()
+                    If rst_sms_msj1 IsNot Nothing AndAlso rst_sms_msj1.State > 0 Then rst_sms_msj1.Close()
                     agrega_lb(ex.Message, "Módem 1")
                     Call errors_log(Err.Description.ToString, "SMS Mesaje - frm_pri - puerto_1")
                     Err.Clear()
@@ -406,7 +406,7 @@ Partial Public Class Frm_pri
                                     ' senders.
                                     id = rst_sms_msj5.Fields("id").Value.ToString
                                     If rst_sms_msj5.Fields("cuenta").Value.ToString = "@" Then 'si la cuenta es '@' es por que este fué borrado por el usuario no tiene sentido enviarlo - fecha([06-10-11])
-                                        dbs.Execute("delete from sms_msj_5 where id = " & id)
+                                        borra_fila("sms_msj_5", id)
                                         rst_sms_msj5.Close()
                                         Continue Do
                                     End If
@@ -421,7 +421,7 @@ Partial Public Class Frm_pri
                                     r_url = valida_textbox(rst_sms_msj5.Fields("url").Value.ToString)
                                     mesj = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & vbCrLf & fecha & " - " & hora & " " & vbCrLf & cuenta & " - " & nom_cuenta & " " & vbCrLf & num_part & " - " & part & " " & vbCrLf & tipo & " " & vbCrLf & descp & " " & vbCrLf & r_url
                                     '#############################################################################################################################################
-                                    dbs.Execute("delete from sms_msj_5 where id = " & "'" & id & "'") 'con esto borramos el mensaje aunque no se envie :p
+                                    borra_fila("sms_msj_5", id) 'con esto borramos el mensaje aunque no se envie :p
                                     rows = 0
                                     If Not IsDBNull(rst_sms_msj5.Fields("num_sms1").Value) Then 'si no es nulo el numero envia el mensaje
                                         If rst_sms_msj5.Fields("num_sms1").Value.ToString <> "" Then num_sms = rst_sms_msj5.Fields("num_sms1").Value.ToString : enviar_msg_5(rst_sms_msj5.Fields("num_sms1").Value.ToString, valida_textbox(mesj))
@@ -444,7 +444,7 @@ Partial Public Class Frm_pri
                     End If
                 Catch ex As Exception
                     ' Closing here lets the next pass reopen sms_msj_5 after a failed row.
-                    If rst_sms_msj5.State > 0 Then rst_sms_msj5.Close()
+                    If rst_sms_msj5 IsNot Nothing AndAlso rst_sms_msj5.State > 0 Then rst_sms_msj5.Close()
                     agrega_lb(ex.Message, "Webservice 1")
                     Call errors_log(Err.Description.ToString, "SMS Mesaje - frm_pri - Web Service 1")
                     Err.Clear()
