@@ -89,20 +89,20 @@ Module Module1
             rst_part.Open("select * from particiones where cuenta_mst = '" & txt_sql(cuenta) & "' and num_part = '" & txt_sql(num_part) & "'", dbs, 2, 1)
             If Not rst_part.EOF Then
                 If idioma = "English" Then
-                    ' Prioridad "9" and the formatted time and date strings are converted to the
-                    ' Integer and Date parameters of hist_dat. The Date conversion follows the
-                    ' current culture.
-                    If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rst_part.Fields("nom_cuenta").Value.ToString, rst_part.Fields("particion").Value.ToString, Format(Now(), "HH:mm:ss"), Format(Now(), "dd/MM/yyyy"), "Automatic Dispatch System", receptor, linea) Then
+                    ' Prioridad "9" is converted to the Integer parameter of hist_dat. The current
+                    ' time goes as both Date parameters; hist_dat formats them as HH:mm:ss and
+                    ' dd/MM/yyyy itself.
+                    If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rst_part.Fields("nom_cuenta").Value.ToString, rst_part.Fields("particion").Value.ToString, Now(), Now(), "Automatic Dispatch System", receptor, linea) Then
                     End If
                 Else
-                    hist_dat(cuenta, num_part, codigo, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rst_part.Fields("nom_cuenta").Value.ToString, rst_part.Fields("particion").Value.ToString, Format(Now(), "HH:mm:ss"), Format(Now(), "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea)
+                    hist_dat(cuenta, num_part, codigo, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", rst_part.Fields("nom_cuenta").Value.ToString, rst_part.Fields("particion").Value.ToString, Now(), Now(), "Despacho Automático del Sistema", receptor, linea)
                 End If
             Else
                 If idioma = "English" Then
-                    If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Format(Now(), "HH:mm:ss"), Format(Now(), "dd/MM/yyyy"), "Automatic Dispatch System", receptor, linea) Then
+                    If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", "NO FOUND", "NO FOUND", Now(), Now(), "Automatic Dispatch System", receptor, linea) Then
                     End If
                 Else
-                    hist_dat(cuenta, num_part, codigo, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Format(Now(), "HH:mm:ss"), Format(Now(), "dd/MM/yyyy"), "Despacho Automático del Sistema", receptor, linea)
+                    hist_dat(cuenta, num_part, codigo, "CUENTA DESHABILITADA", "9", "CUENTA DESHABILITADA", "NO ENCONTRADO", "NO ENCONTRADO", Now(), Now(), "Despacho Automático del Sistema", receptor, linea)
                 End If
             End If
             rst_part.Close()
@@ -395,7 +395,7 @@ Module Module1
         val_cuenta = cuen_val
     End Function
     '
-    Public Function hist_dat(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As Integer, ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As Date, ByVal fecha_d As Date, ByVal comentario As String, ByVal receptor As String, ByVal linea As String) As Boolean
+    Public Function hist_dat(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As Integer, ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As Date, ByVal fecha_d As Date, ByVal comentario As String, ByVal receptor As String, ByVal linea As String, Optional ByVal reintento As Boolean = False) As Boolean
         Dim fecha As String = Format(fecha_d, "dd/MM/yyyy")
         Dim hora As String = Format(hora_d, "HH:mm:ss")
         Dim dbs_his_dat As New Connection
@@ -411,7 +411,8 @@ Module Module1
             Dim nombre_basdat As String = "hst_" & Format(Now(), "Myyyy")
             ' This loop repeats until the schema lookup and connect step run without an exception.
             ' After each failure it drops base_ver and reopens it with base_datver, so a dropped
-            ' information_schema connection is rebuilt here before the write goes on.
+            ' information_schema connection is rebuilt here before the write goes on. If it can't
+            ' be reopened the loop ends, and the write fails to the outer handler.
             While 1 = 1
                 Try
                     rst_ver = New Recordset
@@ -448,6 +449,7 @@ Module Module1
                         base_ver = Nothing
                     End If
                     base_datver()
+                    If base_ver.State = ObjectStateEnum.adStateClosed Then Exit While
                 End Try
             End While
             Dim opr As String = ""
@@ -483,16 +485,16 @@ Module Module1
                 dbs_his_dat.Close()
                 dbs_his_dat = Nothing
             End If
-            ' Any failure above retries the whole write with the same arguments. The error is
-            ' logged only after that retry returns.
-            re_hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
+            ' A failure of the first write retries the whole write once with the same arguments,
+            ' and a failed retry is not retried. The error is logged only after that retry returns.
+            If Not reintento Then re_hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
             errors_log(Err.Description.ToString, "Control de Eventos - module1 - hist_dat")
             Err.Clear()
         End Try
     End Function
     '
     Private Sub re_hist_dat(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal tipo As String, ByVal prioridad As Integer, ByVal descripcion As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_d As Date, ByVal fecha_d As Date, ByVal comentario As String, ByVal receptor As String, ByVal linea As String)
-        hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea)
+        hist_dat(cuenta, num_part, codigo, tipo, prioridad, descripcion, nom_cuenta, particion, hora_d, fecha_d, comentario, receptor, linea, True)
     End Sub
     '
     Public Function borra_space(ByVal texto As String) As String
