@@ -45,11 +45,10 @@ Partial Module control
                                 ' earlier day leaves the alert in place.
                                 If FormatDateTime(CDate(rs_elimina_aper_cier.Fields("fecha").Value.ToString), DateFormat.ShortDate) = FormatDateTime(Now, DateFormat.ShortDate) Then
 
-                                    ' These are compared as long-time strings, not as times. If
-                                    ' the opening's time sorts before the alert's time, the alert
-                                    ' is dropped with no history entry. Otherwise it is logged
-                                    ' first.
-                                    If FormatDateTime(CDate(rs_elimina_aper_cier.Fields("hora").Value.ToString), DateFormat.LongTime) < FormatDateTime(CDate(rs_aper_cie_t.Fields("hora").Value.ToString), DateFormat.LongTime) Then
+                                    ' Both are compared as times of day. If the opening came
+                                    ' before the alert, the alert is dropped with no history
+                                    ' entry. Otherwise it is logged first.
+                                    If CDate(FormatDateTime(CDate(rs_elimina_aper_cier.Fields("hora").Value.ToString), DateFormat.LongTime)) < CDate(FormatDateTime(CDate(rs_aper_cie_t.Fields("hora").Value.ToString), DateFormat.LongTime)) Then
                                         dbs.Execute("delete from temporales where indice = " & rs_aper_cie_t.Fields("indice").Value & "")
                                     Else
 
@@ -108,7 +107,7 @@ Partial Module control
                             If rs_elimina_aper_cier.EOF = False Then
                                 If FormatDateTime(CDate(rs_elimina_aper_cier.Fields("fecha").Value.ToString), DateFormat.ShortDate) = FormatDateTime(Now, DateFormat.ShortDate) Then
 
-                                    If FormatDateTime(CDate(rs_elimina_aper_cier.Fields("hora").Value.ToString), DateFormat.LongTime) < FormatDateTime(CDate(rs_aper_cie_t.Fields("hora").Value.ToString), DateFormat.LongTime) Then
+                                    If CDate(FormatDateTime(CDate(rs_elimina_aper_cier.Fields("hora").Value.ToString), DateFormat.LongTime)) < CDate(FormatDateTime(CDate(rs_aper_cie_t.Fields("hora").Value.ToString), DateFormat.LongTime)) Then
                                         dbs.Execute("delete from temporales where indice = " & rs_aper_cie_t.Fields("indice").Value & "")
                                     Else
 
