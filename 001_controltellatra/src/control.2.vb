@@ -146,14 +146,7 @@ Partial Module control
                             ' (HHmmss_ddMMyyyy), so earlier dumps are never overwritten.
                             Directory.CreateDirectory(str_pat_opt & "\Backup_Tellatra_" & Format(Now, "HHmmss_ddMMyyyy"))
                             str_pat_opt = (str_pat_opt & "Backup_Tellatra_" & Format(Now, "HHmmss_ddMMyyyy") & "\")
-                            ' The date is written before any dump runs, so a run whose dumps fail
-                            ' still counts as done and the next attempt waits a full interval. The
-                            ' update has no filter, so every backup row gets the new date.
-                            If estado_actualiza_datos = 0 Then
-                                dbs.Execute("insert into backup (intervalo,fecha)values('" & intervalo & "','" & Format(Now, "dd/MM/yyyy") & "')")
-                            ElseIf estado_actualiza_datos = 1 Then
-                                dbs.Execute("update backup set fecha = '" & Format(Now, "dd/MM/yyyy") & "'")
-                            End If
+                            Dim copiado As Boolean = False
                             db_rec_aux2 = New ADODB.Recordset
                             ' The schema list is read through the base_ver connection, not dbs.
                             db_rec_aux2.Open("select schema_name from schemata", base_ver)
@@ -162,27 +155,27 @@ Partial Module control
                                 ' prefix. A name matching several patterns is dumped once per
                                 ' match, and each pass rewrites the same .sql file.
                                 If InStr(db_rec_aux2.Fields("schema_name").Value.ToString, "aud_") > 0 Then
-                                    backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString)
+                                    copiado = backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString) Or copiado
                                 End If
 
                                 If InStr(db_rec_aux2.Fields("schema_name").Value.ToString, "bit_") > 0 Then
-                                    backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString)
+                                    copiado = backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString) Or copiado
                                 End If
 
                                 If InStr(db_rec_aux2.Fields("schema_name").Value.ToString, "db_img") > 0 Then
-                                    backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString)
+                                    copiado = backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString) Or copiado
                                 End If
 
                                 If InStr(db_rec_aux2.Fields("schema_name").Value.ToString, "hst_") > 0 Then
-                                    backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString)
+                                    copiado = backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString) Or copiado
                                 End If
 
                                 If InStr(db_rec_aux2.Fields("schema_name").Value.ToString, "opr") > 0 Then
-                                    backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString)
+                                    copiado = backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString) Or copiado
                                 End If
 
                                 If InStr(db_rec_aux2.Fields("schema_name").Value.ToString, "tellatra") > 0 Then
-                                    backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString)
+                                    copiado = backup(str_rut, str_pat_opt, db_rec_aux2.Fields("schema_name").Value.ToString) Or copiado
                                 End If
 
 
@@ -190,6 +183,16 @@ Partial Module control
                             Loop
                             db_rec_aux2.Close()
                             db_rec_aux2 = Nothing
+                            ' The date is written only when a dump was made, so a run whose dumps
+                            ' all fail is tried again at the next check. The update has no filter,
+                            ' so every backup row gets the new date.
+                            If copiado Then
+                                If estado_actualiza_datos = 0 Then
+                                    dbs.Execute("insert into backup (intervalo,fecha)values('" & intervalo & "','" & Format(Now, "dd/MM/yyyy") & "')")
+                                ElseIf estado_actualiza_datos = 1 Then
+                                    dbs.Execute("update backup set fecha = '" & Format(Now, "dd/MM/yyyy") & "'")
+                                End If
+                            End If
                         Catch ex As Exception
                             Err.Clear()
                         End Try
@@ -261,8 +264,8 @@ Partial Module control
     End Function
 
     ''' <summary>
-    ''' Exports one schema to str_dst followed by the schema name and ".sql". The return value is
-    ''' never set.
+    ''' Exports one schema to str_dst followed by the schema name and ".sql". Returns True when the
+    ''' dump tool ran and ended with exit code 0.
     ''' </summary>
     Private Function backup(ByVal str_opt As String, ByVal str_dst As String, ByVal db_nam As String) As Boolean
         Try
@@ -279,6 +282,7 @@ Partial Module control
             ' Each dump must finish before the next schema is started, so dumps run one after
             ' another on the calling thread.
             ejecucion1.WaitForExit()
+            backup = (ejecucion1.ExitCode = 0)
             ejecucion1.Close()
             ejecucion1 = Nothing
         Catch ex As Exception
