@@ -381,6 +381,9 @@ Partial Module control
 
                         End If
                     End If
+                    ' Reached with no opening row or before the limit: the cursor is closed here.
+                    cursor_cierres.Close()
+                    cursor_cierres = Nothing
 
                 End If
             End If
