@@ -66,7 +66,8 @@ Partial Module control
                     Try
                         ' If the holiday read fails, dia_feriado keeps whatever the previous pass
                         ' set. On the very first pass that is False, because a local Boolean
-                        ' starts that way.
+                        ' starts that way. A record set still open is closed first.
+                        If Not recordfer2 Is Nothing AndAlso recordfer2.State > 0 Then recordfer2.Close()
                         recordfer2 = Nothing
                         errors_log(Err.Description.ToString, "Control de Eventos - control - ctr_aper_cie - medio")
                     Catch ex4 As Exception
@@ -93,6 +94,10 @@ cont1:
 
                 While Not recordhorario2.EOF
                     Try
+                        ' Each row starts with no entry or exit time, so none is carried over from
+                        ' the previous row.
+                        fin_inteval = Nothing
+                        ini_inteval = Nothing
                         ' controla la variable aper
                         If Not IsDBNull(recordhorario2.Fields("apertura").Value) Then
                             If (recordhorario2.Fields("apertura").Value).ToString <> "" Then
@@ -140,6 +145,8 @@ cont1:
                                             ' the seconds and keeps only the time of day. Example:
                                             ' "08:30:45" becomes 08:30.
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("lun_ap1").Value).ToString), DateFormat.ShortTime)
+                                            ' Without an entry tolerance the entry-side time is the opening itself.
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_lun").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_lun").Value).ToString <> "" Then
 
@@ -172,6 +179,8 @@ cont1:
                                         ' skips the exit tolerance.
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("lun_ci1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("lun_ci1").Value).ToString), DateFormat.ShortTime)
+                                            ' Without an exit tolerance the exit-side time is the closing itself.
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_lun").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_lun").Value).ToString <> "" Then
 
@@ -239,6 +248,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("mar_ap1").Value) Then
                                         If FormatDateTime((recordhorario2.Fields("mar_ap1").Value).ToString, DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("mar_ap1").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_mar").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_mar").Value).ToString <> "" Then
 
@@ -261,6 +271,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("mar_ci1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("mar_ci1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("mar_ci1").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_mar").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_mar").Value).ToString <> "" Then
 
@@ -303,6 +314,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("mie_ap1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("mie_ap1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("mie_ap1").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_mie").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_mie").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_mie").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -324,6 +336,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("mie_ci1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("mie_ci1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("mie_ci1").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_mie").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_mie").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_sal_mie").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -366,6 +379,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("jue_ap1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("jue_ap1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("jue_ap1").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_jue").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_jue").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_jue").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -386,6 +400,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("jue_ci1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("jue_ci1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("jue_ci1").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
 
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_jue").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_jue").Value).ToString <> "" Then
@@ -428,6 +443,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("vie_ap1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("vie_ap1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("vie_ap1").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_vie").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_vie").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_vie").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -449,6 +465,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("vie_ci1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("vie_ci1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("vie_ci1").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_vie").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_vie").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_sal_vie").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -490,6 +507,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("sab_ap1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("sab_ap1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("sab_ap1").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_sab").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_sab").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_sab").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -509,6 +527,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("sab_ci1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("sab_ci1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("sab_ci1").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_sab").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_sab").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_sal_sab").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -550,6 +569,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("dom_ap1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("dom_ap1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("dom_ap1").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_dom").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_dom").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_dom").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -569,6 +589,7 @@ cont1:
                                     If Not IsDBNull(recordhorario2.Fields("dom_ci1").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("dom_ci1").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("dom_ci1").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_dom").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_dom").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_sal_dom").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -607,6 +628,9 @@ cont1:
 cont:
 
                         '---- empieza ACTIVO 2
+                        ' Shift 2 starts with no entry or exit time of its own either.
+                        fin_inteval = Nothing
+                        ini_inteval = Nothing
 
                         ' si la casilla "activo2" es tilada ejecuta
                         If (recordhorario2.Fields("activo2").Value).ToString = "True" Then
@@ -620,6 +644,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("lun_ap2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("lun_ap2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("lun_ap2").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             ' Shift 2 has no tolerance fields of its own. It
                                             ' reuses the day's ret_ing_/ret_sal_ values from shift
                                             ' 1, so any change to a day's tolerance affects both
@@ -644,6 +669,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("lun_ci2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("lun_ci2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("lun_ci2").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_lun").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_lun").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_sal_lun").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -681,6 +707,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("mar_ap2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("mar_ap2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("mar_ap2").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_mar").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_mar").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_mar").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -702,6 +729,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("mar_ci2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("mar_ci2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("mar_ci2").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_mar").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_mar").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_sal_mar").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -732,6 +760,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("mie_ap2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("mie_ap2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("mie_ap2").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_mie").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_mie").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_mie").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -751,6 +780,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("mie_ci2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("mie_ci2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("mie_ci2").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_mie").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_mie").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_sal_mie").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -782,6 +812,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("jue_ap2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("jue_ap2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("jue_ap2").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_jue").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_jue").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_jue").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -802,6 +833,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("jue_ci2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("jue_ci2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("jue_ci2").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_jue").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_jue").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_sal_jue").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -834,6 +866,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("vie_ap2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("vie_ap2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("vie_ap2").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_vie").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_vie").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_vie").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -855,6 +888,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("vie_ci2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("vie_ci2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("vie_ci2").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_vie").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_vie").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_sal_vie").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -886,6 +920,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("sab_ap2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("sab_ap2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("sab_ap2").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_sab").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_sab").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_sab").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -907,6 +942,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("sab_ci2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("sab_ci2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("sab_ci2").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_sab").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_sab").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_sal_sab").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -938,6 +974,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("dom_ap2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("dom_ap2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             ini_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("dom_ap2").Value).ToString), DateFormat.ShortTime)
+                                            fin_inteval = ini_hor
                                             If Not IsDBNull(recordhorario2.Fields("ret_ing_dom").Value) Then
                                                 If (recordhorario2.Fields("ret_ing_dom").Value).ToString <> "" Then
                                                     If FormatDateTime(Date.Parse((recordhorario2.Fields("ret_ing_dom").Value).ToString), DateFormat.LongTime) <> FormatDateTime(Date.Parse("00:00:00"), DateFormat.LongTime) Then
@@ -958,6 +995,7 @@ cont:
                                     If Not IsDBNull(recordhorario2.Fields("dom_ci2").Value) Then
                                         If FormatDateTime(Date.Parse((recordhorario2.Fields("dom_ci2").Value).ToString), DateFormat.ShortTime) <> fechacero Then
                                             fin_hor = FormatDateTime(Date.Parse((recordhorario2.Fields("dom_ci2").Value).ToString), DateFormat.ShortTime)
+                                            ini_inteval = fin_hor
 
                                             If Not IsDBNull(recordhorario2.Fields("ret_sal_dom").Value) Then
                                                 If (recordhorario2.Fields("ret_sal_dom").Value).ToString <> "" Then
