@@ -104,6 +104,8 @@ Partial Module control
                                                 Else
                                                     estacion = rs_cli.Fields("estacion").Value.ToString
                                                 End If
+                                                rs_est.Close()
+                                                rs_est = Nothing
                                             Else
                                                 estacion = "0"
                                             End If
@@ -245,6 +247,8 @@ Partial Module control
                                                 Else
                                                     estacion = rs_cli.Fields("estacion").Value.ToString
                                                 End If
+                                                rs_est.Close()
+                                                rs_est = Nothing
                                             Else
                                                 estacion = "0"
                                             End If
@@ -282,10 +286,10 @@ Partial Module control
                                             End If
                                         Else
                                             If idioma = "English" Then
-                                                If hist_dat(rs_part.Fields("cuenta_mst").Value.ToString, rs_part.Fields("num_part").Value.ToString, "ATNR", "AUTOTEST NOT RECEIVED", CInt("3"), "AUTOTEST NOT RECEIVED", rs_part.Fields("nom_cuenta").Value.ToString, rs_part.Fields("particion").Value.ToString, CDate(FormatDateTime(Now, DateFormat.LongTime)), CDate(Format(Now, "dd/MM/yyyy")), "Automatic Dispatch System - No Procedure Selected Event", "0", "0") = True Then
+                                                If hist_dat(rs_part.Fields("cuenta_mst").Value.ToString, rs_part.Fields("num_part").Value.ToString, "ATNR", "AUTOTEST NOT RECEIVED", CInt("3"), "AUTOTEST NOT RECEIVED", rs_part.Fields("nom_cuenta").Value.ToString, rs_part.Fields("particion").Value.ToString, CDate(FormatDateTime(Now, DateFormat.LongTime)), CDate(FormatDateTime(Now, DateFormat.ShortDate)), "Automatic Dispatch System - No Procedure Selected Event", "0", "0") = True Then
                                                 End If
                                             Else
-                                                If hist_dat(rs_part.Fields("cuenta_mst").Value.ToString, rs_part.Fields("num_part").Value.ToString, "ATNR", "AUTOTEST NO RECIBIDO", CInt("3"), "AUTOTEST NO RECIBIDO", rs_part.Fields("nom_cuenta").Value.ToString, rs_part.Fields("particion").Value.ToString, CDate(FormatDateTime(Now, DateFormat.LongTime)), CDate(Format(Now, "dd/MM/yyyy")), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", "0", "0") = True Then
+                                                If hist_dat(rs_part.Fields("cuenta_mst").Value.ToString, rs_part.Fields("num_part").Value.ToString, "ATNR", "AUTOTEST NO RECIBIDO", CInt("3"), "AUTOTEST NO RECIBIDO", rs_part.Fields("nom_cuenta").Value.ToString, rs_part.Fields("particion").Value.ToString, CDate(FormatDateTime(Now, DateFormat.LongTime)), CDate(FormatDateTime(Now, DateFormat.ShortDate)), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", "0", "0") = True Then
                                                 End If
                                             End If
                                         End If
