@@ -108,6 +108,9 @@ Partial Module control
                 rstCliente.Close()
                 rstCliente = Nothing
             Catch e As Exception
+                ' A failed lookup counts as no station, so the dispatch still goes out below.
+                est = "0"
+                errors_log(Err.Description.ToString, "Control de Eventos - control - busca_falto_dlg - estacion")
                 Err.Clear()
             End Try
 
