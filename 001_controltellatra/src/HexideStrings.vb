@@ -18,7 +18,8 @@ Public Module HexideStrings
         Dim intloop As Integer
         Dim cTempArray() As Char
         Dim bTempArray() As Byte
-        ' An empty string gives Nothing, not an empty array.
+        ' Both Nothing and an empty string give Nothing, not an empty array.
+        If Input Is Nothing Then Return Nothing
         If Input.Length = 0 Then Return Nothing
         ReDim bTempArray(Input.Length - 1)
         cTempArray = Input.ToCharArray
