@@ -94,6 +94,26 @@ Public Class Receptores
     End Sub
 
     <Fact>
+    Public Sub Ixdalin_apagado_no_arranca_la_recepcion()
+        Prepara()
+        Ejecuta("insert into autotest values ('1006','001','CASA','CASA','00:01:00','True',@p0,@p1,'0')", Hilos.Hora(-10), Format(Now, "dd/MM/yyyy"))
+        ' The program's start, with every receiver off, until two seconds after its autotest
+        ' thread has run a pass.
+        Dim visto As Date = Date.MaxValue
+        Assert.True(Hilos.Corre(Function()
+                                    If visto = Date.MaxValue AndAlso Hilos.Codigos().Count = 1 Then visto = Now
+                                    Return visto <> Date.MaxValue AndAlso Now > visto.AddSeconds(2)
+                                End Function))
+        Assert.Empty(Filas("select trama from list_rec_gprs"))
+    End Sub
+
+    <Fact>
+    Public Sub Cadena_nula_o_vacia_vuelve_a_bytes_sin_fallar()
+        Assert.Null(getBytesFromRealString(Nothing))
+        Assert.Null(getBytesFromRealString(getRealStringFromBytes(New Byte() {})))
+    End Sub
+
+    <Fact>
     Public Sub Latidos_se_responden_y_no_se_guardan()
         Arranca("sia_ip3 = 1, puerto_ip3_sia = '47011', zeus_ena = 1, puerto_zeus = '47012'")
         base_rcb_IP3()
