@@ -127,9 +127,8 @@ Partial Module control
             'Verifica si la estación está habilitada para recibir eventos
             Try
                 rstEstacOn = New Recordset
-                ' est is concatenated without quotes, so numero is compared as a number. "0"
-                ' stands for no station.
-                rstEstacOn.Open("select * from deshabilita_est where numero = " & est, dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
+                ' est is compared as text, as the station lookups do. "0" stands for no station.
+                rstEstacOn.Open("select * from deshabilita_est where numero = '" & escapa_sql(est) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
                 ' No row in deshabilita_est means the station takes events, so the dispatch is
                 ' queued. Any row means it is logged as automatic instead. The date is stored as
                 ' dd/MM/yyyy text.

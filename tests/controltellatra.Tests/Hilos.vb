@@ -69,6 +69,15 @@ Public Class Hilos
     End Sub
 
     <Fact>
+    Public Sub Cuenta_sin_estacion_no_toma_una_estacion_deshabilitada_de_letras()
+        Prepara()
+        Horario("1014", "0", -5, 5)
+        Ejecuta("insert into deshabilita_est values ('E1')")
+        Assert.True(Corre(Function() Codigos().Count = 1))
+        Assert.Equal({"1014|APNR"}, Codigos())
+    End Sub
+
+    <Fact>
     Public Sub Retardo_de_cierre_avisa_cierre_no_recibido()
         Prepara()
         Ejecuta("insert into horario (cuenta_mst,num_part,nom_cuenta,particion,apertura,cierre,activo1,activo2,ret_cie_" & Dia & ",ret_cie_activo) values ('1004','001','BODEGA','NAVE','1','0','False','False','00:05:00','True')")
