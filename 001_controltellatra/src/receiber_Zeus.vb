@@ -15,6 +15,7 @@ Module receiber_zeus
     ''' </summary>
     Private Const tram_blank As String = "@    " & Chr(20)
     Private contador As Integer = 0
+    Private ReadOnly contador_lock As New Object
     Friend Sub base_rcb_zeus()
         Try
             ' Waits with no delay or timeout until the puerto_ip table exists, so the caller
@@ -106,13 +107,16 @@ Module receiber_zeus
 
                 ' Cleared on each message accepted while the channel is enabled.
                 contador_rec_ip3_zeus = 0
-                contador = contador + 1
                 ' One extra "@" frame is written for every 11 accepted messages. The counter
-                ' climbs to 11, inserts, and restarts from 0.
-                If contador > 10 Then
-                    dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" & Chr(64) & "','" & 1 & "','Zeus')")
-                    contador = 0
-                End If
+                ' climbs to 11, inserts, and restarts from 0. Each message runs on its own
+                ' thread, so the counter is updated under a lock.
+                SyncLock contador_lock
+                    contador = contador + 1
+                    If contador > 10 Then
+                        dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" & Chr(64) & "','" & 1 & "','Zeus')")
+                        contador = 0
+                    End If
+                End SyncLock
             End If
             InUse_IP3_Zeus(cual) = False
         Catch ex As Exception
