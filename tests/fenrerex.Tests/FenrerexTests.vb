@@ -102,25 +102,15 @@ Public Class FenrerexTests
         Next
     End Sub
 
-    <Fact>
-    Public Sub Una_fila_arroba_se_borra_sin_enviar()
+    ' A marker row ('@') and a row without an account are both deleted unsent, and the queue goes on.
+    <Theory>
+    <InlineData("@")>
+    <InlineData("")>
+    Public Sub Una_fila_arroba_o_sin_cuenta_se_borra_sin_enviar(ByVal cuenta As String)
         Prepara()
         Dim smtp As New ServidorSmtp
         ConfiguraSmtp(smtp.Puerto)
-        Encola("@", "nadie@x.com")
-        Encola("1234", "b@y.com")
-        Assert.Equal({"Correo Enviado Dirección(s): b@y.com"}, Corre())
-        Assert.Empty(Filas("select id from correos where mail is not null"))
-        Assert.Equal(1, smtp.Correos.Count)
-        Assert.DoesNotContain("nadie@x.com", smtp.Correos.Single())
-    End Sub
-
-    <Fact>
-    Public Sub Una_fila_sin_cuenta_se_borra_sin_enviar_y_la_cola_sigue()
-        Prepara()
-        Dim smtp As New ServidorSmtp
-        ConfiguraSmtp(smtp.Puerto)
-        Encola("", "nadie@x.com")
+        Encola(cuenta, "nadie@x.com")
         Encola("1234", "b@y.com")
         Assert.Equal({"Correo Enviado Dirección(s): b@y.com"}, Corre())
         Assert.Empty(Filas("select id from correos where mail is not null"))
