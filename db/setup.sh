@@ -94,7 +94,7 @@ echo "$PNG_B64" | base64 -d > "$TELLATRA_DIR/modem_off.png"
 
 echo "tellatra setup done: $TELLATRA_DIR (lenguaje $LENGUAJE, justphone $JUSTPHONE)"
 
-# --- mysqldump.exe beside 001's exe (control.2 backup runs it as root with a placeholder password):
+# --- mysqldump.exe beside 001's exe (control.backup runs it as root with a placeholder password):
 # a shell script that runs Debian's mysqldump on the local MariaDB as tellatra, paths turned to Unix.
 cat > "$EXE_DIR/mysqldump.exe" <<'SH'
 #!/bin/sh

@@ -27,7 +27,7 @@ CREATE TABLE accesso_php (
   mensaje TEXT
 );
 
--- openings (001: Module2.9, Module2.11, control.*); apertura is '1' / '0'
+-- openings (001: Module2.apertura_CID, Module2.autotest_cierre_CID, control.*); apertura is '1' / '0'
 CREATE TABLE apertura (
   cuenta_mst VARCHAR(255),
   num_part VARCHAR(255),
@@ -38,7 +38,7 @@ CREATE TABLE apertura (
   hora VARCHAR(255)
 );
 
--- autotest schedule (001: Module2.4, Module2.9, Module2.11, Module2.12, control.6)
+-- autotest schedule (001: Module2.alarm_CID, Module2.apertura_CID, Module2.autotest_cierre_CID, Module2.event_call_hist_dat_id, control.inactividad_autotest)
 CREATE TABLE autotest (
   cuenta_mst VARCHAR(255),
   num_part VARCHAR(255),
@@ -51,14 +51,14 @@ CREATE TABLE autotest (
   temp1 VARCHAR(255)
 );
 
--- backup settings (001: control.2)
+-- backup settings (001: control.backup)
 CREATE TABLE backup (
   intervalo VARCHAR(255),
   fecha VARCHAR(255),
   ubicacion_back VARCHAR(255)
 );
 
--- closings (001: Module2.9, Module2.11, control.*); cierre is '1' / '0'
+-- closings (001: Module2.apertura_CID, Module2.autotest_cierre_CID, control.*); cierre is '1' / '0'
 CREATE TABLE cierre (
   cuenta_mst VARCHAR(255),
   num_part VARCHAR(255),
@@ -145,7 +145,7 @@ CREATE TABLE estaciones (
   numero VARCHAR(255)
 );
 
--- events queued for WhatsApp/Telegram, loaded for the messaging app (001: Module2.3 carga_db_app)
+-- events queued for WhatsApp/Telegram, loaded for the messaging app (001: Module2.verifica_sms_mail_notify carga_db_app)
 CREATE TABLE eventos_app (
   fecha VARCHAR(255),
   hora VARCHAR(255),
@@ -158,12 +158,12 @@ CREATE TABLE eventos_app (
   descripcion TEXT
 );
 
--- holidays (001: control.5)
+-- holidays (001: control.crt_aper_cie)
 CREATE TABLE feriado (
   fecha_fer VARCHAR(255)
 );
 
--- last GPS position per account / device (001: Module2.2, Module2.4)
+-- last GPS position per account / device (001: Module2.event_CID, Module2.alarm_CID)
 CREATE TABLE gps_reg (
   fecha VARCHAR(255),
   hora VARCHAR(255),
@@ -209,7 +209,7 @@ CREATE TABLE hist_cuentas (
   descripcion TEXT
 );
 
--- opening hours (001: Module2.6-2.9, Module2.11, control.3, control.5); times 'HH:mm:ss', activo1/activo2/ret_cie_activo 'True'/'False', apertura/cierre '1'/'0'.
+-- opening hours (001: Module2.fuera_apert, Module2.pasada_apert, Module2.pasada_cierre, Module2.apertura_CID, Module2.autotest_cierre_CID, control.busca_falla_retardo_cierres, control.crt_aper_cie); times 'HH:mm:ss', activo1/activo2/ret_cie_activo 'True'/'False', apertura/cierre '1'/'0'.
 -- The 56 time columns are TEXT: 65 VARCHAR(255) columns would pass MariaDB's row size limit.
 CREATE TABLE horario (
   cuenta_mst VARCHAR(255),
@@ -315,7 +315,7 @@ CREATE TABLE receiber_serial (
   canal VARCHAR(255)
 );
 
--- SMS channel settings, first row only (001: Module2.5, module1; 006): modems 1-4 (puertoN..pin_codN),
+-- SMS channel settings, first row only (001: Module2.sms_msj, module1; 006): modems 1-4 (puertoN..pin_codN),
 -- HTTP gateways 5 and 6 (script1/2/3, script1_1/2_1/3_1: 006's script variables, whose loader is not
 -- among the present files)
 CREATE TABLE sms_conf (
@@ -517,7 +517,7 @@ CREATE TABLE smtp (
   clave VARCHAR(255)
 );
 
--- event code tables (001: Module2, Module2.2); the flags 'True'/'False'
+-- event code tables (001: Module2, Module2.event_CID); the flags 'True'/'False'
 CREATE TABLE tabla (
   tabla VARCHAR(255),
   codigo VARCHAR(255),
@@ -532,7 +532,7 @@ CREATE TABLE tabla (
   autotest VARCHAR(255)
 );
 
--- GPRS tags (001: Module2.4)
+-- GPRS tags (001: Module2.alarm_CID)
 CREATE TABLE tag_gprs (
   tag VARCHAR(255),
   nombre VARCHAR(255)
@@ -558,7 +558,7 @@ CREATE TABLE temporales (
   linea VARCHAR(255)
 );
 
--- pending incidents kept aside (001: control.7)
+-- pending incidents kept aside (001: control.busca_falto_dlg)
 CREATE TABLE temporales_bkp (
   cuenta_mst VARCHAR(255),
   nom_cuenta VARCHAR(255),
@@ -649,7 +649,7 @@ CREATE TABLE whats_msj_tipo (
   tipo VARCHAR(255)
 );
 
--- zones (001: Module2.4); inactiva 'True'/'False'
+-- zones (001: Module2.alarm_CID); inactiva 'True'/'False'
 CREATE TABLE zonas (
   cuenta_mst VARCHAR(255),
   num_part VARCHAR(255),
