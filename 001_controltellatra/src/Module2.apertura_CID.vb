@@ -12,7 +12,7 @@ Partial Module Module2
 			If Val(us_zn) = 0 And id_bosh > 0 Then
 				us_zn = CStr(id_bosh)
 			End If
-			rs1.Open("select * from usuarios where cuenta_mst = '" & texto_sql(cuenta) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+			rs1.Open("select * from usuarios where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 			' User matching is attempted only when codigo_SIA is under 3 characters. Longer codes
 			' skip straight to the generic path at the fuera_pos check, which labels the event
 			' with descripcion instead of a user name.
@@ -38,7 +38,7 @@ Partial Module Module2
 								' With a row, it is written straight to history as an automatic
 								' dispatch. Both routes then mark the site open and send the SMS
 								' and e-mail alerts.
-								rs_desh.Open("select * from deshabilita_est where numero = '" & texto_sql(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+								rs_desh.Open("select * from deshabilita_est where numero = '" & sql_texto(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 								If rs_desh.EOF = True Then
 									' idioma only chooses the language of the event name and
 									' dispatch note. The data written is otherwise the same.
@@ -78,7 +78,7 @@ Partial Module Module2
 									Dim name_p_open_out As String = "OPENING HOURS LAST"
 									Dim name_d_p_open_out As String = "APERTURA PASADA DE HORARIO"
 									rs_desh = New ADODB.Recordset
-									rs_desh.Open("select * from deshabilita_est where numero = '" & texto_sql(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+									rs_desh.Open("select * from deshabilita_est where numero = '" & sql_texto(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 									If rs_desh.EOF = True Then
 										If idioma = "English" Then
 											If temp_dat_id(cuenta, nom_cuenta, particion, name_p_open_out, prioridad, codigo & " - (" & canal & ")", rs1.Fields("nombre").Value.ToString & " - (" & us_zn & ")", num_part, num_est, "O", procedimiento, receptor, linea) = True Then
@@ -109,7 +109,7 @@ Partial Module Module2
 									End If
 								Else
 									rs_desh = New ADODB.Recordset
-									rs_desh.Open("select * from deshabilita_est where numero = '" & texto_sql(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+									rs_desh.Open("select * from deshabilita_est where numero = '" & sql_texto(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 									If rs_desh.EOF = True Then
 										' A normal-hours opening keeps the caller's tipo as its
 										' name, so there is no language branch here.
@@ -156,7 +156,7 @@ Partial Module Module2
 				Dim name_open_out As String = "OPENING AFTER HOURS"
 				Dim name_d_open_out As String = "APERTURA FUERA DE HORARIO"
 				rs_desh = New ADODB.Recordset
-				rs_desh.Open("select * from deshabilita_est where numero = '" & texto_sql(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+				rs_desh.Open("select * from deshabilita_est where numero = '" & sql_texto(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 				If rs_desh.EOF = True Then
 					If idioma = "English" Then
 						If temp_dat_id(cuenta, nom_cuenta, particion, name_open_out, 2, codigo & " - (" & canal & ")", descripcion & " - (" & us_zn & ")", num_part, num_est, "O", procedimiento, receptor, linea) = True Then
@@ -191,7 +191,7 @@ Partial Module Module2
 					Dim name_p_open_out As String = "OPENING HOURS LAST"
 					Dim name_d_p_open_out As String = "APERTURA PASADA DE HORARIO"
 					rs_desh = New ADODB.Recordset
-					rs_desh.Open("select * from deshabilita_est where numero = '" & texto_sql(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+					rs_desh.Open("select * from deshabilita_est where numero = '" & sql_texto(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 					If rs_desh.EOF = True Then
 						If idioma = "English" Then
 							If temp_dat_id(cuenta, nom_cuenta, particion, name_p_open_out, prioridad, codigo & " - (" & canal & ")", descripcion & " - (" & us_zn & ")", num_part, num_est, "O", procedimiento, receptor, linea) = True Then
@@ -222,7 +222,7 @@ Partial Module Module2
 					End If
 				Else
 					rs_desh = New ADODB.Recordset
-					rs_desh.Open("select * from deshabilita_est where numero = '" & texto_sql(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+					rs_desh.Open("select * from deshabilita_est where numero = '" & sql_texto(num_est) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 					If rs_desh.EOF = True Then
 						temp_dat_id(cuenta, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & canal & ")", descripcion & " - (" & us_zn & ")", num_part, num_est, "O", procedimiento, receptor, linea)
 						Dim ap As Boolean = varios_apertura(cuenta, num_part, nom_cuenta, particion)
@@ -279,29 +279,29 @@ salir:
 			rs = New ADODB.Recordset
 			' This is a select-then-write upsert. apertura is the only table that gains a row when
 			' none exists for the account and partition.
-			rs.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & texto_sql(cuenta) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+			rs.Open("select cuenta_mst,num_part from apertura where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 			If rs.EOF = False Then
 				' The open flag is stamped with the monitor's fecha_mon and hora_mon, not the
 				' server clock.
-				dbs.Execute("update apertura set apertura = '1', fecha = '" & fecha_mon & "', hora = '" & hora_mon & "' where cuenta_mst = '" & texto_sql(cuenta) & "' and num_part = '" & texto_sql(num_part) & "'")
+				dbs.Execute("update apertura set apertura = '1', fecha = '" & fecha_mon & "', hora = '" & hora_mon & "' where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'")
 			Else
-				dbs.Execute("insert into apertura (cuenta_mst,num_part,apertura,nom_cuenta,particion,fecha,hora) values ('" & texto_sql(cuenta) & "','" & texto_sql(num_part) & "','1','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & fecha_mon & "','" & hora_mon & "')")
+				dbs.Execute("insert into apertura (cuenta_mst,num_part,apertura,nom_cuenta,particion,fecha,hora) values ('" & sql_texto(cuenta) & "','" & sql_texto(num_part) & "','1','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & fecha_mon & "','" & hora_mon & "')")
 			End If
 			rs.Close()
 			rs = Nothing
 			rs_2 = New ADODB.Recordset
 			' cierre and horario are only updated. A site with no row in either table gets none
 			' created here.
-			rs_2.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & texto_sql(cuenta) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+			rs_2.Open("select cuenta_mst,num_part from cierre where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 			If rs_2.EOF = False Then
-				dbs.Execute("update cierre set cierre = '0' where cuenta_mst = '" & texto_sql(cuenta) & "' and num_part = '" & texto_sql(num_part) & "'")
+				dbs.Execute("update cierre set cierre = '0' where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'")
 			End If
 			rs_2.Close()
 			rs_2 = Nothing
 			rs_3 = New ADODB.Recordset
-			rs_3.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & texto_sql(cuenta) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+			rs_3.Open("select cuenta_mst,num_part from horario where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 			If rs_3.EOF = False Then
-				dbs.Execute("update horario set apertura = '1', cierre = '0' where cuenta_mst = '" & texto_sql(cuenta) & "' and num_part = '" & texto_sql(num_part) & "'")
+				dbs.Execute("update horario set apertura = '1', cierre = '0' where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'")
 			End If
 			rs_3.Close()
 			rs_3 = Nothing
@@ -309,7 +309,7 @@ salir:
 			' the event codes exactly as listed.
 			elim_tmp(cuenta, num_part, nom_cuenta, particion, "APNR", "RPAP", "CINB")
 			rs_4 = New ADODB.Recordset
-			rs_4.Open("select * from autotest where cuenta_mst = '" & texto_sql(cuenta) & "' and num_part = '" & texto_sql(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+			rs_4.Open("select * from autotest where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 			If rs_4.EOF = False Then
 				' The DBNull check must come before the comparison. A null sincronico leaves the
 				' autotest row untouched.
@@ -318,7 +318,7 @@ salir:
 						' Only non-synchronous autotests are reset: temp1 goes to '0' and the
 						' start time becomes the server's current time. Because it uses Now rather
 						' than the monitor time, the test interval counts from when this code ran.
-						dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & FormatDateTime(Now(), DateFormat.LongTime) & "', fecha = '" & Format(Now, "dd/MM/yyyy") & "' where cuenta_mst = '" & texto_sql(cuenta) & "' and num_part = '" & texto_sql(num_part) & "'")
+						dbs.Execute("update autotest set temp1 = '0', hor_ini = '" & FormatDateTime(Now(), DateFormat.LongTime) & "', fecha = '" & Format(Now, "dd/MM/yyyy") & "' where cuenta_mst = '" & sql_texto(cuenta) & "' and num_part = '" & sql_texto(num_part) & "'")
 					End If
 				End If
 			End If

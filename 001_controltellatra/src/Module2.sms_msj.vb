@@ -4,14 +4,6 @@ Imports VB = Microsoft.VisualBasic
 Partial Module Module2
 
     ''' <summary>
-    ''' Doubles every single quote so a value can sit inside the '...' literals of the insert
-    ''' statements, e.g. O'Brien becomes O''Brien.
-    ''' </summary>
-    Private Function texto_sql(ByVal valor As String) As String
-        Return Replace(valor, "'", "''")
-    End Function
-
-    ''' <summary>
     ''' Queues one notice in the table for channel puerto when that channel's settings are complete.
     ''' Channels 1 to 4 need all five serial settings, channels 5 and 6 need their script, and
     ''' channel 7 needs only the telefono flag.
@@ -55,7 +47,7 @@ Partial Module Module2
                                                                     ' num_sms goes into column num_sms1. The date and
                                                                     ' time come from the module values fecha_mon and
                                                                     ' hora_mon as they are when this runs.
-                                                                    dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part) & "','" & texto_sql(url) & "','" & texto_sql(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
+                                                                    dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url) & "','" & sql_texto(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
                                                                 End If
                                                             End If
                                                         End If
@@ -88,7 +80,7 @@ Partial Module Module2
                                                             If IsDBNull(sms.Fields("bits2").Value) = False Then
                                                                 If sms.Fields("bits2").Value.ToString = "" Then
                                                                 Else
-                                                                    dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part) & "','" & texto_sql(url) & "','" & texto_sql(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
+                                                                    dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url) & "','" & sql_texto(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
                                                                 End If
                                                             End If
                                                         End If
@@ -123,7 +115,7 @@ Partial Module Module2
                                                             If IsDBNull(sms.Fields("bits3").Value) = False Then
                                                                 If sms.Fields("bits3").Value.ToString = "" Then
                                                                 Else
-                                                                    dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part) & "','" & texto_sql(url) & "','" & texto_sql(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
+                                                                    dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url) & "','" & sql_texto(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
                                                                 End If
                                                             End If
                                                         End If
@@ -156,7 +148,7 @@ Partial Module Module2
                                                             If IsDBNull(sms.Fields("bits4").Value) = False Then
                                                                 If sms.Fields("bits4").Value.ToString = "" Then
                                                                 Else
-                                                                    dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part) & "','" & texto_sql(url) & "','" & texto_sql(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
+                                                                    dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url) & "','" & sql_texto(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
                                                                 End If
                                                             End If
                                                         End If
@@ -175,7 +167,7 @@ Partial Module Module2
                     If IsDBNull(sms.Fields("script1").Value) = False Then
                         If sms.Fields("script1").Value.ToString = "" Then
                         Else
-                            dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part) & "','" & texto_sql(url) & "','" & texto_sql(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
+                            dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url) & "','" & sql_texto(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
                         End If
                     End If
                 ElseIf puerto = 6 Then
@@ -183,7 +175,7 @@ Partial Module Module2
                     If IsDBNull(sms.Fields("script1_1").Value) = False Then
                         If sms.Fields("script1_1").Value.ToString = "" Then
                         Else
-                            dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part) & "','" & texto_sql(url) & "','" & texto_sql(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
+                            dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url) & "','" & sql_texto(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
                         End If
                     End If
                 End If
@@ -213,7 +205,7 @@ Partial Module Module2
             ' flag is True.
             If puerto = 7 Then
                 If telefono = True Then
-                    dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & texto_sql(cuenta) & "','" & texto_sql(nom_cuenta) & "','" & texto_sql(particion) & "','" & texto_sql(tipo) & "','" & texto_sql(prioridad) & "','" & texto_sql(codigo) & "','" & texto_sql(descripcion) & "','" & texto_sql(num_part) & "','" & texto_sql(url) & "','" & texto_sql(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
+                    dbs.Execute("insert into " & tn_sms & " (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,num_sms1,fecha,hora) values ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url) & "','" & sql_texto(num_sms) & "','" & fecha_mon & "','" & hora_mon & "')")
                 End If
             End If
         Catch e2 As Exception

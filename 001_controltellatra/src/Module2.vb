@@ -23,11 +23,11 @@ Partial Module Module2
             If Not val_cuenta_rpt(codigo) Then
                 ' One row per cuenta_mst and num_part pair. This lookup only decides between
                 ' update and insert.
-                rs_1.Open("select cuenta_mst, num_part from hist_cuentas where cuenta_mst = '" & sql_txt(cuenta_mst) & "' and num_part = '" & sql_txt(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+                rs_1.Open("select cuenta_mst, num_part from hist_cuentas where cuenta_mst = '" & sql_texto(cuenta_mst) & "' and num_part = '" & sql_texto(num_part) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Not rs_1.EOF Then
-                    dbs.Execute("update hist_cuentas set fecha = '" & sql_txt(fecha) & "', hora = '" & sql_txt(hora) & "', nom_cuenta = '" & sql_txt(nom_cuenta) & "', particion = '" & sql_txt(particion) & "', codigo = '" & sql_txt(codigo) & "', tipo = '" & sql_txt(tipo) & "', descripcion = '" & sql_txt(descricpcion) & "' where cuenta_mst = '" & sql_txt(cuenta_mst) & "' and num_part = '" & sql_txt(num_part) & "'")
+                    dbs.Execute("update hist_cuentas set fecha = '" & sql_texto(fecha) & "', hora = '" & sql_texto(hora) & "', nom_cuenta = '" & sql_texto(nom_cuenta) & "', particion = '" & sql_texto(particion) & "', codigo = '" & sql_texto(codigo) & "', tipo = '" & sql_texto(tipo) & "', descripcion = '" & sql_texto(descricpcion) & "' where cuenta_mst = '" & sql_texto(cuenta_mst) & "' and num_part = '" & sql_texto(num_part) & "'")
                 Else
-                    dbs.Execute("insert into hist_cuentas (fecha,hora,cuenta_mst,nom_cuenta,num_part,particion,codigo,tipo,descripcion) values('" & sql_txt(fecha) & "','" & sql_txt(hora) & "','" & sql_txt(cuenta_mst) & "','" & sql_txt(nom_cuenta) & "','" & sql_txt(num_part) & "','" & sql_txt(particion) & "','" & sql_txt(codigo) & "','" & sql_txt(tipo) & "','" & sql_txt(descricpcion) & "')")
+                    dbs.Execute("insert into hist_cuentas (fecha,hora,cuenta_mst,nom_cuenta,num_part,particion,codigo,tipo,descripcion) values('" & sql_texto(fecha) & "','" & sql_texto(hora) & "','" & sql_texto(cuenta_mst) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(num_part) & "','" & sql_texto(particion) & "','" & sql_texto(codigo) & "','" & sql_texto(tipo) & "','" & sql_texto(descricpcion) & "')")
                 End If
                 rs_1.Close()
                 rs_1 = Nothing
@@ -41,13 +41,6 @@ Partial Module Module2
             ' hist_cuenta is never assigned on this path, so any failure returns False.
             Err.Clear()
         End Try
-    End Function
-
-    ''' <summary>
-    ''' Doubles single quotes so the value stays inside its SQL literal, e.g. a'b becomes a''b.
-    ''' </summary>
-    Private Function sql_txt(ByVal valor As String) As String
-        Return Replace(valor, "'", "''")
     End Function
 
     Private Function val_cuenta_rpt(ByVal text As String) As Boolean
@@ -66,7 +59,7 @@ Partial Module Module2
         ' tabla code containing them; an empty code matches every row.
         If Len(codigo) < 3 Then
             Dim rs As New ADODB.Recordset
-            rs.Open("select codigo from tabla where codigo like '%" & sql_txt(codigo) & "%'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            rs.Open("select codigo from tabla where codigo like '%" & sql_texto(codigo) & "%'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             If Not rs.EOF Then
                 verifica_evento = True
                 rs.Close()

@@ -27,13 +27,6 @@ Partial Module control
             thread_autotest.Start()
         End Try
     End Function
-    ''' <summary>
-    ''' Doubles single quotes so a value can sit inside a '...' SQL literal. For example, O'Neil
-    ''' becomes O''Neil.
-    ''' </summary>
-    Private Function comillas_sql(ByVal valor As String) As String
-        Return Replace(valor, "'", "''")
-    End Function
     '###################################################################################################################################################################
     '############################################################INACTIVIDAD############################################################################################
     Friend Sub inactividad()
@@ -85,20 +78,20 @@ Partial Module control
                                     ' pass. The read above parses this text back with CDate, so
                                     ' the stored dd/MM/yyyy layout has to be one the machine's
                                     ' culture reads in that order.
-                                    dbs.Execute("update particiones  set fecha_inact = '" & Format(Now, "dd/MM/yyyy") & "' where cuenta_mst = '" & comillas_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & comillas_sql(rs_part.Fields("num_part").Value.ToString) & "'")
+                                    dbs.Execute("update particiones  set fecha_inact = '" & Format(Now, "dd/MM/yyyy") & "' where cuenta_mst = '" & escapa_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & escapa_sql(rs_part.Fields("num_part").Value.ToString) & "'")
                                     ' When cuenta_deshabilita returns True nothing is raised, but
                                     ' fecha_inact has already advanced, so that period is skipped
                                     ' rather than retried.
                                     If cuenta_deshabilita(rs_part.Fields("cuenta_mst").Value.ToString, rs_part.Fields("num_part").Value.ToString, "TIEX", "0", "0", "0", "0") = False Then
                                         rs_cli = New ADODB.Recordset
-                                        rs_cli.Open("select * from cliente where cuenta = '" & comillas_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+                                        rs_cli.Open("select * from cliente where cuenta = '" & escapa_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                                         If rs_cli.EOF = False Then
                                             ' estacion ends up "0" when the client row is missing,
                                             ' when its station is null or empty, or when that
                                             ' station is not in estaciones.
                                             If IsDBNull(rs_cli.Fields("estacion").Value) = False And rs_cli.Fields("estacion").Value.ToString <> "" Then
                                                 rs_est = New ADODB.Recordset
-                                                rs_est.Open("select * from estaciones where numero = '" & comillas_sql(rs_cli.Fields("estacion").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+                                                rs_est.Open("select * from estaciones where numero = '" & escapa_sql(rs_cli.Fields("estacion").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                                                 If rs_est.EOF = True Then
                                                     estacion = "0"
                                                 Else
@@ -120,7 +113,7 @@ Partial Module control
                                         ' record. The fallback "0" is looked up too, so a
                                         ' deshabilita_est row numbered "0" covers every client
                                         ' whose station could not be resolved.
-                                        rs_estacion_deshabilitada.Open("select * from deshabilita_est where numero = '" & comillas_sql(estacion) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+                                        rs_estacion_deshabilitada.Open("select * from deshabilita_est where numero = '" & escapa_sql(estacion) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                                         If rs_estacion_deshabilitada.EOF = True Then
                                             ' Any idioma other than "English" uses the Spanish
                                             ' texts. The event code and priority are the same in
@@ -231,17 +224,17 @@ Partial Module control
                                     ' hor_ini and fecha are reset to now before raising, so the
                                     ' next interval is measured from this moment. Without the
                                     ' reset, the 1-second loop would raise again on every pass.
-                                    dbs.Execute("update autotest set hor_ini = '" & FormatDateTime(Now, DateFormat.LongTime) & "', fecha = '" & Format(Now, "dd/MM/yyyy") & "' where cuenta_mst = '" & comillas_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & comillas_sql(rs_part.Fields("num_part").Value.ToString) & "'")
+                                    dbs.Execute("update autotest set hor_ini = '" & FormatDateTime(Now, DateFormat.LongTime) & "', fecha = '" & Format(Now, "dd/MM/yyyy") & "' where cuenta_mst = '" & escapa_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "' and num_part = '" & escapa_sql(rs_part.Fields("num_part").Value.ToString) & "'")
                                     If cuenta_deshabilita(rs_part.Fields("cuenta_mst").Value.ToString, rs_part.Fields("num_part").Value.ToString, "ATNR", "0", "0", "0", "0") = False Then
                                         rs_cli = New ADODB.Recordset
-                                        rs_cli.Open("select * from cliente where cuenta = '" & comillas_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+                                        rs_cli.Open("select * from cliente where cuenta = '" & escapa_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                                         If rs_cli.EOF = False Then
                                             ' estacion ends up "0" when the client row is missing,
                                             ' when its station is null or empty, or when that
                                             ' station is not in estaciones.
                                             If IsDBNull(rs_cli.Fields("estacion").Value) = False And rs_cli.Fields("estacion").Value.ToString <> "" Then
                                                 rs_est = New ADODB.Recordset
-                                                rs_est.Open("select * from estaciones where numero = '" & comillas_sql(rs_cli.Fields("estacion").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+                                                rs_est.Open("select * from estaciones where numero = '" & escapa_sql(rs_cli.Fields("estacion").Value.ToString) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                                                 If rs_est.EOF = True Then
                                                     estacion = "0"
                                                 Else
@@ -258,7 +251,7 @@ Partial Module control
                                         rs_cli.Close()
                                         rs_cli = Nothing
                                         Dim rs_estacion_deshabilitada As New ADODB.Recordset
-                                        rs_estacion_deshabilitada.Open("select * from deshabilita_est where numero = '" & comillas_sql(estacion) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+                                        rs_estacion_deshabilitada.Open("select * from deshabilita_est where numero = '" & escapa_sql(estacion) & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                                         ' A station with no deshabilita_est row gets a pending row
                                         ' in temporales plus a group notification. A disabled
                                         ' station gets only a history record.
@@ -270,9 +263,9 @@ Partial Module control
                                                 ' Priority 3 with code ATNR. The resolved station
                                                 ' goes into the color column, and receptor and linea
                                                 ' are fixed at "0".
-                                                dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & comillas_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "','" & comillas_sql(rs_part.Fields("nom_cuenta").Value.ToString) & "','" & comillas_sql(rs_part.Fields("particion").Value.ToString) & "','AUTOTEST NOT RECEIVED','3','ATNR','AUTOTEST NOT RECEIVED','" & comillas_sql(rs_part.Fields("num_part").Value.ToString) & "','" & comillas_sql(estacion) & "','0','0')")
+                                                dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & escapa_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "','" & escapa_sql(rs_part.Fields("nom_cuenta").Value.ToString) & "','" & escapa_sql(rs_part.Fields("particion").Value.ToString) & "','AUTOTEST NOT RECEIVED','3','ATNR','AUTOTEST NOT RECEIVED','" & escapa_sql(rs_part.Fields("num_part").Value.ToString) & "','" & escapa_sql(estacion) & "','0','0')")
                                             Else
-                                                dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & comillas_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "','" & comillas_sql(rs_part.Fields("nom_cuenta").Value.ToString) & "','" & comillas_sql(rs_part.Fields("particion").Value.ToString) & "','AUTOTEST NO RECIBIDO','3','ATNR','AUTOTEST NO RECIBIDO','" & comillas_sql(rs_part.Fields("num_part").Value.ToString) & "','" & comillas_sql(estacion) & "','0','0')")
+                                                dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & escapa_sql(rs_part.Fields("cuenta_mst").Value.ToString) & "','" & escapa_sql(rs_part.Fields("nom_cuenta").Value.ToString) & "','" & escapa_sql(rs_part.Fields("particion").Value.ToString) & "','AUTOTEST NO RECIBIDO','3','ATNR','AUTOTEST NO RECIBIDO','" & escapa_sql(rs_part.Fields("num_part").Value.ToString) & "','" & escapa_sql(estacion) & "','0','0')")
                                             End If
                                             ' Notifications are sent only after the temporales row
                                             ' is written, and only for stations that are not
