@@ -8,8 +8,8 @@ Partial Module control
     ''' an automatic dispatch to the history.
     ''' </summary>
     Private Sub busca_falto_dlg(ByVal datos() As Object)
-        Dim cuenta_mst, nom_cuenta, particion, codigo, receptor, linea, tipo_evento As String
-        Dim cuenta As Integer
+        Dim cuenta_mst, nom_cuenta, particion, codigo, descripcion, num_part, tipo_evento As String
+        Dim prioridad As Integer
         Dim est As String
         Dim rstTemp As Recordset
         Dim rstEstacOn As Recordset
@@ -19,12 +19,12 @@ Partial Module control
         nom_cuenta = datos(1).ToString
         particion = datos(2).ToString
         tipo_evento = datos(3).ToString
-        receptor = datos(4).ToString
+        descripcion = datos(4).ToString
         codigo = datos(5).ToString
         ' This conversion runs before the outer Try, so a non-numeric datos(6) propagates to the
         ' caller.
-        cuenta = CInt(datos(6).ToString)
-        linea = datos(7).ToString
+        prioridad = CInt(datos(6).ToString)
+        num_part = datos(7).ToString
 
         Try
             Dim rstCliente As Recordset
@@ -118,8 +118,8 @@ Partial Module control
                 'Verifica si el reporte sms, tu único seguro o correo esta habilitado
                 'de ser así se envía un sms y/o un email
                 verifica_group_sms_mail_notify(cuenta_mst, nom_cuenta, particion, tipo_evento, _
-                                               cuenta, codigo, _
-                                               receptor, linea, "")
+                                               prioridad, codigo, _
+                                               descripcion, num_part, "")
             Catch e As Exception
                 Err.Clear()
             End Try
@@ -135,16 +135,16 @@ Partial Module control
                 If rstEstacOn.EOF Then
                     'ingresa nuevo registro en temporales
                     dbs.Execute("INSERT INTO temporales " & _
-                    "(fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & escapa_sql(cuenta_mst) & "','" & escapa_sql(nom_cuenta) & "','" & escapa_sql(particion) & "','" & escapa_sql(tipo_evento) & "','" & cuenta & "','" & escapa_sql(codigo) & "','" & escapa_sql(receptor) & "','" & escapa_sql(linea) & "','" & escapa_sql(est) & "','0','0')")
+                    "(fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & escapa_sql(cuenta_mst) & "','" & escapa_sql(nom_cuenta) & "','" & escapa_sql(particion) & "','" & escapa_sql(tipo_evento) & "','" & prioridad & "','" & escapa_sql(codigo) & "','" & escapa_sql(descripcion) & "','" & escapa_sql(num_part) & "','" & escapa_sql(est) & "','0','0')")
                 Else
                     ' Only the history message text depends on the language. The time (long
                     ' format) and the short date are passed as separate values.
                     If idioma = "English" Then
                         'guarda el despacho automático en Hist_dat
-                        If hist_dat(cuenta_mst, linea, codigo, tipo_evento, cuenta, receptor, nom_cuenta, particion, CDate(FormatDateTime(Now, 3)), CDate(FormatDateTime(Now, 2)), "Automatic Dispatch System - No Procedure Selected Event", "0", "0") Then
+                        If hist_dat(cuenta_mst, num_part, codigo, tipo_evento, prioridad, descripcion, nom_cuenta, particion, CDate(FormatDateTime(Now, DateFormat.LongTime)), CDate(FormatDateTime(Now, DateFormat.ShortDate)), "Automatic Dispatch System - No Procedure Selected Event", "0", "0") Then
                         End If
                     Else
-                        hist_dat(cuenta_mst, linea, codigo, tipo_evento, cuenta, receptor, nom_cuenta, particion, CDate(FormatDateTime(Now, 3)), CDate(FormatDateTime(Now, 2)), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", "0", "0")
+                        hist_dat(cuenta_mst, num_part, codigo, tipo_evento, prioridad, descripcion, nom_cuenta, particion, CDate(FormatDateTime(Now, DateFormat.LongTime)), CDate(FormatDateTime(Now, DateFormat.ShortDate)), "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", "0", "0")
                     End If
                 End If
             Catch e As Exception
