@@ -5,10 +5,10 @@ Partial Module control
         Dim Rs_1, Rs_2 As ADODB.Recordset
         Dim Rs_fecha As Date = #12:00:00 AM#
         Dim hora_act As Date
-        Dim hora_ap_35, hora_ci_35 As Date
-        Dim hora_c_34 As Date
-        Dim hora_a_34 As Date
-        Dim hora_actual As Date = #12:00:00 AM#
+        Dim hora_ap_corta, hora_ci_corta As Date
+        Dim hora_ci_ext_corta As Date
+        Dim hora_ap_ext_corta As Date
+        Dim hora_cero As Date = #12:00:00 AM#
 
         Try
 
@@ -16,25 +16,25 @@ Partial Module control
             ' FormatDateTime with ShortTime keeps only hours and minutes, so every time below sits
             ' on the same base date and compares as time of day. For example, 08:30:45 becomes
             ' 08:30. Midnight marks an unset schedule.
-            hora_actual = FormatDateTime("00:00:00", DateFormat.ShortTime)
+            hora_cero = FormatDateTime("00:00:00", DateFormat.ShortTime)
             hora_act = FormatDateTime(Now, DateFormat.ShortTime)
-            hora_ap_35 = FormatDateTime(hora_ap, DateFormat.ShortTime)
-            hora_ci_35 = FormatDateTime(hora_ci, DateFormat.ShortTime)
-            hora_a_34 = FormatDateTime(hora_ap_ext, DateFormat.ShortTime)
-            hora_c_34 = FormatDateTime(hora_ci_ext, DateFormat.ShortTime)
+            hora_ap_corta = FormatDateTime(hora_ap, DateFormat.ShortTime)
+            hora_ci_corta = FormatDateTime(hora_ci, DateFormat.ShortTime)
+            hora_ap_ext_corta = FormatDateTime(hora_ap_ext, DateFormat.ShortTime)
+            hora_ci_ext_corta = FormatDateTime(hora_ci_ext, DateFormat.ShortTime)
 
             'Busco si la cuenta se cerro por maniobra
             If aper_1 = 1 Then
-                If very_cierre(cuenta, num_part, nom_cuenta, particion, hora_ci_35, hora_ap_35, hora_c_34, hora_a_34, aper_1) = True Then
+                If verifica_cierre(cuenta, num_part, nom_cuenta, particion, hora_ci_corta, hora_ap_corta, hora_ci_ext_corta, hora_ap_ext_corta, aper_1) = True Then
                     Exit Function
                 End If
             End If
 
 
             ' busco si esta cuenta abre 
-            If hora_ap_35 <> hora_actual Or IsDBNull(hora_ap_35) = True Then
+            If hora_ap_corta <> hora_cero Or IsDBNull(hora_ap_corta) = True Then
 
-                If CDate(hora_ap_35) < CDate(hora_act) Then
+                If CDate(hora_ap_corta) < CDate(hora_act) Then
                     Rs_1 = New ADODB.Recordset
                     ' Only the first row is read. Quotes in the keys are doubled to keep the SQL
                     ' literal intact.
@@ -58,13 +58,13 @@ Partial Module control
 
                                     hora_dato = FormatDateTime(CDate(Rs_2("hora").Value.ToString()), DateFormat.ShortTime)
                                     If CDate(fecha_dato) = CDate(FormatDateTime(Now, DateFormat.ShortDate)) Then
-                                        If CDate(hora_dato) > CDate(hora_ap_35) Then
+                                        If CDate(hora_dato) > CDate(hora_ap_corta) Then
                                             If Val(Rs_2("cierre").Value.ToString()) = 1 Then
                                                 ' An improper close needs today's close after the
                                                 ' opening, flagged as 1, earlier than the scheduled
                                                 ' close, while that scheduled close is still ahead.
-                                                If CDate(hora_ci_35) > CDate(hora_dato) Then
-                                                    If CDate(hora_ci_35) > CDate(hora_act) Then
+                                                If CDate(hora_ci_corta) > CDate(hora_dato) Then
+                                                    If CDate(hora_ci_corta) > CDate(hora_act) Then
                                                         If feriado = False Then
                                                             If idioma = "English" Then
                                                                 If inicia_thread_busca_falto_dlg(cuenta, nom_cuenta, particion, "IMPROPER CLOSE", "IMPROPER OR ANTICIPATED CLOSE", "CINB", "6", num_part) = True Then
@@ -102,15 +102,15 @@ Partial Module control
 
                     ' Once the scheduled closing time has passed, the day's window is over and no
                     ' opening alert is raised. A close time of 00:00 never ends the window.
-                    If hora_ci_35 <> hora_actual Or IsDBNull(hora_ci_35) = True Then
+                    If hora_ci_corta <> hora_cero Or IsDBNull(hora_ci_corta) = True Then
 
-                        If CDate(hora_ci_35) < CDate(hora_act) Then
+                        If CDate(hora_ci_corta) < CDate(hora_act) Then
                             Exit Function
                         End If
 
                     End If
 
-                    If aper_1 = 1 And CDate(hora_ap_35) < CDate(hora_act) Then
+                    If aper_1 = 1 And CDate(hora_ap_corta) < CDate(hora_act) Then
                         Exit Function
                     End If
 
@@ -160,21 +160,21 @@ Partial Module control
 
     End Function
 
-    Private Function very_cierre(ByVal cuenta As String, ByVal num_part As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_ci35 As Date, ByVal hora_ap35 As Date, ByVal hora_ci35_ext As Date, ByVal hora_ap35_ext As Date, ByVal aper_1 As Integer) As Boolean
+    Private Function verifica_cierre(ByVal cuenta As String, ByVal num_part As String, ByVal nom_cuenta As String, ByVal particion As String, ByVal hora_ci As Date, ByVal hora_ap As Date, ByVal hora_ci_ext As Date, ByVal hora_ap_ext As Date, ByVal aper_1 As Integer) As Boolean
 
         Dim hora_actual As Date
         Dim Rs_1 As ADODB.Recordset
 
 
         Try
-            Dim hora_actual_2 As Date
-            Dim hora_actual_veri As Date
+            Dim hora_cero As Date
+            Dim hora_fin_dia As Date
 
 
             hora_actual = FormatDateTime(Now, DateFormat.ShortTime)
-            hora_actual_2 = FormatDateTime("00:00:00", DateFormat.ShortTime)
+            hora_cero = FormatDateTime("00:00:00", DateFormat.ShortTime)
             'Busco si la cuenta se cerro por maniobra
-            If hora_ci35 < hora_actual Or hora_ap35 > hora_actual Then
+            If hora_ci < hora_actual Or hora_ap > hora_actual Then
 
                 Rs_1 = New ADODB.Recordset
                 Rs_1.Open("select * from cierre WHERE cuenta_mst = '" & Replace(cuenta, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, 2, 1)
@@ -186,7 +186,7 @@ Partial Module control
 
                             Rs_1.Close()
                             Rs_1 = Nothing
-                            very_cierre = False
+                            verifica_cierre = False
 
                             Exit Function
 
@@ -195,17 +195,17 @@ Partial Module control
                 End If
                 Rs_1.Close()
                 Rs_1 = Nothing
-                If CDate(hora_ap35) > CDate(hora_ci35_ext) Then
+                If CDate(hora_ap) > CDate(hora_ci_ext) Then
 
                     ' ShortTime drops the seconds, so this is 23:59, and a current time of 23:59
                     ' fails the tests below.
-                    hora_actual_veri = FormatDateTime("23:59:59", DateFormat.ShortTime)
-                    If hora_actual < hora_actual_veri And hora_ap35_ext < hora_actual Then
-                        very_cierre = False
+                    hora_fin_dia = FormatDateTime("23:59:59", DateFormat.ShortTime)
+                    If hora_actual < hora_fin_dia And hora_ap_ext < hora_actual Then
+                        verifica_cierre = False
                         Exit Function
                     End If
-                    If hora_actual < hora_actual_veri And hora_ci35_ext > hora_actual Then
-                        very_cierre = False
+                    If hora_actual < hora_fin_dia And hora_ci_ext > hora_actual Then
+                        verifica_cierre = False
                         Exit Function
                     End If
 
@@ -213,8 +213,8 @@ Partial Module control
 
                 ' Until the extended closing time passes, the close is still within its grace
                 ' period.
-                If hora_ci35_ext > hora_actual Then
-                    very_cierre = False
+                If hora_ci_ext > hora_actual Then
+                    verifica_cierre = False
                     Exit Function
                 End If
 
@@ -228,11 +228,11 @@ Partial Module control
 
                 End If
                 ' True tells sin_apertura to skip its opening checks.
-                very_cierre = True
+                verifica_cierre = True
 
                 Exit Function
 
-            ElseIf hora_ci35_ext = hora_actual_2 And hora_ap35 >= hora_actual_2 Then
+            ElseIf hora_ci_ext = hora_cero And hora_ap >= hora_cero Then
                 If aper_1 = 1 Then
                     If idioma = "English" Then
                         If inicia_thread_busca_falto_dlg(cuenta, nom_cuenta, particion, "CLOSE NOT RECEIVED", "CLOSE NOT RECEIVED", "CINR", "6", num_part) = True Then
@@ -244,12 +244,12 @@ Partial Module control
 
                     End If
 
-                    very_cierre = True
+                    verifica_cierre = True
 
                     Exit Function
                 End If
             End If
-            very_cierre = False
+            verifica_cierre = False
 
         Catch ex As Exception
             Try
