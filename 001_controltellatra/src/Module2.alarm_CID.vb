@@ -7,13 +7,13 @@ Partial Module Module2
     Private Function baston_gprs(ByVal cuenta As String, ByVal nom_cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal us_zn As String, ByVal tag As String, ByVal num_est As String, ByVal tipo As String, ByVal prioridad As String, ByVal descripcion As String, ByVal particion As String, ByVal canal As String, ByVal procedimiento As String, ByVal receptor As String, ByVal linea As String, ByVal no_busca_zona As String, ByVal fecha_g As String, ByVal hora_g As String, ByVal longitud As String, ByVal latitud As String) As Boolean
         Try
             Dim tag_gprs As New ADODB.Recordset
-            tag_gprs.Open(comando_sql("select * from tag_gprs where  tag = ?", tag), , 2, 1)
+            tag_gprs.Open(comando_sql("select * from tag_gprs where  tag = ?", tag), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If Not tag_gprs.EOF Then
                 ' A tag row with a null or empty name records nothing, neither an incident nor a
                 ' history entry.
                 If Not IsDBNull(tag_gprs.Fields("nombre").Value) And tag_gprs.Fields("nombre").Value.ToString <> "" Then
                     Dim deshab As New ADODB.Recordset
-                    deshab.Open(comando_sql("select * from deshabilita_est where numero = ?", num_est), , 2, 1)
+                    deshab.Open(comando_sql("select * from deshabilita_est where numero = ?", num_est), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If deshab.EOF Then
                         ' The tag name goes into the description so the operator sees which device
                         ' raised the event. The suffix from mensaje_ixdalin is not added on this
@@ -71,7 +71,7 @@ Partial Module Module2
         Try
             If id_bosh > 0 Then
                 usuarios = New ADODB.Recordset
-                usuarios.Open(comando_sql("select usr,nombre from usuarios where usr = ?", id_bosh), , 2, 1)
+                usuarios.Open(comando_sql("select usr,nombre from usuarios where usr = ?", id_bosh), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Not usuarios.EOF Then
                     ' When the card user is found, the id appears twice, e.g. " - ID: name - 12 -
                     ' CRD: 12".
@@ -133,7 +133,7 @@ Partial Module Module2
         Dim deshab As ADODB.Recordset
 
         Try
-            temrsd.Open(comando_sql("select * from zonas where cuenta_mst = ? and num_part = ?", cuenta, num_part), , 2, 1)
+            temrsd.Open(comando_sql("select * from zonas where cuenta_mst = ? and num_part = ?", cuenta, num_part), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' SIA codes of 3 or more characters skip zone lookup and go straight to the tag or
             ' plain path.
             If Len(codigo_SIA) < 3 Then
@@ -160,7 +160,7 @@ Partial Module Module2
                                     GoTo salto_autotest
                                 Else
                                     deshab = New ADODB.Recordset
-                                    deshab.Open(comando_sql("select * from deshabilita_est where numero = ?", num_est), , 2, 1)
+                                    deshab.Open(comando_sql("select * from deshabilita_est where numero = ?", num_est), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                     If deshab.EOF Then
 
 
@@ -194,7 +194,7 @@ Partial Module Module2
                         ' With no_busca_zona the caller's descripcion is used instead of zone
                         ' text.
                         deshab = New ADODB.Recordset
-                        deshab.Open(comando_sql("select * from deshabilita_est where numero = ?", num_est), , 2, 1)
+                        deshab.Open(comando_sql("select * from deshabilita_est where numero = ?", num_est), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                         If deshab.EOF Then
                             If temp_dat_id(cuenta, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & canal & ")", descripcion & mensaje & " - (" & us_zn & ")", num_part, num_est, "", procedimiento, receptor, linea) = True Then
 
@@ -232,7 +232,7 @@ Partial Module Module2
             Else
 
                 deshab = New ADODB.Recordset
-                deshab.Open(comando_sql("select * from deshabilita_est where numero = ?", num_est), , 2, 1)
+                deshab.Open(comando_sql("select * from deshabilita_est where numero = ?", num_est), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If deshab.EOF Then
                     If temp_dat_id(cuenta, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & canal & ")", descripcion & mensaje & " - (" & us_zn & ")", num_part, num_est, "", procedimiento, receptor, linea) = True Then
 
@@ -259,7 +259,7 @@ salto_gps:
                 Dim gps As New ADODB.Recordset
                 ' gps_reg keeps one latest-position row per (cuenta_mst, id_disp): it is inserted
                 ' the first time and overwritten after that. hist_dat_gps keeps the track.
-                gps.Open(comando_sql("select cuenta_mst from gps_reg where cuenta_mst = ? and id_disp = ?", cuenta, id_disp), , 2, 1)
+                gps.Open(comando_sql("select cuenta_mst from gps_reg where cuenta_mst = ? and id_disp = ?", cuenta, id_disp), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If gps.EOF Then
                     comando_sql("insert into gps_reg (fecha,hora,fecha_d,hora_d,nom_cuenta,particion,tipo,codigo,descripcion,num_part,cuenta_mst,prioridad,latitud,longitud,receptor,linea,id_disp) values (?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?,?)", fecha_mon, hora_mon, fecha_g, hora_g, nom_cuenta, particion, tipo, codigo, descripcion, num_part, cuenta, prioridad, latitud, longitud, receptor, linea, id_disp).Execute()
                 Else
@@ -273,7 +273,7 @@ salto_gps:
 
 salto_autotest:
             Dim rs1 As New ADODB.Recordset
-            rs1.Open(comando_sql("select * from autotest where cuenta_mst = ? and num_part = ?", cuenta, num_part), , 2, 1)
+            rs1.Open(comando_sql("select * from autotest where cuenta_mst = ? and num_part = ?", cuenta, num_part), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             If rs1.EOF = False Then
                 If IsDBNull(rs1.Fields("sincronico").Value) = False Then
                     ' Only non-synchronous tests restart on any event: temp1 goes back to '0' and

@@ -17,7 +17,7 @@ Partial Module Module2
         tn_sms = "sms_msj_" + (puerto)
         Try
             ' Only the first row of sms_conf is read. The cursor is dynamic (2) and read-only (1).
-            sms.Open("select * from sms_conf", dbs, 2, 1)
+            sms.Open("select * from sms_conf", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' An empty sms_conf queues nothing for channels 1 to 6.
             If sms.EOF = False Then
                 ' puerto is a String compared with numbers under Option Strict Off, so it is

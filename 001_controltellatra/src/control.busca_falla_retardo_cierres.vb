@@ -34,7 +34,7 @@ Partial Module control
                 ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. The whole
                 ' horario table is read again on every pass, so schedule edits take effect from
                 ' the next pass.
-                cursor_apertura.Open("select * from horario", dbs, 2, 1)
+                cursor_apertura.Open("select * from horario", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 While cursor_apertura.EOF = False
                     ' A conversion error on one account, such as non-numeric apertura text or an
                     ' unparseable delay, is cleared here and only that row is skipped. MoveNext
@@ -317,7 +317,7 @@ Partial Module control
                     cmd_apertura.CommandText = "select * from apertura where cuenta_mst = ? and num_part = ? and apertura = '1'"
                     cmd_apertura.Parameters.Append(cmd_apertura.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, cuenta))
                     cmd_apertura.Parameters.Append(cmd_apertura.CreateParameter("num_part", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, num_part))
-                    cursor_cierres.Open(cmd_apertura, , 2, 1)
+                    cursor_cierres.Open(cmd_apertura, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     ' Only the first matching opening row is read. Its time of day is the base for
                     ' the closing limit.
                     If cursor_cierres.EOF = False Then
@@ -331,7 +331,7 @@ Partial Module control
                         cmd_cierre.CommandText = "select * from cierre WHERE cuenta_mst = ? and num_part = ? and cierre = '1'"
                         cmd_cierre.Parameters.Append(cmd_cierre.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, cuenta))
                         cmd_cierre.Parameters.Append(cmd_cierre.CreateParameter("num_part", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, num_part))
-                        cursor_verificador.Open(cmd_cierre, , 2, 1)
+                        cursor_verificador.Open(cmd_cierre, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         ' The closing query has no date or time filter, so any stored row with
                         ' cierre = '1' for this account and partition suppresses the alert,

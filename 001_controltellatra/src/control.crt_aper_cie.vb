@@ -19,7 +19,7 @@ Partial Module control
         Dim fin_hor As Date = Nothing   'hora fin del horario e intervalo
         Dim ini_inteval As Date = Nothing   ' hora inicio del intervalo
         Dim fin_inteval As Date = Nothing   'hora fin del intervalo
-        ' Filled from Weekday(Now, 2). The 2 makes Monday the first day, so values run from Monday
+        ' Filled from Weekday(Now, FirstDayOfWeek.Monday): Monday is the first day, so values run from Monday
         ' = 1 to Sunday = 7, and that numbering selects the day blocks below.
         Dim dia_hora As Integer = 0     'almacena el dia de la semana, Lunes = 1, Martes = 2,etc,etc
         Dim recordhorario2 As Recordset = Nothing
@@ -77,7 +77,7 @@ Partial Module control
                 End Try
 cont1:
                 ' ----------------------------------------------------------
-                dia_hora = Weekday(Now, 2)
+                dia_hora = Weekday(Now, FirstDayOfWeek.Monday)
                 ' The value is rebuilt from a short-time string, so it holds only the hour and
                 ' minute, with no seconds and no meaningful date. Example: 14:37:52 becomes 14:37.
                 ' It is used only in the shift 2 skip tests.

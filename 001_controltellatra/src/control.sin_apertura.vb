@@ -38,7 +38,7 @@ Partial Module control
                     Rs_1 = New ADODB.Recordset
                     ' Only the first row is read. Quotes in the keys are doubled to keep the SQL
                     ' literal intact.
-                    Rs_1.Open("select * from apertura where cuenta_mst = '" & Replace(cuenta, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, 2, 1)
+                    Rs_1.Open("select * from apertura where cuenta_mst = '" & Replace(cuenta, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     If Rs_1.EOF = False Then
 
 
@@ -46,7 +46,7 @@ Partial Module control
 
                         If Val(Rs_1("apertura").Value.ToString()) = 0 Then
                             Rs_2 = New ADODB.Recordset
-                            Rs_2.Open("select * from cierre WHERE cuenta_mst = '" & Replace(cuenta, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, 2, 1)
+                            Rs_2.Open("select * from cierre WHERE cuenta_mst = '" & Replace(cuenta, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If Rs_2.EOF = False Then
 
                                 If IsDBNull(Rs_2("hora").Value) = False Then
@@ -177,7 +177,7 @@ Partial Module control
             If hora_ci < hora_actual Or hora_ap > hora_actual Then
 
                 Rs_1 = New ADODB.Recordset
-                Rs_1.Open("select * from cierre WHERE cuenta_mst = '" & Replace(cuenta, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, 2, 1)
+                Rs_1.Open("select * from cierre WHERE cuenta_mst = '" & Replace(cuenta, "'", "''") & "' and num_part = '" & Replace(num_part, "'", "''") & "'", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                 If Rs_1.EOF = False Then
                     If IsDBNull(Rs_1("cierre").Value) = False Then
                         ' A stored cierre of 1 counts as the close received, so no alert is
