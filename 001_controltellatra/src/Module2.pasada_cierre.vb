@@ -8,10 +8,9 @@ Partial Module Module2
     ''' error is raised.
     ''' </summary>
     Public Function pasada_cierre(ByVal cuenta As String, ByVal num_part As String) As Boolean
-        Dim PrimerInicio, PrimerPulso As Date
+        Dim hora_cierre, hora_apertura As Date
         Dim dia As Integer
-        Dim HoraActual, salida_1enmarcable As Date
-        Dim salida_1enmarcable2 As Date
+        Dim HoraActual, fin_dia As Date
         Dim RecBusq As New ADODB.Recordset
 
         ' The return variable is only ever set to False. True comes only from an explicit Return,
@@ -27,7 +26,7 @@ Partial Module Module2
 
             ' Converting the short-time text back to a Date keeps only hours and minutes on the
             ' default date. Every comparison below is therefore time of day with minute precision;
-            ' for example, 14:37:52 becomes 14:37. PrimerInicio and PrimerPulso are reduced the
+            ' for example, 14:37:52 becomes 14:37. hora_cierre and hora_apertura are reduced the
             ' same way, except where the SumarHoras result is assigned, which takes whatever form
             ' that function returns.
             HoraActual = FormatDateTime( _
@@ -56,7 +55,7 @@ Partial Module Module2
                             ' a closing stored as midnight is handled the same as no closing.
                             If Not IsDBNull(RecBusq.Fields("lun_ci1").Value) And Not RecBusq.Fields("lun_ci1").Value.ToString = "00:00:00" Then
 
-                                PrimerInicio = FormatDateTime( _
+                                hora_cierre = FormatDateTime( _
                                   CDate( _
                                   RecBusq.Fields("lun_ci1").Value.ToString), _
                                   DateFormat.ShortTime)
@@ -70,19 +69,19 @@ Partial Module Module2
                                     If FormatDateTime(CDate(RecBusq.Fields("ret_sal_lun").Value.ToString), DateFormat.LongTime) <> _
                                        FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
                                         ' SumarHoras receives the raw field texts, not the
-                                        ' short-time values, and its result replaces PrimerInicio.
-                                        PrimerInicio = SumarHoras(RecBusq.Fields("lun_ci1").Value.ToString, RecBusq.Fields("ret_sal_lun").Value.ToString)
+                                        ' short-time values, and its result replaces hora_cierre.
+                                        hora_cierre = SumarHoras(RecBusq.Fields("lun_ci1").Value.ToString, RecBusq.Fields("ret_sal_lun").Value.ToString)
                                     End If
                                 End If
 
                             End If
                             If Not IsDBNull(RecBusq.Fields("lun_ap1").Value) And Not RecBusq.Fields("lun_ap1").Value.ToString = "00:00:00" Then
 
-                                ' When the field is null or 00:00:00, PrimerPulso keeps its
+                                ' When the field is null or 00:00:00, hora_apertura keeps its
                                 ' earlier value, which is midnight on first use. In that case it
-                                ' cannot be later than PrimerInicio, and the window block below is
+                                ' cannot be later than hora_cierre, and the window block below is
                                 ' skipped.
-                                PrimerPulso = FormatDateTime( _
+                                hora_apertura = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("lun_ap1").Value.ToString), _
                                  DateFormat.ShortTime)
@@ -90,30 +89,30 @@ Partial Module Module2
                             End If
 
 
-                            ' When PrimerPulso is later than PrimerInicio, the span from
-                            ' PrimerPulso to the end of the day also counts as not past closing,
-                            ' as well as the span before PrimerInicio. Example with ci 02:00, ap
+                            ' When hora_apertura is later than hora_cierre, the span from
+                            ' hora_apertura to the end of the day also counts as not past closing,
+                            ' as well as the span before hora_cierre. Example with ci 02:00, ap
                             ' 22:00 and no delay: at 23:00 the first test matches and the result
                             ' is False. At 01:00 the second test matches and the result is False.
                             ' At 03:00 neither matches, and the check below returns True.
-                            If CDate(PrimerPulso) > CDate(PrimerInicio) Then
+                            If CDate(hora_apertura) > CDate(hora_cierre) Then
                                 ' The short-time format cuts 23:59:59 to 23:59, and HoraActual has
                                 ' no seconds. During the 23:59 minute neither window test matches
-                                ' and the final check decides; with PrimerInicio at 02:00, that
+                                ' and the final check decides; with hora_cierre at 02:00, that
                                 ' minute returns True.
-                                salida_1enmarcable = FormatDateTime( _
+                                fin_dia = FormatDateTime( _
                                 "23:59:59", _
                                 DateFormat.ShortTime)
 
                                 ' Exit Select is used instead of Return so that the second shift
                                 ' is still checked. If the second shift is not active,
                                 ' pasada_cierre stays False.
-                                If CDate(HoraActual) < CDate(salida_1enmarcable) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
@@ -125,9 +124,9 @@ Partial Module Module2
                             ' Example with lun_ci1 18:00, lun_ap1 08:00 and no delay: at 17:30 the
                             ' result stays False and the second shift is checked. From 18:00 until
                             ' 23:59 this returns True without looking at the second shift. At
-                            ' 07:00 it is False again. With no closing time set, PrimerInicio
+                            ' 07:00 it is False again. With no closing time set, hora_cierre
                             ' stays at midnight and this returns True at any time of day.
-                            If CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(hora_cierre) > CDate(HoraActual) Then
                                 pasada_cierre = False
                             Else
                                 Return True
@@ -139,19 +138,16 @@ Partial Module Module2
                         Case 2
                             If Not IsDBNull(RecBusq.Fields("mar_ci1").Value) And Not RecBusq.Fields("mar_ci1").Value.ToString = "00:00:00" Then
 
-                                PrimerInicio = FormatDateTime( _
+                                hora_cierre = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("mar_ci1").Value.ToString), _
                                  DateFormat.ShortTime)
 
 
                                 If Not IsDBNull(RecBusq.Fields("ret_sal_mar").Value) And Not RecBusq.Fields("ret_sal_mar").Value.ToString = "" Then
-                                    Dim prueba_26 As String
-                                    prueba_26 = FormatDateTime(CDate(RecBusq.Fields("ret_sal_mar").Value.ToString), DateFormat.LongTime)
-
                                     If FormatDateTime(CDate(RecBusq.Fields("ret_sal_mar").Value.ToString), DateFormat.LongTime) <> _
                                       FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                        PrimerInicio = SumarHoras(RecBusq.Fields("mar_ci1").Value.ToString, RecBusq.Fields("ret_sal_mar").Value.ToString)
+                                        hora_cierre = SumarHoras(RecBusq.Fields("mar_ci1").Value.ToString, RecBusq.Fields("ret_sal_mar").Value.ToString)
                                     End If
                                 End If
 
@@ -160,30 +156,30 @@ Partial Module Module2
 
                             If Not IsDBNull(RecBusq.Fields("mar_ap1").Value) And Not RecBusq.Fields("mar_ap1").Value.ToString = "00:00:00" Then
 
-                                PrimerPulso = FormatDateTime( _
+                                hora_apertura = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("mar_ap1").Value.ToString), _
                                  DateFormat.ShortTime)
 
                             End If
 
-                            If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                                salida_1enmarcable2 = FormatDateTime( _
+                            If CDate(hora_apertura) > CDate(hora_cierre) Then
+                                fin_dia = FormatDateTime( _
                                 "23:59:59", _
                                 DateFormat.ShortTime)
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
                             End If
 
-                            If CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(hora_cierre) > CDate(HoraActual) Then
                                 pasada_cierre = False
                             Else
                                 Return True
@@ -193,7 +189,7 @@ Partial Module Module2
                         Case 3
                             If Not IsDBNull(RecBusq.Fields("mie_ci1").Value) And Not RecBusq.Fields("mie_ci1").Value.ToString = "00:00:00" Then
 
-                                PrimerInicio = FormatDateTime( _
+                                hora_cierre = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("mie_ci1").Value.ToString), _
                                  DateFormat.ShortTime)
@@ -202,37 +198,37 @@ Partial Module Module2
                                 If Not IsDBNull(RecBusq.Fields("ret_sal_mie").Value) And Not RecBusq.Fields("ret_sal_mie").Value.ToString = "" Then
                                     If FormatDateTime(CDate(RecBusq.Fields("ret_sal_mie").Value.ToString), DateFormat.LongTime) <> _
                                       FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                        PrimerInicio = SumarHoras(RecBusq.Fields("mie_ci1").Value.ToString, RecBusq.Fields("ret_sal_mie").Value.ToString)
+                                        hora_cierre = SumarHoras(RecBusq.Fields("mie_ci1").Value.ToString, RecBusq.Fields("ret_sal_mie").Value.ToString)
                                     End If
                                 End If
 
                             End If
                             If Not IsDBNull(RecBusq.Fields("mie_ap1").Value) And Not RecBusq.Fields("mie_ap1").Value.ToString = "00:00:00" Then
 
-                                PrimerPulso = FormatDateTime( _
+                                hora_apertura = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("mie_ap1").Value.ToString), _
                                  DateFormat.ShortTime)
 
                             End If
 
-                            If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                                salida_1enmarcable2 = FormatDateTime( _
+                            If CDate(hora_apertura) > CDate(hora_cierre) Then
+                                fin_dia = FormatDateTime( _
                                 "23:59:59", _
                                 DateFormat.ShortTime)
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
                             End If
 
-                            If CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(hora_cierre) > CDate(HoraActual) Then
                                 pasada_cierre = False
                             Else
                                 Return True
@@ -242,7 +238,7 @@ Partial Module Module2
                         Case 4
                             If Not IsDBNull(RecBusq.Fields("jue_ci1").Value) And Not RecBusq.Fields("jue_ci1").Value.ToString = "00:00:00" Then
 
-                                PrimerInicio = FormatDateTime( _
+                                hora_cierre = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("jue_ci1").Value.ToString), _
                                  DateFormat.ShortTime)
@@ -251,37 +247,37 @@ Partial Module Module2
                                 If Not IsDBNull(RecBusq.Fields("ret_sal_jue").Value) And Not RecBusq.Fields("ret_sal_jue").Value.ToString = "" Then
                                     If FormatDateTime(CDate(RecBusq.Fields("ret_sal_jue").Value.ToString), DateFormat.LongTime) <> _
                                        FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                        PrimerInicio = SumarHoras(RecBusq.Fields("jue_ci1").Value.ToString, RecBusq.Fields("ret_sal_jue").Value.ToString)
+                                        hora_cierre = SumarHoras(RecBusq.Fields("jue_ci1").Value.ToString, RecBusq.Fields("ret_sal_jue").Value.ToString)
                                     End If
                                 End If
 
                             End If
                             If Not IsDBNull(RecBusq.Fields("jue_ap1").Value) And Not RecBusq.Fields("jue_ap1").Value.ToString = "00:00:00" Then
 
-                                PrimerPulso = FormatDateTime( _
+                                hora_apertura = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("jue_ap1").Value.ToString), _
                                  DateFormat.ShortTime)
 
                             End If
 
-                            If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                                salida_1enmarcable2 = FormatDateTime( _
+                            If CDate(hora_apertura) > CDate(hora_cierre) Then
+                                fin_dia = FormatDateTime( _
                                 "23:59:59", _
                                 DateFormat.ShortTime)
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
                             End If
 
-                            If CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(hora_cierre) > CDate(HoraActual) Then
                                 pasada_cierre = False
                             Else
                                 Return True
@@ -291,7 +287,7 @@ Partial Module Module2
                         Case 5
                             If Not IsDBNull(RecBusq.Fields("vie_ci1").Value) And Not RecBusq.Fields("vie_ci1").Value.ToString = "00:00:00" Then
 
-                                PrimerInicio = FormatDateTime( _
+                                hora_cierre = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("vie_ci1").Value.ToString), _
                                  DateFormat.ShortTime)
@@ -300,7 +296,7 @@ Partial Module Module2
                                 If Not IsDBNull(RecBusq.Fields("ret_sal_vie").Value) And Not RecBusq.Fields("ret_sal_vie").Value.ToString = "" Then
                                     If FormatDateTime(CDate(RecBusq.Fields("ret_sal_vie").Value.ToString), DateFormat.LongTime) <> _
                                        FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                        PrimerInicio = SumarHoras(RecBusq.Fields("vie_ci1").Value.ToString, RecBusq.Fields("ret_sal_vie").Value.ToString)
+                                        hora_cierre = SumarHoras(RecBusq.Fields("vie_ci1").Value.ToString, RecBusq.Fields("ret_sal_vie").Value.ToString)
                                     End If
                                 End If
 
@@ -308,30 +304,30 @@ Partial Module Module2
 
                             If Not IsDBNull(RecBusq.Fields("vie_ap1").Value) And Not RecBusq.Fields("vie_ap1").Value.ToString = "00:00:00" Then
 
-                                PrimerPulso = FormatDateTime( _
+                                hora_apertura = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("vie_ap1").Value.ToString), _
                                  DateFormat.ShortTime)
 
                             End If
 
-                            If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                                salida_1enmarcable2 = FormatDateTime( _
+                            If CDate(hora_apertura) > CDate(hora_cierre) Then
+                                fin_dia = FormatDateTime( _
                                 "23:59:59", _
                                 DateFormat.ShortTime)
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
                             End If
 
-                            If CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(hora_cierre) > CDate(HoraActual) Then
                                 pasada_cierre = False
                             Else
                                 Return True
@@ -340,7 +336,7 @@ Partial Module Module2
                         Case 6
                             If Not IsDBNull(RecBusq.Fields("sab_ci1").Value) And Not RecBusq.Fields("sab_ci1").Value.ToString = "00:00:00" Then
 
-                                PrimerInicio = FormatDateTime( _
+                                hora_cierre = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("sab_ci1").Value.ToString), _
                                  DateFormat.ShortTime)
@@ -349,7 +345,7 @@ Partial Module Module2
                                 If Not IsDBNull(RecBusq.Fields("ret_sal_sab").Value) And Not RecBusq.Fields("ret_sal_sab").Value.ToString = "" Then
                                     If FormatDateTime(CDate(RecBusq.Fields("ret_sal_sab").Value.ToString), DateFormat.LongTime) <> _
                                        FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                        PrimerInicio = SumarHoras(RecBusq.Fields("sab_ci1").Value.ToString, RecBusq.Fields("ret_sal_sab").Value.ToString)
+                                        hora_cierre = SumarHoras(RecBusq.Fields("sab_ci1").Value.ToString, RecBusq.Fields("ret_sal_sab").Value.ToString)
                                     End If
                                 End If
 
@@ -357,30 +353,30 @@ Partial Module Module2
 
                             If Not IsDBNull(RecBusq.Fields("sab_ap1").Value) And Not RecBusq.Fields("sab_ap1").Value.ToString = "00:00:00" Then
 
-                                PrimerPulso = FormatDateTime( _
+                                hora_apertura = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("sab_ap1").Value.ToString), _
                                  DateFormat.ShortTime)
 
                             End If
 
-                            If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                                salida_1enmarcable2 = FormatDateTime( _
+                            If CDate(hora_apertura) > CDate(hora_cierre) Then
+                                fin_dia = FormatDateTime( _
                                 "23:59:59", _
                                 DateFormat.ShortTime)
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
                             End If
 
-                            If CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(hora_cierre) > CDate(HoraActual) Then
                                 pasada_cierre = False
                             Else
                                 Return True
@@ -391,7 +387,7 @@ Partial Module Module2
                         Case 7
                             If Not IsDBNull(RecBusq.Fields("dom_ci1").Value) And Not RecBusq.Fields("dom_ci1").Value.ToString = "00:00:00" Then
 
-                                PrimerInicio = FormatDateTime( _
+                                hora_cierre = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("dom_ci1").Value.ToString), _
                                  DateFormat.ShortTime)
@@ -400,7 +396,7 @@ Partial Module Module2
                                 If Not IsDBNull(RecBusq.Fields("ret_sal_dom").Value) And Not RecBusq.Fields("ret_sal_dom").Value.ToString = "" Then
                                     If FormatDateTime(CDate(RecBusq.Fields("ret_sal_dom").Value.ToString), DateFormat.LongTime) <> _
                                        FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                        PrimerInicio = SumarHoras(RecBusq.Fields("dom_ci1").Value.ToString, RecBusq.Fields("ret_sal_dom").Value.ToString)
+                                        hora_cierre = SumarHoras(RecBusq.Fields("dom_ci1").Value.ToString, RecBusq.Fields("ret_sal_dom").Value.ToString)
                                     End If
                                 End If
 
@@ -408,30 +404,30 @@ Partial Module Module2
 
                             If Not IsDBNull(RecBusq.Fields("dom_ap1").Value) And Not RecBusq.Fields("dom_ap1").Value.ToString = "00:00:00" Then
 
-                                PrimerPulso = FormatDateTime( _
+                                hora_apertura = FormatDateTime( _
                                  CDate( _
                                  RecBusq.Fields("dom_ap1").Value.ToString), _
                                  DateFormat.ShortTime)
 
                             End If
 
-                            If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                                salida_1enmarcable2 = FormatDateTime( _
+                            If CDate(hora_apertura) > CDate(hora_cierre) Then
+                                fin_dia = FormatDateTime( _
                                 "23:59:59", _
                                 DateFormat.ShortTime)
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
 
-                                If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                                If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                     pasada_cierre = False
                                     Exit Select
                                 End If
                             End If
 
-                            If CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(hora_cierre) > CDate(HoraActual) Then
                                 pasada_cierre = False
                             Else
                                 Return True
@@ -447,13 +443,13 @@ Partial Module Module2
 
                 If RecBusq.Fields("activo2").Value.ToString = "True" Then
 
-                    ' PrimerInicio and PrimerPulso are not reset before the second shift. If a
+                    ' hora_cierre and hora_apertura are not reset before the second shift. If a
                     ' second-shift field is null or stored as 00:00:00, the value the first shift
                     ' set for today is used instead, or midnight if the first shift was inactive.
                     If dia = 1 Then
                         If Not IsDBNull(RecBusq.Fields("lun_ci2").Value) And Not RecBusq.Fields("lun_ci2").Value.ToString = "00:00:00" Then
 
-                            PrimerInicio = FormatDateTime( _
+                            hora_cierre = FormatDateTime( _
                               CDate( _
                               RecBusq.Fields("lun_ci2").Value.ToString), _
                               DateFormat.ShortTime)
@@ -463,39 +459,39 @@ Partial Module Module2
                             If Not IsDBNull(RecBusq.Fields("ret_sal_lun").Value) And Not RecBusq.Fields("ret_sal_lun").Value.ToString = "" Then
                                 If FormatDateTime(CDate(RecBusq.Fields("ret_sal_lun").Value.ToString), DateFormat.LongTime) <> _
                                   FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                    PrimerInicio = SumarHoras(RecBusq.Fields("lun_ci2").Value.ToString, RecBusq.Fields("ret_sal_lun").Value.ToString)
+                                    hora_cierre = SumarHoras(RecBusq.Fields("lun_ci2").Value.ToString, RecBusq.Fields("ret_sal_lun").Value.ToString)
                                 End If
                             End If
 
                         End If
                         If Not IsDBNull(RecBusq.Fields("lun_ap2").Value) And Not RecBusq.Fields("lun_ap2").Value.ToString = "00:00:00" Then
 
-                            PrimerPulso = FormatDateTime( _
+                            hora_apertura = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("lun_ap2").Value.ToString), _
                              DateFormat.ShortTime)
 
                         End If
 
-                        If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                            salida_1enmarcable = FormatDateTime( _
+                        If CDate(hora_apertura) > CDate(hora_cierre) Then
+                            fin_dia = FormatDateTime( _
                             "23:59:59", _
                             DateFormat.ShortTime)
 
                             ' Unlike the first shift, the second shift returns directly, since
                             ' nothing is checked after it.
-                            If CDate(HoraActual) < CDate(salida_1enmarcable) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                 Return False
                             End If
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                 Return False
                             End If
                         End If
 
                         ' Same rule as the first shift: True from the adjusted closing time until
                         ' 23:59, False before it.
-                        If CDate(PrimerInicio) > CDate(HoraActual) Then
+                        If CDate(hora_cierre) > CDate(HoraActual) Then
                             Return False
                         Else
                             Return True
@@ -505,7 +501,7 @@ Partial Module Module2
 
                         If Not IsDBNull(RecBusq.Fields("mar_ci2").Value) And Not RecBusq.Fields("mar_ci2").Value.ToString = "00:00:00" Then
 
-                            PrimerInicio = FormatDateTime( _
+                            hora_cierre = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("mar_ci2").Value.ToString), _
                              DateFormat.ShortTime)
@@ -514,7 +510,7 @@ Partial Module Module2
                             If Not IsDBNull(RecBusq.Fields("ret_sal_mar").Value) And Not RecBusq.Fields("ret_sal_mar").Value.ToString = "" Then
                                 If FormatDateTime(CDate(RecBusq.Fields("ret_sal_mar").Value.ToString), DateFormat.LongTime) <> _
                                  FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                    PrimerInicio = SumarHoras(RecBusq.Fields("mar_ci2").Value.ToString, RecBusq.Fields("ret_sal_mar").Value.ToString)
+                                    hora_cierre = SumarHoras(RecBusq.Fields("mar_ci2").Value.ToString, RecBusq.Fields("ret_sal_mar").Value.ToString)
                                 End If
                             End If
 
@@ -522,28 +518,28 @@ Partial Module Module2
 
                         If Not IsDBNull(RecBusq.Fields("mar_ap2").Value) And Not RecBusq.Fields("mar_ap2").Value.ToString = "00:00:00" Then
 
-                            PrimerPulso = FormatDateTime( _
+                            hora_apertura = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("mar_ap2").Value.ToString), _
                              DateFormat.ShortTime)
 
                         End If
 
-                        If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                            salida_1enmarcable2 = FormatDateTime( _
+                        If CDate(hora_apertura) > CDate(hora_cierre) Then
+                            fin_dia = FormatDateTime( _
                             "23:59:59", _
                             DateFormat.ShortTime)
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                 Return False
                             End If
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                 Return False
                             End If
                         End If
 
-                        If CDate(PrimerInicio) > CDate(HoraActual) Then
+                        If CDate(hora_cierre) > CDate(HoraActual) Then
                             Return False
                         Else
                             Return True
@@ -552,7 +548,7 @@ Partial Module Module2
                     ElseIf dia = 3 Then
                         If Not IsDBNull(RecBusq.Fields("mie_ci2").Value) And Not RecBusq.Fields("mie_ci2").Value.ToString = "00:00:00" Then
 
-                            PrimerInicio = FormatDateTime( _
+                            hora_cierre = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("mie_ci2").Value.ToString), _
                              DateFormat.ShortTime)
@@ -561,7 +557,7 @@ Partial Module Module2
                             If Not IsDBNull(RecBusq.Fields("ret_sal_mie").Value) And Not RecBusq.Fields("ret_sal_mie").Value.ToString = "" Then
                                 If FormatDateTime(CDate(RecBusq.Fields("ret_sal_mie").Value.ToString), DateFormat.LongTime) <> _
                                   FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                    PrimerInicio = SumarHoras(RecBusq.Fields("mie_ci2").Value.ToString, RecBusq.Fields("ret_sal_mie").Value.ToString)
+                                    hora_cierre = SumarHoras(RecBusq.Fields("mie_ci2").Value.ToString, RecBusq.Fields("ret_sal_mie").Value.ToString)
                                 End If
                             End If
 
@@ -569,28 +565,28 @@ Partial Module Module2
 
                         If Not IsDBNull(RecBusq.Fields("mie_ap2").Value) And Not RecBusq.Fields("mie_ap2").Value.ToString = "00:00:00" Then
 
-                            PrimerPulso = FormatDateTime( _
+                            hora_apertura = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("mie_ap2").Value.ToString), _
                              DateFormat.ShortTime)
 
                         End If
 
-                        If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                            salida_1enmarcable2 = FormatDateTime( _
+                        If CDate(hora_apertura) > CDate(hora_cierre) Then
+                            fin_dia = FormatDateTime( _
                             "23:59:59", _
                             DateFormat.ShortTime)
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                 Return False
                             End If
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                 Return False
                             End If
                         End If
 
-                        If CDate(PrimerInicio) > CDate(HoraActual) Then
+                        If CDate(hora_cierre) > CDate(HoraActual) Then
                             Return False
                         Else
                             Return True
@@ -599,7 +595,7 @@ Partial Module Module2
                     ElseIf dia = 4 Then
                         If Not IsDBNull(RecBusq.Fields("jue_ci2").Value) And Not RecBusq.Fields("jue_ci2").Value.ToString = "00:00:00" Then
 
-                            PrimerInicio = FormatDateTime( _
+                            hora_cierre = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("jue_ci2").Value.ToString), _
                              DateFormat.ShortTime)
@@ -608,7 +604,7 @@ Partial Module Module2
                             If Not IsDBNull(RecBusq.Fields("ret_sal_jue").Value) And Not RecBusq.Fields("ret_sal_jue").Value.ToString = "" Then
                                 If FormatDateTime(CDate(RecBusq.Fields("ret_sal_jue").Value.ToString), DateFormat.LongTime) <> _
                                    FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                    PrimerInicio = SumarHoras(RecBusq.Fields("jue_ci2").Value.ToString, RecBusq.Fields("ret_sal_jue").Value.ToString)
+                                    hora_cierre = SumarHoras(RecBusq.Fields("jue_ci2").Value.ToString, RecBusq.Fields("ret_sal_jue").Value.ToString)
                                 End If
                             End If
 
@@ -616,28 +612,28 @@ Partial Module Module2
 
                         If Not IsDBNull(RecBusq.Fields("jue_ap2").Value) And Not RecBusq.Fields("jue_ap2").Value.ToString = "00:00:00" Then
 
-                            PrimerPulso = FormatDateTime( _
+                            hora_apertura = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("jue_ap2").Value.ToString), _
                              DateFormat.ShortTime)
 
                         End If
 
-                        If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                            salida_1enmarcable2 = FormatDateTime( _
+                        If CDate(hora_apertura) > CDate(hora_cierre) Then
+                            fin_dia = FormatDateTime( _
                             "23:59:59", _
                             DateFormat.ShortTime)
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                 Return False
                             End If
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                 Return False
                             End If
                         End If
 
-                        If CDate(PrimerInicio) > CDate(HoraActual) Then
+                        If CDate(hora_cierre) > CDate(HoraActual) Then
                             Return False
                         Else
                             Return True
@@ -648,7 +644,7 @@ Partial Module Module2
                     ElseIf dia = 5 Then
                         If Not IsDBNull(RecBusq.Fields("vie_ci2").Value) And Not RecBusq.Fields("vie_ci2").Value.ToString = "00:00:00" Then
 
-                            PrimerInicio = FormatDateTime( _
+                            hora_cierre = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("vie_ci2").Value.ToString), _
                              DateFormat.ShortTime)
@@ -657,7 +653,7 @@ Partial Module Module2
                             If Not IsDBNull(RecBusq.Fields("ret_sal_vie").Value) And Not RecBusq.Fields("ret_sal_vie").Value.ToString = "" Then
                                 If FormatDateTime(CDate(RecBusq.Fields("ret_sal_vie").Value.ToString), DateFormat.LongTime) <> _
                                    FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                    PrimerInicio = SumarHoras(RecBusq.Fields("vie_ci2").Value.ToString, RecBusq.Fields("ret_sal_vie").Value.ToString)
+                                    hora_cierre = SumarHoras(RecBusq.Fields("vie_ci2").Value.ToString, RecBusq.Fields("ret_sal_vie").Value.ToString)
                                 End If
                             End If
 
@@ -665,28 +661,28 @@ Partial Module Module2
 
                         If Not IsDBNull(RecBusq.Fields("vie_ap2").Value) And Not RecBusq.Fields("vie_ap2").Value.ToString = "00:00:00" Then
 
-                            PrimerPulso = FormatDateTime( _
+                            hora_apertura = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("vie_ap2").Value.ToString), _
                              DateFormat.ShortTime)
 
                         End If
 
-                        If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                            salida_1enmarcable2 = FormatDateTime( _
+                        If CDate(hora_apertura) > CDate(hora_cierre) Then
+                            fin_dia = FormatDateTime( _
                             "23:59:59", _
                             DateFormat.ShortTime)
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                 Return False
                             End If
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                 Return False
                             End If
                         End If
 
-                        If CDate(PrimerInicio) > CDate(HoraActual) Then
+                        If CDate(hora_cierre) > CDate(HoraActual) Then
                             Return False
                         Else
                             Return True
@@ -695,7 +691,7 @@ Partial Module Module2
                     ElseIf dia = 6 Then
                         If Not IsDBNull(RecBusq.Fields("sab_ci2").Value) And Not RecBusq.Fields("sab_ci2").Value.ToString = "00:00:00" Then
 
-                            PrimerInicio = FormatDateTime( _
+                            hora_cierre = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("sab_ci2").Value.ToString), _
                              DateFormat.ShortTime)
@@ -704,7 +700,7 @@ Partial Module Module2
                             If Not IsDBNull(RecBusq.Fields("ret_sal_sab").Value) And Not RecBusq.Fields("ret_sal_sab").Value.ToString = "" Then
                                 If FormatDateTime(CDate(RecBusq.Fields("ret_sal_sab").Value.ToString), DateFormat.LongTime) <> _
                                   FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                    PrimerInicio = SumarHoras(RecBusq.Fields("sab_ci2").Value.ToString, RecBusq.Fields("ret_sal_sab").Value.ToString)
+                                    hora_cierre = SumarHoras(RecBusq.Fields("sab_ci2").Value.ToString, RecBusq.Fields("ret_sal_sab").Value.ToString)
                                 End If
                             End If
 
@@ -712,28 +708,28 @@ Partial Module Module2
 
                         If Not IsDBNull(RecBusq.Fields("sab_ap2").Value) And Not RecBusq.Fields("sab_ap2").Value.ToString = "00:00:00" Then
 
-                            PrimerPulso = FormatDateTime( _
+                            hora_apertura = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("sab_ap2").Value.ToString), _
                              DateFormat.ShortTime)
 
                         End If
 
-                        If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                            salida_1enmarcable2 = FormatDateTime( _
+                        If CDate(hora_apertura) > CDate(hora_cierre) Then
+                            fin_dia = FormatDateTime( _
                             "23:59:59", _
                             DateFormat.ShortTime)
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                 Return False
                             End If
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                 Return False
                             End If
                         End If
 
-                        If CDate(PrimerInicio) > CDate(HoraActual) Then
+                        If CDate(hora_cierre) > CDate(HoraActual) Then
                             Return False
                         Else
                             Return True
@@ -743,7 +739,7 @@ Partial Module Module2
                     ElseIf dia = 7 Then
                         If Not IsDBNull(RecBusq.Fields("dom_ci2").Value) And Not RecBusq.Fields("dom_ci2").Value.ToString = "00:00:00" Then
 
-                            PrimerInicio = FormatDateTime( _
+                            hora_cierre = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("dom_ci2").Value.ToString), _
                              DateFormat.ShortTime)
@@ -752,7 +748,7 @@ Partial Module Module2
                             If Not IsDBNull(RecBusq.Fields("ret_sal_dom").Value) And Not RecBusq.Fields("ret_sal_dom").Value.ToString = "" Then
                                 If FormatDateTime(CDate(RecBusq.Fields("ret_sal_dom").Value.ToString), DateFormat.LongTime) <> _
                                    FormatDateTime(CDate("00:00:00"), DateFormat.LongTime) Then
-                                    PrimerInicio = SumarHoras(RecBusq.Fields("dom_ci2").Value.ToString, RecBusq.Fields("ret_sal_dom").Value.ToString)
+                                    hora_cierre = SumarHoras(RecBusq.Fields("dom_ci2").Value.ToString, RecBusq.Fields("ret_sal_dom").Value.ToString)
                                 End If
                             End If
 
@@ -760,28 +756,28 @@ Partial Module Module2
 
                         If Not IsDBNull(RecBusq.Fields("dom_ap2").Value) And Not RecBusq.Fields("dom_ap2").Value.ToString = "00:00:00" Then
 
-                            PrimerPulso = FormatDateTime( _
+                            hora_apertura = FormatDateTime( _
                              CDate( _
                              RecBusq.Fields("dom_ap2").Value.ToString), _
                              DateFormat.ShortTime)
 
                         End If
 
-                        If CDate(PrimerPulso) > CDate(PrimerInicio) Then
-                            salida_1enmarcable2 = FormatDateTime( _
+                        If CDate(hora_apertura) > CDate(hora_cierre) Then
+                            fin_dia = FormatDateTime( _
                             "23:59:59", _
                             DateFormat.ShortTime)
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerPulso) < CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_apertura) < CDate(HoraActual) Then
                                 Return False
                             End If
 
-                            If CDate(HoraActual) < CDate(salida_1enmarcable2) And CDate(PrimerInicio) > CDate(HoraActual) Then
+                            If CDate(HoraActual) < CDate(fin_dia) And CDate(hora_cierre) > CDate(HoraActual) Then
                                 Return False
                             End If
                         End If
 
-                        If CDate(PrimerInicio) > CDate(HoraActual) Then
+                        If CDate(hora_cierre) > CDate(HoraActual) Then
                             Return False
                         Else
                             Return True
