@@ -129,33 +129,33 @@ Partial Module Module2
         ' Computed before the Try. mensaje_ixdalin catches its own errors.
         Dim mensaje As String = mensaje_ixdalin(cuenta, num_part, id_bosh, level_bosh, value_bosh, ph_ixdalin, cf_ixdalin, rg_ixdalin, pi_ixdalin, ai_ixdalin, ti_ixdalin, pa_ixdalin)
 
-        Dim temrsd As New ADODB.Recordset
+        Dim zonas As New ADODB.Recordset
         Dim deshab As ADODB.Recordset
 
         Try
-            temrsd.Open(comando_sql("select * from zonas where cuenta_mst = ? and num_part = ?", cuenta, num_part), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+            zonas.Open(comando_sql("select * from zonas where cuenta_mst = ? and num_part = ?", cuenta, num_part), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' SIA codes of 3 or more characters skip zone lookup and go straight to the tag or
             ' plain path.
             If Len(codigo_SIA) < 3 Then
                 If verifica_evento(codigo, tipo) = True Then
                     If no_busca_zona = False Then
-                        While Not temrsd.EOF
+                        While Not zonas.EOF
                             ' The first matching zone wins and later rows are not examined. CInt
                             ' throws on a non-numeric zona, and the catch then only logs, so the
                             ' event is not recorded.
-                            If us_zn1_id(CInt(temrsd.Fields("zona").Value.ToString), us_zn) = True Then
+                            If us_zn1_id(CInt(zonas.Fields("zona").Value.ToString), us_zn) = True Then
                                 ' An inactive zone writes history only. It gets no incident, no
                                 ' notifications and no GPS update, but its autotest is still
                                 ' reset.
-                                If temrsd.Fields("inactiva").Value.ToString = "True" Then
+                                If zonas.Fields("inactiva").Value.ToString = "True" Then
                                     If idioma = "English" Then
-                                        If hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, "Deactivate - " & temrsd.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", nom_cuenta, particion, hora_mon, fecha_mon, " Automatic Dispatch System - No Procedure Selected Event", receptor, linea) = True Then
+                                        If hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, "Deactivate - " & zonas.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", nom_cuenta, particion, hora_mon, fecha_mon, " Automatic Dispatch System - No Procedure Selected Event", receptor, linea) = True Then
 
                                         End If
                                     Else
-                                        hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, "Desactivada - " & temrsd.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", nom_cuenta, particion, hora_mon, fecha_mon, "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor, linea)
+                                        hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, "Desactivada - " & zonas.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", nom_cuenta, particion, hora_mon, fecha_mon, "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor, linea)
                                     End If
-                                    ' Leaving the While with GoTo is allowed. temrsd is closed
+                                    ' Leaving the While with GoTo is allowed. zonas is closed
                                     ' after the autotest step.
                                     GoTo salto_autotest
                                 Else
@@ -164,31 +164,31 @@ Partial Module Module2
                                     If deshab.EOF Then
 
 
-                                        If temp_dat_id(cuenta, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & canal & ")", temrsd.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", num_part, num_est, "", procedimiento, receptor, linea) = True Then
+                                        If temp_dat_id(cuenta, nom_cuenta, particion, tipo, prioridad, codigo & " - (" & canal & ")", zonas.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", num_part, num_est, "", procedimiento, receptor, linea) = True Then
 
                                         End If
 
                                     Else
                                         If idioma = "English" Then
-                                            If hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, temrsd.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", nom_cuenta, particion, hora_mon, fecha_mon, " Automatic Dispatch System - No Procedure Selected Event", receptor, linea) = True Then
+                                            If hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, zonas.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", nom_cuenta, particion, hora_mon, fecha_mon, " Automatic Dispatch System - No Procedure Selected Event", receptor, linea) = True Then
 
                                             End If
                                         Else
 
-                                            hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, temrsd.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", nom_cuenta, particion, hora_mon, fecha_mon, "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor, linea)
+                                            hist_dat_id(cuenta, num_part, codigo, tipo, prioridad, zonas.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", nom_cuenta, particion, hora_mon, fecha_mon, "Despacho Automático del Sistema - Sin Trámite de Evento Seleccionado", receptor, linea)
 
                                         End If
                                     End If
                                     deshab.Close()
                                     ' Notifications go out whether or not the station is disabled.
-                                    verifica_single_sms_mail_notify(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, temrsd.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", num_part, us_zn, longitud, latitud)
-                                    If verifica_group_sms_mail_notify(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, temrsd.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", num_part, us_zn, longitud, latitud) = True Then
+                                    verifica_single_sms_mail_notify(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, zonas.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", num_part, us_zn, longitud, latitud)
+                                    If verifica_group_sms_mail_notify(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, zonas.Fields("descripcion").Value.ToString & mensaje & " - (" & us_zn & ")", num_part, us_zn, longitud, latitud) = True Then
 
                                     End If
                                     GoTo salto_gps
                                 End If
                             End If
-                            temrsd.MoveNext()
+                            zonas.MoveNext()
                         End While
                     Else
                         ' With no_busca_zona the caller's descripcion is used instead of zone
@@ -288,20 +288,20 @@ salto_autotest:
             rs1.Close()
             rs1 = Nothing
 
-            ' temrsd is closed on both the normal and the error exit.
-            If temrsd IsNot Nothing Then
-                If temrsd.State > 0 Then
-                    temrsd.Close()
+            ' zonas is closed on both the normal and the error exit.
+            If zonas IsNot Nothing Then
+                If zonas.State > 0 Then
+                    zonas.Close()
                 End If
-                temrsd = Nothing
+                zonas = Nothing
             End If
 
         Catch ex As Exception
-            If temrsd IsNot Nothing Then
-                If temrsd.State > 0 Then
-                    temrsd.Close()
+            If zonas IsNot Nothing Then
+                If zonas.State > 0 Then
+                    zonas.Close()
                 End If
-                temrsd = Nothing
+                zonas = Nothing
             End If
             errors_log(Err.Description.ToString, "Servidor - Module2 - Alarm_CID")
             Err.Clear()
