@@ -282,24 +282,24 @@ Partial Module control
     ''' </summary>
     Private Function sin_apertura_ret_cierr(cuenta As String, particion As String, nom_cuenta As String, num_part As String, hora_ret_cie As Date, aper_1 As Integer, cier_1 As Integer) As Boolean
 
-        Dim cursor_cierres As ADODB.Recordset
-        Dim cursor_verificador As ADODB.Recordset
+        Dim cursor_apertura As ADODB.Recordset
+        Dim cursor_cierre As ADODB.Recordset
         Dim fecha_apertura As Date
         Dim hora As Date
-        Dim hora_ret_apertura As Date
+        Dim hora_cero As Date
         Dim hora_ret_cierre As Date
         Dim hora_actual As Date
         Dim cursor_evento As ADODB.Recordset
         fecha_apertura = Nothing
         hora = Nothing
-        hora_ret_apertura = Nothing
+        hora_cero = Nothing
         hora_ret_cierre = Nothing
         hora_actual = Nothing
         cursor_evento = New ADODB.Recordset
         Try
             ' This is midnight in the same ShortTime form as the incoming delay, so the two can be
             ' compared as equal.
-            hora_ret_apertura = FormatDateTime(CDate("00:00:00"), DateFormat.ShortTime)
+            hora_cero = FormatDateTime(CDate("00:00:00"), DateFormat.ShortTime)
             ' Only hours and minutes of now are kept, so the comparison below works on time of
             ' day.
             hora_actual = FormatDateTime(Now, DateFormat.ShortTime)
@@ -307,9 +307,9 @@ Partial Module control
 
             If aper_1 = "1" Then
                 ' verifica si existe Hora de Cierre
-                If hora_ret_cie <> hora_ret_apertura = True Or IsDBNull(hora_ret_cie) Then
+                If hora_ret_cie <> hora_cero = True Or IsDBNull(hora_ret_cie) Then
 
-                    cursor_cierres = New ADODB.Recordset
+                    cursor_apertura = New ADODB.Recordset
                     Dim cmd_apertura As New ADODB.Command
                     cmd_apertura.ActiveConnection = dbs
                     ' ADODB binds ? placeholders by position, so parameters must be appended in
@@ -317,39 +317,39 @@ Partial Module control
                     cmd_apertura.CommandText = "select * from apertura where cuenta_mst = ? and num_part = ? and apertura = '1'"
                     cmd_apertura.Parameters.Append(cmd_apertura.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, cuenta))
                     cmd_apertura.Parameters.Append(cmd_apertura.CreateParameter("num_part", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, num_part))
-                    cursor_cierres.Open(cmd_apertura, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+                    cursor_apertura.Open(cmd_apertura, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                     ' Only the first matching opening row is read. Its time of day is the base for
                     ' the closing limit.
-                    If cursor_cierres.EOF = False Then
+                    If cursor_apertura.EOF = False Then
                         ' verifica si existe un cierre en  la hora esperada + min y max 
-                        fecha_apertura = FormatDateTime(CDate(cursor_cierres.Fields("fecha").Value.ToString), DateFormat.ShortDate)
-                        hora = FormatDateTime(CDate(cursor_cierres.Fields("hora").Value.ToString), DateFormat.ShortTime)
+                        fecha_apertura = FormatDateTime(CDate(cursor_apertura.Fields("fecha").Value.ToString), DateFormat.ShortDate)
+                        hora = FormatDateTime(CDate(cursor_apertura.Fields("hora").Value.ToString), DateFormat.ShortTime)
 
-                        cursor_verificador = New ADODB.Recordset
+                        cursor_cierre = New ADODB.Recordset
                         Dim cmd_cierre As New ADODB.Command
                         cmd_cierre.ActiveConnection = dbs
                         cmd_cierre.CommandText = "select * from cierre WHERE cuenta_mst = ? and num_part = ? and cierre = '1'"
                         cmd_cierre.Parameters.Append(cmd_cierre.CreateParameter("cuenta_mst", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, cuenta))
                         cmd_cierre.Parameters.Append(cmd_cierre.CreateParameter("num_part", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, num_part))
-                        cursor_verificador.Open(cmd_cierre, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+                        cursor_cierre.Open(cmd_cierre, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
 
                         ' The closing query has no date or time filter, so any stored row with
                         ' cierre = '1' for this account and partition suppresses the alert,
                         ' whatever its time.
-                        If cursor_verificador.EOF = False Then
+                        If cursor_cierre.EOF = False Then
 
-                            cursor_cierres.Close()
-                            cursor_cierres = Nothing
-                            cursor_verificador.Close()
-                            cursor_verificador = Nothing
+                            cursor_apertura.Close()
+                            cursor_apertura = Nothing
+                            cursor_cierre.Close()
+                            cursor_cierre = Nothing
 
                             Exit Function
 
                         End If
 
 
-                        cursor_verificador.Close()
-                        cursor_verificador = Nothing
+                        cursor_cierre.Close()
+                        cursor_cierre = Nothing
 
                         ' The limit is built from the opening time and today's delay for this
                         ' account.
@@ -372,8 +372,8 @@ Partial Module control
                             Else
                                 inicia_thread_busca_falto_dlg(cuenta, nom_cuenta, particion, "CIERRE NO RECIBIDO", "CIERRE NO RECIBIDO", "CINR", "6", num_part)
                             End If
-                            cursor_cierres.Close()
-                            cursor_cierres = Nothing
+                            cursor_apertura.Close()
+                            cursor_apertura = Nothing
 
 
                             Exit Function
@@ -382,8 +382,8 @@ Partial Module control
                         End If
                     End If
                     ' Reached with no opening row or before the limit: the cursor is closed here.
-                    cursor_cierres.Close()
-                    cursor_cierres = Nothing
+                    cursor_apertura.Close()
+                    cursor_apertura = Nothing
 
                 End If
             End If
@@ -393,17 +393,17 @@ Partial Module control
             ' Closes whichever cursor is still open before logging, so a failed check does not
             ' leave recordsets open between passes.
             Try
-                If Not cursor_cierres Is Nothing Then
-                    If cursor_cierres.State > 0 Then
-                        cursor_cierres.Close()
+                If Not cursor_apertura Is Nothing Then
+                    If cursor_apertura.State > 0 Then
+                        cursor_apertura.Close()
                     End If
-                    cursor_cierres = Nothing
+                    cursor_apertura = Nothing
                 End If
-                If Not cursor_verificador Is Nothing Then
-                    If cursor_verificador.State > 0 Then
-                        cursor_verificador.Close()
+                If Not cursor_cierre Is Nothing Then
+                    If cursor_cierre.State > 0 Then
+                        cursor_cierre.Close()
                     End If
-                    cursor_verificador = Nothing
+                    cursor_cierre = Nothing
                 End If
             Catch sb_err As Exception
                 Err.Clear()
