@@ -8,19 +8,19 @@ Partial Module control
     ''' </summary>
     Friend Sub busca_falla_retardo_cierres()
 
-        Dim cursor_apertura As ADODB.Recordset
+        Dim cursor_horario As ADODB.Recordset
 
         Dim num_apertura As Integer
         Dim num_cierre As Integer
 
-        Dim hora_ret_apertura As Date
+        Dim hora_ret_cierre As Date
         Dim d_semana As Integer
         Dim hora_actual As Date
 
         d_semana = 0
         num_apertura = 0
         num_cierre = 0
-        hora_ret_apertura = Nothing
+        hora_ret_cierre = Nothing
         hora_actual = Nothing
 
         Try
@@ -30,169 +30,169 @@ Partial Module control
                 ' the ret_cie_lun to ret_cie_dom branches. Only one branch runs per row.
                 d_semana = Weekday(Now, FirstDayOfWeek.Monday)
                 hora_actual = FormatDateTime(Now, DateFormat.ShortTime)
-                cursor_apertura = New ADODB.Recordset
+                cursor_horario = New ADODB.Recordset
                 ' Cursor type 2 is adOpenDynamic and lock type 1 is adLockReadOnly. The whole
                 ' horario table is read again on every pass, so schedule edits take effect from
                 ' the next pass.
-                cursor_apertura.Open("select * from horario", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
-                While cursor_apertura.EOF = False
+                cursor_horario.Open("select * from horario", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
+                While cursor_horario.EOF = False
                     ' A conversion error on one account, such as non-numeric apertura text or an
                     ' unparseable delay, is cleared here and only that row is skipped. MoveNext
                     ' sits outside this Try so the scan still advances.
                     Try
                         ' Only rows whose ret_cie_activo renders as "True" are checked. Any other
                         ' value, including null, skips the row.
-                        If cursor_apertura.Fields("ret_cie_activo").Value.ToString = "True" Then
+                        If cursor_horario.Fields("ret_cie_activo").Value.ToString = "True" Then
                             If d_semana = 1 Then
                                 ' verifica si existe Hora de Retardo de Cierre Lunes
-                                If Not IsDBNull(cursor_apertura.Fields("ret_cie_lun").Value) And Not cursor_apertura.Fields("ret_cie_lun").Value.ToString = "00:00:00" Then
+                                If Not IsDBNull(cursor_horario.Fields("ret_cie_lun").Value) And Not cursor_horario.Fields("ret_cie_lun").Value.ToString = "00:00:00" Then
                                     ' Going through ShortTime text drops the seconds, so a stored
                                     ' 01:30:45 becomes 01:30.
-                                    hora_ret_apertura = FormatDateTime(CDate(cursor_apertura.Fields("ret_cie_lun").Value.ToString), DateFormat.ShortTime)
+                                    hora_ret_cierre = FormatDateTime(CDate(cursor_horario.Fields("ret_cie_lun").Value.ToString), DateFormat.ShortTime)
                                 Else
                                     ' Midnight is the "no delay" marker that
                                     ' sin_apertura_ret_cierr skips.
-                                    hora_ret_apertura = CDate("00:00:00")
+                                    hora_ret_cierre = CDate("00:00:00")
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("apertura").Value) And Not cursor_apertura.Fields("apertura").Value.ToString = "" Then
+                                If Not IsDBNull(cursor_horario.Fields("apertura").Value) And Not cursor_horario.Fields("apertura").Value.ToString = "" Then
                                     ' The text is converted to Integer on assignment. Empty or
                                     ' null counts as 0, which means no opening check in
                                     ' sin_apertura_ret_cierr.
-                                    num_apertura = cursor_apertura.Fields("apertura").Value.ToString
+                                    num_apertura = cursor_horario.Fields("apertura").Value.ToString
                                 Else
                                     num_apertura = "0"
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("cierre").Value) And Not cursor_apertura.Fields("cierre").Value.ToString = "" Then
-                                    num_cierre = cursor_apertura.Fields("cierre").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("cierre").Value) And Not cursor_horario.Fields("cierre").Value.ToString = "" Then
+                                    num_cierre = cursor_horario.Fields("cierre").Value.ToString
                                 Else
                                     num_cierre = "0"
                                 End If
 
-                                sin_apertura_ret_cierr(cursor_apertura.Fields("cuenta_mst").Value.ToString, cursor_apertura.Fields("particion").Value.ToString, cursor_apertura.Fields("nom_cuenta").Value.ToString, cursor_apertura.Fields("num_part").Value.ToString, hora_ret_apertura, num_apertura, num_cierre)
+                                sin_apertura_ret_cierr(cursor_horario.Fields("cuenta_mst").Value.ToString, cursor_horario.Fields("particion").Value.ToString, cursor_horario.Fields("nom_cuenta").Value.ToString, cursor_horario.Fields("num_part").Value.ToString, hora_ret_cierre, num_apertura, num_cierre)
 
                             End If
 
                             If d_semana = 2 Then
                                 ' verifica si existe Hora de Retardo de Cierre Martes
-                                If Not IsDBNull(cursor_apertura.Fields("ret_cie_mar").Value) And Not cursor_apertura.Fields("ret_cie_mar").Value.ToString = "00:00:00" Then
-                                    hora_ret_apertura = FormatDateTime(CDate(cursor_apertura.Fields("ret_cie_mar").Value.ToString), DateFormat.ShortTime)
+                                If Not IsDBNull(cursor_horario.Fields("ret_cie_mar").Value) And Not cursor_horario.Fields("ret_cie_mar").Value.ToString = "00:00:00" Then
+                                    hora_ret_cierre = FormatDateTime(CDate(cursor_horario.Fields("ret_cie_mar").Value.ToString), DateFormat.ShortTime)
                                 Else
-                                    hora_ret_apertura = CDate("00:00:00")
+                                    hora_ret_cierre = CDate("00:00:00")
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("apertura").Value) And Not cursor_apertura.Fields("apertura").Value.ToString = "" Then
-                                    num_apertura = cursor_apertura.Fields("apertura").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("apertura").Value) And Not cursor_horario.Fields("apertura").Value.ToString = "" Then
+                                    num_apertura = cursor_horario.Fields("apertura").Value.ToString
                                 Else
                                     num_apertura = "0"
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("cierre").Value) And Not cursor_apertura.Fields("cierre").Value.ToString = "" Then
-                                    num_cierre = cursor_apertura.Fields("cierre").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("cierre").Value) And Not cursor_horario.Fields("cierre").Value.ToString = "" Then
+                                    num_cierre = cursor_horario.Fields("cierre").Value.ToString
                                 Else
                                     num_cierre = "0"
                                 End If
 
-                                sin_apertura_ret_cierr(cursor_apertura.Fields("cuenta_mst").Value.ToString, cursor_apertura.Fields("particion").Value.ToString, cursor_apertura.Fields("nom_cuenta").Value.ToString, cursor_apertura.Fields("num_part").Value.ToString, hora_ret_apertura, num_apertura, num_cierre)
+                                sin_apertura_ret_cierr(cursor_horario.Fields("cuenta_mst").Value.ToString, cursor_horario.Fields("particion").Value.ToString, cursor_horario.Fields("nom_cuenta").Value.ToString, cursor_horario.Fields("num_part").Value.ToString, hora_ret_cierre, num_apertura, num_cierre)
                             End If
 
                             If d_semana = 3 Then
                                 ' verifica si existe Hora de Retardo de Cierre Miercoles
-                                If Not IsDBNull(cursor_apertura.Fields("ret_cie_mie").Value) And Not cursor_apertura.Fields("ret_cie_mie").Value.ToString = "00:00:00" Then
-                                    hora_ret_apertura = FormatDateTime(CDate(cursor_apertura.Fields("ret_cie_mie").Value.ToString), DateFormat.ShortTime)
+                                If Not IsDBNull(cursor_horario.Fields("ret_cie_mie").Value) And Not cursor_horario.Fields("ret_cie_mie").Value.ToString = "00:00:00" Then
+                                    hora_ret_cierre = FormatDateTime(CDate(cursor_horario.Fields("ret_cie_mie").Value.ToString), DateFormat.ShortTime)
                                 Else
-                                    hora_ret_apertura = CDate("00:00:00")
+                                    hora_ret_cierre = CDate("00:00:00")
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("apertura").Value) And Not cursor_apertura.Fields("apertura").Value.ToString = "" Then
-                                    num_apertura = cursor_apertura.Fields("apertura").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("apertura").Value) And Not cursor_horario.Fields("apertura").Value.ToString = "" Then
+                                    num_apertura = cursor_horario.Fields("apertura").Value.ToString
                                 Else
                                     num_apertura = "0"
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("cierre").Value) And Not cursor_apertura.Fields("cierre").Value.ToString = "" Then
-                                    num_cierre = cursor_apertura.Fields("cierre").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("cierre").Value) And Not cursor_horario.Fields("cierre").Value.ToString = "" Then
+                                    num_cierre = cursor_horario.Fields("cierre").Value.ToString
                                 Else
                                     num_cierre = "0"
                                 End If
 
-                                sin_apertura_ret_cierr(cursor_apertura.Fields("cuenta_mst").Value.ToString, cursor_apertura.Fields("particion").Value.ToString, cursor_apertura.Fields("nom_cuenta").Value.ToString, cursor_apertura.Fields("num_part").Value.ToString, hora_ret_apertura, num_apertura, num_cierre)
+                                sin_apertura_ret_cierr(cursor_horario.Fields("cuenta_mst").Value.ToString, cursor_horario.Fields("particion").Value.ToString, cursor_horario.Fields("nom_cuenta").Value.ToString, cursor_horario.Fields("num_part").Value.ToString, hora_ret_cierre, num_apertura, num_cierre)
                             End If
 
                             If d_semana = 4 Then
                                 ' verifica si existe Hora de Retardo de Cierre Jueves
-                                If Not IsDBNull(cursor_apertura.Fields("ret_cie_jue").Value) And Not cursor_apertura.Fields("ret_cie_jue").Value.ToString = "00:00:00" Then
-                                    hora_ret_apertura = FormatDateTime(CDate(cursor_apertura.Fields("ret_cie_jue").Value.ToString), DateFormat.ShortTime)
+                                If Not IsDBNull(cursor_horario.Fields("ret_cie_jue").Value) And Not cursor_horario.Fields("ret_cie_jue").Value.ToString = "00:00:00" Then
+                                    hora_ret_cierre = FormatDateTime(CDate(cursor_horario.Fields("ret_cie_jue").Value.ToString), DateFormat.ShortTime)
                                 Else
-                                    hora_ret_apertura = CDate("00:00:00")
+                                    hora_ret_cierre = CDate("00:00:00")
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("apertura").Value) And Not cursor_apertura.Fields("apertura").Value.ToString = "" Then
-                                    num_apertura = cursor_apertura.Fields("apertura").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("apertura").Value) And Not cursor_horario.Fields("apertura").Value.ToString = "" Then
+                                    num_apertura = cursor_horario.Fields("apertura").Value.ToString
                                 Else
                                     num_apertura = "0"
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("cierre").Value) And Not cursor_apertura.Fields("cierre").Value.ToString = "" Then
-                                    num_cierre = cursor_apertura.Fields("cierre").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("cierre").Value) And Not cursor_horario.Fields("cierre").Value.ToString = "" Then
+                                    num_cierre = cursor_horario.Fields("cierre").Value.ToString
                                 Else
                                     num_cierre = "0"
                                 End If
 
-                                sin_apertura_ret_cierr(cursor_apertura.Fields("cuenta_mst").Value.ToString, cursor_apertura.Fields("particion").Value.ToString, cursor_apertura.Fields("nom_cuenta").Value.ToString, cursor_apertura.Fields("num_part").Value.ToString, hora_ret_apertura, num_apertura, num_cierre)
+                                sin_apertura_ret_cierr(cursor_horario.Fields("cuenta_mst").Value.ToString, cursor_horario.Fields("particion").Value.ToString, cursor_horario.Fields("nom_cuenta").Value.ToString, cursor_horario.Fields("num_part").Value.ToString, hora_ret_cierre, num_apertura, num_cierre)
                             End If
 
                             If d_semana = 5 Then
                                 ' verifica si existe Hora de Retardo de Cierre Viernes
-                                If Not IsDBNull(cursor_apertura.Fields("ret_cie_vie").Value) And Not cursor_apertura.Fields("ret_cie_vie").Value.ToString = "00:00:00" Then
-                                    hora_ret_apertura = FormatDateTime(CDate(cursor_apertura.Fields("ret_cie_vie").Value.ToString), DateFormat.ShortTime)
+                                If Not IsDBNull(cursor_horario.Fields("ret_cie_vie").Value) And Not cursor_horario.Fields("ret_cie_vie").Value.ToString = "00:00:00" Then
+                                    hora_ret_cierre = FormatDateTime(CDate(cursor_horario.Fields("ret_cie_vie").Value.ToString), DateFormat.ShortTime)
                                 Else
-                                    hora_ret_apertura = CDate("00:00:00")
+                                    hora_ret_cierre = CDate("00:00:00")
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("apertura").Value) And Not cursor_apertura.Fields("apertura").Value.ToString = "" Then
-                                    num_apertura = cursor_apertura.Fields("apertura").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("apertura").Value) And Not cursor_horario.Fields("apertura").Value.ToString = "" Then
+                                    num_apertura = cursor_horario.Fields("apertura").Value.ToString
                                 Else
                                     num_apertura = "0"
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("cierre").Value) And Not cursor_apertura.Fields("cierre").Value.ToString = "" Then
-                                    num_cierre = cursor_apertura.Fields("cierre").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("cierre").Value) And Not cursor_horario.Fields("cierre").Value.ToString = "" Then
+                                    num_cierre = cursor_horario.Fields("cierre").Value.ToString
                                 Else
                                     num_cierre = "0"
                                 End If
-                                sin_apertura_ret_cierr(cursor_apertura.Fields("cuenta_mst").Value.ToString, cursor_apertura.Fields("particion").Value.ToString, cursor_apertura.Fields("nom_cuenta").Value.ToString, cursor_apertura.Fields("num_part").Value.ToString, hora_ret_apertura, num_apertura, num_cierre)
+                                sin_apertura_ret_cierr(cursor_horario.Fields("cuenta_mst").Value.ToString, cursor_horario.Fields("particion").Value.ToString, cursor_horario.Fields("nom_cuenta").Value.ToString, cursor_horario.Fields("num_part").Value.ToString, hora_ret_cierre, num_apertura, num_cierre)
                             End If
 
                             If d_semana = 6 Then
                                 ' verifica si existe Hora de Retardo de Cierre Sabado
-                                If Not IsDBNull(cursor_apertura.Fields("ret_cie_sab").Value) And Not cursor_apertura.Fields("ret_cie_sab").Value.ToString = "00:00:00" Then
-                                    hora_ret_apertura = FormatDateTime(CDate(cursor_apertura.Fields("ret_cie_sab").Value.ToString), DateFormat.ShortTime)
+                                If Not IsDBNull(cursor_horario.Fields("ret_cie_sab").Value) And Not cursor_horario.Fields("ret_cie_sab").Value.ToString = "00:00:00" Then
+                                    hora_ret_cierre = FormatDateTime(CDate(cursor_horario.Fields("ret_cie_sab").Value.ToString), DateFormat.ShortTime)
                                 Else
-                                    hora_ret_apertura = CDate("00:00:00")
+                                    hora_ret_cierre = CDate("00:00:00")
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("apertura").Value) And Not cursor_apertura.Fields("apertura").Value.ToString = "" Then
-                                    num_apertura = cursor_apertura.Fields("apertura").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("apertura").Value) And Not cursor_horario.Fields("apertura").Value.ToString = "" Then
+                                    num_apertura = cursor_horario.Fields("apertura").Value.ToString
                                 Else
                                     num_apertura = "0"
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("cierre").Value) And Not cursor_apertura.Fields("cierre").Value.ToString = "" Then
-                                    num_cierre = cursor_apertura.Fields("cierre").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("cierre").Value) And Not cursor_horario.Fields("cierre").Value.ToString = "" Then
+                                    num_cierre = cursor_horario.Fields("cierre").Value.ToString
                                 Else
                                     num_cierre = "0"
                                 End If
-                                sin_apertura_ret_cierr(cursor_apertura.Fields("cuenta_mst").Value.ToString, cursor_apertura.Fields("particion").Value.ToString, cursor_apertura.Fields("nom_cuenta").Value.ToString, cursor_apertura.Fields("num_part").Value.ToString, hora_ret_apertura, num_apertura, num_cierre)
+                                sin_apertura_ret_cierr(cursor_horario.Fields("cuenta_mst").Value.ToString, cursor_horario.Fields("particion").Value.ToString, cursor_horario.Fields("nom_cuenta").Value.ToString, cursor_horario.Fields("num_part").Value.ToString, hora_ret_cierre, num_apertura, num_cierre)
                             End If
 
                             If d_semana = 7 Then
                                 ' verifica si existe Hora de Retardo de Cierre Domingo
-                                If Not IsDBNull(cursor_apertura.Fields("ret_cie_dom").Value) And Not cursor_apertura.Fields("ret_cie_dom").Value.ToString = "00:00:00" Then
-                                    hora_ret_apertura = FormatDateTime(CDate(cursor_apertura.Fields("ret_cie_dom").Value.ToString), DateFormat.ShortTime)
+                                If Not IsDBNull(cursor_horario.Fields("ret_cie_dom").Value) And Not cursor_horario.Fields("ret_cie_dom").Value.ToString = "00:00:00" Then
+                                    hora_ret_cierre = FormatDateTime(CDate(cursor_horario.Fields("ret_cie_dom").Value.ToString), DateFormat.ShortTime)
                                 Else
-                                    hora_ret_apertura = CDate("00:00:00")
+                                    hora_ret_cierre = CDate("00:00:00")
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("apertura").Value) And Not cursor_apertura.Fields("apertura").Value.ToString = "" Then
-                                    num_apertura = cursor_apertura.Fields("apertura").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("apertura").Value) And Not cursor_horario.Fields("apertura").Value.ToString = "" Then
+                                    num_apertura = cursor_horario.Fields("apertura").Value.ToString
                                 Else
                                     num_apertura = "0"
                                 End If
-                                If Not IsDBNull(cursor_apertura.Fields("cierre").Value) And Not cursor_apertura.Fields("cierre").Value.ToString = "" Then
-                                    num_cierre = cursor_apertura.Fields("cierre").Value.ToString
+                                If Not IsDBNull(cursor_horario.Fields("cierre").Value) And Not cursor_horario.Fields("cierre").Value.ToString = "" Then
+                                    num_cierre = cursor_horario.Fields("cierre").Value.ToString
                                 Else
                                     num_cierre = "0"
                                 End If
-                                sin_apertura_ret_cierr(cursor_apertura.Fields("cuenta_mst").Value.ToString, cursor_apertura.Fields("particion").Value.ToString, cursor_apertura.Fields("nom_cuenta").Value.ToString, cursor_apertura.Fields("num_part").Value.ToString, hora_ret_apertura, num_apertura, num_cierre)
+                                sin_apertura_ret_cierr(cursor_horario.Fields("cuenta_mst").Value.ToString, cursor_horario.Fields("particion").Value.ToString, cursor_horario.Fields("nom_cuenta").Value.ToString, cursor_horario.Fields("num_part").Value.ToString, hora_ret_cierre, num_apertura, num_cierre)
 
                             End If
 
@@ -201,11 +201,11 @@ Partial Module control
                     Catch q_error As Exception
                         Err.Clear()
                     End Try
-                    cursor_apertura.MoveNext()
+                    cursor_horario.MoveNext()
 
                 End While
-                cursor_apertura.Close()
-                cursor_apertura = Nothing
+                cursor_horario.Close()
+                cursor_horario = Nothing
                 ' Half-second pause between full passes over horario.
                 Thread.Sleep(500)
             End While
@@ -214,11 +214,11 @@ Partial Module control
             ' Cleanup has its own Try so a failure while closing the cursor does not stop logging
             ' and the restart. State > 0 means the recordset is still open.
             Try
-                If Not cursor_apertura Is Nothing Then
-                    If cursor_apertura.State > 0 Then
-                        cursor_apertura.Close()
+                If Not cursor_horario Is Nothing Then
+                    If cursor_horario.State > 0 Then
+                        cursor_horario.Close()
                     End If
-                    cursor_apertura = Nothing
+                    cursor_horario = Nothing
                 End If
             Catch sb_err As Exception
                 Err.Clear()
