@@ -172,8 +172,6 @@ Partial Module control
                 Err.Clear()
             End Try
             Try
-                Dim dia_login As String = Format(Now, "dd/MM/yyyy")
-                Dim hora_login As String = Format(Now, "HH:mm:ss")
                 errors_log(Err.Description.ToString, "Control de Eventos - control - inactividad")
             Catch espe As Exception
                 Err.Clear()
@@ -333,8 +331,6 @@ Partial Module control
             Catch espe As Exception
             End Try
             Try
-                Dim dia_login As String = Format(Now, "dd/MM/yyyy")
-                Dim hora_login As String = Format(Now, "HH:mm:ss")
                 errors_log(Err.Description.ToString, "Control de Eventos - control - autotest")
             Catch espe As Exception
             End Try
