@@ -139,7 +139,7 @@ Module Receiber_SIA_Ixdalin
     Public Sub ReceiveMessages()
         Dim msg As String
         Dim idx As Integer
-        Dim strTemp As Integer
+        Dim pos_cr As Integer
         Try
             While True
                 Dim RemoteIpEndPoint As New Net.IPEndPoint(IPAddress.Any, 0)
@@ -160,24 +160,24 @@ Module Receiber_SIA_Ixdalin
                         If InStr(mensaje, vbCr) > 0 Then
                             msg = ""
                             idx = 1
-                            strTemp = InStr(mensaje, vbCr)
+                            pos_cr = InStr(mensaje, vbCr)
 
                             ' Each CR-terminated segment becomes its own row, with the CR kept.
                             ' For "AB\rCD\r" the loop stores "AB\r", then the statement after it
                             ' stores "CD\r". Text after the last CR is not stored.
-                            Do Until InStr(strTemp + 1, mensaje, vbCr) = 0
-                                msg = Mid(mensaje, idx, strTemp + 1 - idx)
+                            Do Until InStr(pos_cr + 1, mensaje, vbCr) = 0
+                                msg = Mid(mensaje, idx, pos_cr + 1 - idx)
                                 ' Quotes are doubled so that a segment holding an apostrophe still
                                 ' forms a valid insert. Data rows use tipo 12 and canal
                                 ' 'SIA_Ixdalin'.
                                 dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" & Replace(msg, "'", "''") & "','" & 12 & "','SIA_Ixdalin')")
                                 thread_listbox1_SIA = New Threading.Thread(AddressOf listbox1_thread)
                                 thread_listbox1_SIA.Start(msg)
-                                idx = strTemp + 1
-                                strTemp = InStr(strTemp + 1, mensaje, vbCr)
+                                idx = pos_cr + 1
+                                pos_cr = InStr(pos_cr + 1, mensaje, vbCr)
                             Loop
-                            If Not InStr(strTemp + 1, mensaje, vbCr) Then
-                                msg = Mid(mensaje, idx, (strTemp + 1) - idx)
+                            If Not InStr(pos_cr + 1, mensaje, vbCr) Then
+                                msg = Mid(mensaje, idx, (pos_cr + 1) - idx)
                                 dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" & Replace(msg, "'", "''") & "','" & 12 & "','SIA_Ixdalin')")
                                 thread_listbox1_SIA = New Threading.Thread(AddressOf listbox1_thread)
                                 thread_listbox1_SIA.Start(msg)
@@ -196,18 +196,18 @@ Module Receiber_SIA_Ixdalin
                     IpDestino = Net.IPAddress.Parse(remoto)
                     dataToSend = New Byte() {}
 
-                    Dim Response, str_crc_high, str_crc_low As String
+                    Dim Response, str_crc, str_longitud As String
 
                     ' The acknowledgement is built and sent for every non-empty datagram, whether
                     ' or not valida_code accepted it or any segment was stored.
                     Response = Chr(9) & responde_ack(mensaje) & "[]"
                     Dim crc(2) As Integer
                     crc = crc16str_ixdalin(Response)
-                    str_crc_high = Right("0000" & Hex(crc(0)), 4)
-                    str_crc_low = Right("0000" & Hex(crc(1)), 4)
+                    str_crc = Right("0000" & Hex(crc(0)), 4)
+                    str_longitud = Right("0000" & Hex(crc(1)), 4)
                     ' The frame is LF, the two values from crc16str_ixdalin (CRC, then length) as
                     ' four hex digits each, index 0 first, the TAB-led response, then CR.
-                    dataToSend = System.Text.Encoding.ASCII.GetBytes(Chr(10) & str_crc_high & str_crc_low & Response & Chr(13))
+                    dataToSend = System.Text.Encoding.ASCII.GetBytes(Chr(10) & str_crc & str_longitud & Response & Chr(13))
                     receivingUdpClient_sia_ixdalin.Client.SendTo(dataToSend, dataToSend.Length, SocketFlags.None, RemoteIpEndPoint)
                     contador_rec_SIA_ixdalin = 0
                     contador_sia_ixdalin = contador_sia_ixdalin + 1

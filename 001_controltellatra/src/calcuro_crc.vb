@@ -333,7 +333,7 @@ Module calcuro_crc
     Private Function obtener_crc_ixdalin(ByVal datos) As Array
         ' Bounds 0 to 2 give three elements. Only element 0 (CRC) and element 1 (byte count) are
         ' ever written, so element 2 is always 0 in a returned array.
-        Dim prueba(2) As Integer
+        Dim resultado(2) As Integer
         Try
             ' Must match CRC_TABLA in obtener_crc entry for entry, so that element 0 of the result
             ' equals what crc16str returns for the same text.
@@ -596,12 +596,12 @@ Module calcuro_crc
             CRC_TABLA(255) = &H4040
             ' Comprobar que Datos
             If IsNothing(datos) Then
-                prueba(0) = 0
-                prueba(1) = 0
+                resultado(0) = 0
+                resultado(1) = 0
 
                 ' Nothing input returns {0, 0, 0}, the same array an empty byte array produces, so
                 ' the two cases cannot be told apart from the result.
-                Return prueba
+                Return resultado
 
             End If
 
@@ -618,13 +618,13 @@ Module calcuro_crc
             ' The CRC goes through its decimal text and back, so the stored Integer equals
             ' REG_CRC: &HC0C1 becomes "49345" and then 49345. It always fits, since a UShort stops
             ' at 65535.
-            prueba(0) = CInt(CStr(REG_CRC))
+            resultado(0) = CInt(CStr(REG_CRC))
             ' After the For loop the counter is one past the last index, so this stores
             ' datos.Length, the number of bytes processed; for "AB" it is 2, and for an empty
             ' string it is 0.
-            prueba(1) = CInt(CStr(a))
+            resultado(1) = CInt(CStr(a))
 
-            Return prueba
+            Return resultado
         Catch ex As Exception
             ' The exception is discarded and no Return follows, so on any failure the caller gets
             ' Nothing instead of an array. Nothing input, by contrast, gives {0, 0, 0}.

@@ -266,10 +266,10 @@ Partial Module control
             direct_tem = Mid(directorio, 1, busca_pos + 1)
 
             allDrives = DriveInfo.GetDrives()
-            Dim cdrom As DriveInfo
+            Dim unidad As DriveInfo
 
-            For Each cdrom In allDrives
-                If Mid(cdrom.RootDirectory.Name, 1, 2) = Mid(direct_tem, 1, 2) Then
+            For Each unidad In allDrives
+                If Mid(unidad.RootDirectory.Name, 1, 2) = Mid(direct_tem, 1, 2) Then
                     Return True
                 End If
             Next

@@ -171,7 +171,7 @@ Module receiber_SIA
                 If InStr(dato, Chr(34)) > 0 Then
 
                     Dim prim_comilla, sec_comilla, pleca As Integer
-                    Dim wstring, numero_log,
+                    Dim secuencia, numero_log,
                         tramahexa, data_send2, tramacalc As String
                     Dim longtram As Integer
                     Dim calculohex As String
@@ -184,8 +184,8 @@ Module receiber_SIA
                     pleca = InStr(dato, "|")
 
                     ' The block after the closing quote is taken by position: four characters into
-                    ' wstring, then four into numero_log.
-                    wstring = Mid(dato, sec_comilla + 1, 4)
+                    ' secuencia, then four into numero_log.
+                    secuencia = Mid(dato, sec_comilla + 1, 4)
                     numero_log = Mid(dato, sec_comilla + 5, 4)
                     linea = ""
                     data_send2 = "" ' el dispositivo queda en cero
@@ -216,7 +216,7 @@ Module receiber_SIA
 
                     ' This is the body the CRC covers. It excludes the leading LF, the CRC, the
                     ' length field and the trailing CR.
-                    data_send = Chr(34) & "ACK" & Chr(34) & wstring & data_send2 & linea & numero_evento & "[]_" & Format(Now, "HH:mm:ss") & "," & Format(Now, "MM-dd-yyyy")
+                    data_send = Chr(34) & "ACK" & Chr(34) & secuencia & data_send2 & linea & numero_evento & "[]_" & Format(Now, "HH:mm:ss") & "," & Format(Now, "MM-dd-yyyy")
                     ' The CRC goes as four hex digits, zero-padded.
                     tramahexa = Right("0000" & Hex(calcuro_crc.crc16str(data_send)), 4)
 
