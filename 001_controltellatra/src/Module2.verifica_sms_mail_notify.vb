@@ -71,7 +71,7 @@ Partial Module Module2
                         url_google = borra_space(CStr(cliente.Fields("maps_google").Value))
                         ' Spaces were already turned into "+", and EscapeDataString encodes that
                         ' "+" as "%2B". For example, "a b" ends up as "a%2Bb" in the link.
-                        url_shorten = "https://www.google.com/maps?q=" & System.Uri.EscapeDataString(url_google).ToString
+                        url_shorten = "https://www.google.com/maps?q=" & System.Uri.EscapeDataString(url_google)
                     End If
                 End If
             End If
@@ -83,7 +83,7 @@ Partial Module Module2
             ' location, url_shorten stays "" and messages go out with an empty url.
             If longitud <> "" And latitud <> "" Then
                 url_google = borra_space(longitud & "," & latitud)
-                url_shorten = "https://www.google.com/maps?q=" & System.Uri.EscapeDataString(url_google).ToString
+                url_shorten = "https://www.google.com/maps?q=" & System.Uri.EscapeDataString(url_google)
             End If
             grupos = New ADODB.Recordset
             grupos.Open("select * from grupos, grupos1 where grupos1.cuenta_mst = '" & sql_texto(cuenta) & "' and grupos1.id_grupo =  grupos.id", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
@@ -92,14 +92,14 @@ Partial Module Module2
                 ' WhatsApp/Telegram run for this group, and the loop moves on to the next group.
                 Try
                     mail_group = New ADODB.Recordset
-                    mail_group.Open("select * from correos_group_conf where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value).ToString()) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+                    mail_group.Open("select * from correos_group_conf where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value)) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     Do While mail_group.EOF = False
                         correos_group_conf = New ADODB.Recordset
-                        correos_group_conf.Open("select * from correos_group_tipo where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value).ToString()) & "' and id_mail = '" & sql_texto(CStr(mail_group.Fields("id").Value).ToString()) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+                        correos_group_conf.Open("select * from correos_group_tipo where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value)) & "' and id_mail = '" & sql_texto(CStr(mail_group.Fields("id").Value)) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         ' Presence of any matching row is enough. Several matching tipo rows still
                         ' queue only one mail per address.
                         If correos_group_conf.EOF = False Then
-                            dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url_shorten.ToString()) & "','" & sql_texto(CStr(mail_group.Fields("mail").Value).ToString()) & "','" & fecha_mon & "','" & hora_mon & "')")
+                            dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url_shorten) & "','" & sql_texto(CStr(mail_group.Fields("mail").Value)) & "','" & fecha_mon & "','" & hora_mon & "')")
                         End If
                         correos_group_conf.Close()
                         mail_group.MoveNext()
@@ -111,14 +111,14 @@ Partial Module Module2
                 End Try
                 Try
                     sms_msj_group_conf = New ADODB.Recordset
-                    sms_msj_group_conf.Open("select * from sms_msj_group_conf where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value).ToString()) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+                    sms_msj_group_conf.Open("select * from sms_msj_group_conf where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value)) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     Do While sms_msj_group_conf.EOF = False
                         sms_group = New ADODB.Recordset
-                        sms_group.Open("select * from sms_msj_group_tipo where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value).ToString()) & "' and id_sms = '" & sql_texto(CStr(sms_msj_group_conf.Fields("id").Value).ToString()) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+                        sms_group.Open("select * from sms_msj_group_tipo where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value)) & "' and id_sms = '" & sql_texto(CStr(sms_msj_group_conf.Fields("id").Value)) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         If sms_group.EOF = False Then
                             ' SMS is not queued as a row here. Number, port and map link go
                             ' straight to sms_msj, one call per matching configuration row.
-                            sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, CStr(sms_msj_group_conf.Fields("num_sms").Value).ToString(), CStr(sms_msj_group_conf.Fields("puerto").Value).ToString(), url_shorten.ToString())
+                            sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, CStr(sms_msj_group_conf.Fields("num_sms").Value), CStr(sms_msj_group_conf.Fields("puerto").Value), url_shorten)
                         End If
                         sms_group.Close()
                         sms_msj_group_conf.MoveNext()
@@ -130,36 +130,36 @@ Partial Module Module2
                 End Try
                 Try
                     whats_msj_group_conf = New ADODB.Recordset
-                    whats_msj_group_conf.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value).ToString()) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+                    whats_msj_group_conf.Open("select * from whats_msj_group_conf where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value)) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     Do While whats_msj_group_conf.EOF = False
                         Dim service As String
                         service = ""
                         ' CStr of a true Boolean field gives "True", which is the only value that
                         ' selects a service. Null, empty or any other text leaves it unselected.
                         If IsDBNull(whats_msj_group_conf.Fields("send_telegram").Value) = False Then
-                            If CStr(whats_msj_group_conf.Fields("send_telegram").Value).ToString <> "" Then
-                                If CStr(whats_msj_group_conf.Fields("send_telegram").Value).ToString = "True" Then
+                            If CStr(whats_msj_group_conf.Fields("send_telegram").Value) <> "" Then
+                                If CStr(whats_msj_group_conf.Fields("send_telegram").Value) = "True" Then
                                     service = "Telegram"
                                 End If
                             End If
                         End If
                         If IsDBNull(whats_msj_group_conf.Fields("send_whatsapp").Value) = False Then
-                            If CStr(whats_msj_group_conf.Fields("send_whatsapp").Value).ToString <> "" Then
+                            If CStr(whats_msj_group_conf.Fields("send_whatsapp").Value) <> "" Then
                                 ' Checked after send_telegram, so a row with both flags True is
                                 ' stored as "Whatsapp"; with neither flag True, service is stored
                                 ' as an empty string.
-                                If CStr(whats_msj_group_conf.Fields("send_whatsapp").Value).ToString = "True" Then
+                                If CStr(whats_msj_group_conf.Fields("send_whatsapp").Value) = "True" Then
                                     service = "Whatsapp"
                                 End If
                             End If
                         End If
                         whats_group = New ADODB.Recordset
-                        whats_group.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value).ToString()) & "' and id_sms = '" & sql_texto(CStr(whats_msj_group_conf.Fields("id").Value).ToString()) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+                        whats_group.Open("select * from whats_msj_group_tipo where grupo = '" & sql_texto(CStr(grupos.Fields("nombre").Value)) & "' and id_sms = '" & sql_texto(CStr(whats_msj_group_conf.Fields("id").Value)) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                         If whats_group.EOF = False Then
                             ' The group path stamps fecha and hora from the clock at insert time,
                             ' formatted dd/MM/yyyy and HH:mm:ss. The single-account path uses
                             ' fecha_mon and hora_mon instead.
-                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url_shorten.ToString()) & "','" & Format(VB.DateAndTime.Now, "dd/MM/yyyy") & "','" & Format(VB.DateAndTime.Now, "HH:mm:ss") & "','" & sql_texto(CStr(whats_msj_group_conf.Fields("num_sms").Value).ToString()) & "','" & service & "')")
+                            dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url_shorten) & "','" & Format(VB.DateAndTime.Now, "dd/MM/yyyy") & "','" & Format(VB.DateAndTime.Now, "HH:mm:ss") & "','" & sql_texto(CStr(whats_msj_group_conf.Fields("num_sms").Value)) & "','" & service & "')")
                             ' Runs once per matching configuration row, so two matching rows for
                             ' the same group call it twice for one event.
                             carga_db_app(codigo, descripcion, cuenta, nom_cuenta, num_part, particion, tipo)
@@ -228,7 +228,7 @@ Partial Module Module2
                 If IsDBNull(cliente.Fields("maps_google").Value) = False Then
                     If CStr(cliente.Fields("maps_google").Value) <> "" Then
                         url_google = borra_space(CStr(cliente.Fields("maps_google").Value))
-                        url_shorten = "https://www.google.com/maps?q=" & System.Uri.EscapeDataString(url_google).ToString
+                        url_shorten = "https://www.google.com/maps?q=" & System.Uri.EscapeDataString(url_google)
                     End If
                 End If
             End If
@@ -238,7 +238,7 @@ Partial Module Module2
             ' be non-empty. Longitud comes first in the query text, then latitud.
             If longitud <> "" And latitud <> "" Then
                 url_google = borra_space(longitud & "," & latitud)
-                url_shorten = "https://www.google.com/maps?q=" & System.Uri.EscapeDataString(url_google).ToString
+                url_shorten = "https://www.google.com/maps?q=" & System.Uri.EscapeDataString(url_google)
             End If
             ' Each channel has its own Try, so a failure in one channel is logged and the
             ' remaining channels still run.
@@ -247,11 +247,11 @@ Partial Module Module2
                 correos_conf.Open("select * from correos_conf where cuenta = '" & sql_texto(cuenta) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                 Do While correos_conf.EOF = False
                     correos_tipo = New ADODB.Recordset
-                    correos_tipo.Open("select * from correos_tipo where cuenta = '" & sql_texto(cuenta) & "' and id_mail = '" & sql_texto(CStr(correos_conf.Fields("id").Value).ToString()) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+                    correos_tipo.Open("select * from correos_tipo where cuenta = '" & sql_texto(cuenta) & "' and id_mail = '" & sql_texto(CStr(correos_conf.Fields("id").Value)) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     ' Presence of any matching row is enough. Several matching tipo rows still
                     ' queue only one mail per address.
                     If correos_tipo.EOF = False Then
-                        dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url_shorten.ToString()) & "','" & sql_texto(CStr(correos_conf.Fields("mail").Value).ToString()) & "','" & fecha_mon & "','" & hora_mon & "')")
+                        dbs.Execute("insert into correos (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,mail,fecha,hora) VALUES ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url_shorten) & "','" & sql_texto(CStr(correos_conf.Fields("mail").Value)) & "','" & fecha_mon & "','" & hora_mon & "')")
                     End If
                     correos_tipo.Close()
                     correos_conf.MoveNext()
@@ -266,11 +266,11 @@ Partial Module Module2
                 sms_msj_conf.Open("select * from sms_msj_conf where cuenta = '" & sql_texto(cuenta) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                 Do While sms_msj_conf.EOF = False
                     sms_tipo = New ADODB.Recordset
-                    sms_tipo.Open("select * from sms_msj_tipo where cuenta = '" & sql_texto(cuenta) & "' and id_sms = '" & sql_texto(CStr(sms_msj_conf.Fields("id").Value).ToString()) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+                    sms_tipo.Open("select * from sms_msj_tipo where cuenta = '" & sql_texto(cuenta) & "' and id_sms = '" & sql_texto(CStr(sms_msj_conf.Fields("id").Value)) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     If sms_tipo.EOF = False Then
                         ' SMS is not queued as a row here. Number, port and map link go straight
                         ' to sms_msj, one call per matching configuration row.
-                        sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, CStr(sms_msj_conf.Fields("num_sms").Value).ToString(), CStr(sms_msj_conf.Fields("puerto").Value).ToString(), url_shorten.ToString())
+                        sms_msj(cuenta, nom_cuenta, particion, tipo, prioridad, codigo, descripcion, num_part, CStr(sms_msj_conf.Fields("num_sms").Value), CStr(sms_msj_conf.Fields("puerto").Value), url_shorten)
                     End If
                     sms_tipo.Close()
                     sms_msj_conf.MoveNext()
@@ -289,26 +289,26 @@ Partial Module Module2
                     ' CStr of a true Boolean field gives "True", which is the only value that
                     ' selects a service. Null, empty or any other text leaves it unselected.
                     If IsDBNull(whats_msj_conf.Fields("send_telegram").Value) = False Then
-                        If CStr(whats_msj_conf.Fields("send_telegram").Value).ToString <> "" Then
-                            If CStr(whats_msj_conf.Fields("send_telegram").Value).ToString = "True" Then
+                        If CStr(whats_msj_conf.Fields("send_telegram").Value) <> "" Then
+                            If CStr(whats_msj_conf.Fields("send_telegram").Value) = "True" Then
                                 service = "Telegram"
                             End If
                         End If
                     End If
                     If IsDBNull(whats_msj_conf.Fields("send_whatsapp").Value) = False Then
-                        If CStr(whats_msj_conf.Fields("send_whatsapp").Value).ToString <> "" Then
+                        If CStr(whats_msj_conf.Fields("send_whatsapp").Value) <> "" Then
                             ' Checked after send_telegram, so a row with both flags True is stored
                             ' as "Whatsapp"; with neither flag True, service is stored as an empty
                             ' string.
-                            If CStr(whats_msj_conf.Fields("send_whatsapp").Value).ToString = "True" Then
+                            If CStr(whats_msj_conf.Fields("send_whatsapp").Value) = "True" Then
                                 service = "Whatsapp"
                             End If
                         End If
                     End If
                     whats_tipo = New ADODB.Recordset
-                    whats_tipo.Open("select * from whats_msj_tipo where cuenta = '" & sql_texto(cuenta) & "' and id_sms = '" & sql_texto(CStr(whats_msj_conf.Fields("id").Value).ToString()) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+                    whats_tipo.Open("select * from whats_msj_tipo where cuenta = '" & sql_texto(cuenta) & "' and id_sms = '" & sql_texto(CStr(whats_msj_conf.Fields("id").Value)) & "' and tipo = '" & sql_texto(tipo) & "'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     If whats_tipo.EOF = False Then
-                        dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url_shorten.ToString()) & "','" & fecha_mon & "','" & hora_mon & "','" & sql_texto(CStr(whats_msj_conf.Fields("num_sms").Value).ToString()) & "','" & service & "')")
+                        dbs.Execute("insert into whats_msj (cuenta,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,url,fecha,hora,num_sms1,service) VALUES ('" & sql_texto(cuenta) & "','" & sql_texto(nom_cuenta) & "','" & sql_texto(particion) & "','" & sql_texto(tipo) & "','" & sql_texto(prioridad) & "','" & sql_texto(codigo) & "','" & sql_texto(descripcion) & "','" & sql_texto(num_part) & "','" & sql_texto(url_shorten) & "','" & fecha_mon & "','" & hora_mon & "','" & sql_texto(CStr(whats_msj_conf.Fields("num_sms").Value)) & "','" & service & "')")
                         ' Runs once per matching configuration row, so two matching rows call it
                         ' twice for one event.
                         carga_db_app(codigo, descripcion, cuenta, nom_cuenta, num_part, particion, tipo)

@@ -155,7 +155,7 @@ Module Receiber_SIA_Ixdalin
 
                 If returnData.Length > 0 Then
                     Dim mensaje As String
-                    mensaje = returnData.ToString()
+                    mensaje = returnData
                     If valida_code(mensaje) = True Then
                         If InStr(mensaje, vbCr) > 0 Then
                             msg = ""

@@ -524,7 +524,7 @@ Module Module1
                         Dim maps_google As String = borra_space(rst_Clientes.Fields("maps_google").Value.ToString)
                         ' borra_space turns spaces into '+', and EscapeDataString then encodes '+'
                         ' and ','. Example: "19.4, -99.1" becomes q=19.4%2C%2B-99.1.
-                        map = "https://www.google.com/maps?q=" & System.Uri.EscapeDataString(maps_google).ToString
+                        map = "https://www.google.com/maps?q=" & System.Uri.EscapeDataString(maps_google)
                     End If
                 End If
             End If
