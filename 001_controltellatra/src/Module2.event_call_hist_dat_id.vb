@@ -33,7 +33,6 @@ Partial Module Module2
     Public Function cuenta_desh(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal us_zn As String, ByVal canal As String, ByVal receptor As String, ByVal linea As String) As Boolean
         Dim rele2 As New ADODB.Recordset
         Dim rec_part As ADODB.Recordset
-        Dim rele As ADODB.Recordset
         Try
             rele2.Open(sql_param(dbs, "select * from particiones where cuenta_mst = ? and num_part = ?", cuenta, num_part), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If Not rele2.EOF Then
@@ -89,17 +88,11 @@ Partial Module Module2
     ''' it in temporales.
     ''' </summary>
     Public Function event_call(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal us_zn As String, ByVal canal As String, ByVal receptor As String, ByVal linea As String) As Boolean
-        Dim cont, part, part_2, test, estacion As String
+        Dim estacion As String
         Dim rele2 As New ADODB.Recordset
         Dim rele_est As ADODB.Recordset
         Dim rele_des As New ADODB.Recordset
-        Dim rele As ADODB.Recordset
-        Dim rele3 As ADODB.Recordset
-        Dim vein As ADODB.Recordset
-        Dim co_s As ADODB.Connection
         Dim rele_part As New ADODB.Recordset
-        Dim autot As ADODB.Recordset
-        Dim rec_test As ADODB.Recordset
         Dim test_bool As Integer
 
         Try
@@ -255,7 +248,6 @@ Partial Module Module2
         Dim schemaq As String
         Dim recs As ADODB.Recordset = Nothing
         Dim listing As String
-        Dim erre As String
         Dim reconecta As Boolean = False
         Dim fecha_back As String = Format(fecha_d, "dd/MM/yyyy")
         Dim hora_back As String = Format(hora_d, "HH:mm:ss")

@@ -203,7 +203,6 @@ Partial Module control
         Dim hora_dif As String
         Dim tiemp_est As String
         Dim resta_hora_inicio_procesado As String
-        Dim fecha_procesada As Date
         Try
             Do While True
                 rs_part = New ADODB.Recordset
