@@ -265,8 +265,8 @@ Partial Module control
             busca_falto_dlg_array(6) = prioridad
             busca_falto_dlg_array(7) = num_part
 
-            threa_busca_falto_dlg = New Thread(AddressOf busca_falto_dlg)
-            threa_busca_falto_dlg.Start(busca_falto_dlg_array.Clone())
+            thread_busca_falto_dlg = New Thread(AddressOf busca_falto_dlg)
+            thread_busca_falto_dlg.Start(busca_falto_dlg_array.Clone())
             End SyncLock
 
         Catch ex_thread As Exception

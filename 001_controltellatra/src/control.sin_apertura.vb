@@ -3,7 +3,7 @@ Partial Module control
 
     Private Function sin_apertura(ByVal cuenta As String, ByVal particion As String, ByVal nom_cuenta As String, ByVal num_part As String, ByVal hora_ap As Date, ByVal hora_ci As Date, ByVal aper_1 As Integer, ByVal cier_1 As Integer, ByVal hora_ap_ext As Date, ByVal hora_ci_ext As Date, ByVal feriado As Boolean) As Boolean
         Dim Rs_1, Rs_2 As ADODB.Recordset
-        Dim Rs_fecha As Date = #12:00:00 AM#
+        Dim fecha_apertura As Date = #12:00:00 AM#
         Dim hora_act As Date
         Dim hora_ap_corta, hora_ci_corta As Date
         Dim hora_ci_ext_corta As Date
@@ -42,7 +42,7 @@ Partial Module control
                     If Rs_1.EOF = False Then
 
 
-                        Rs_fecha = FormatDateTime(CDate(Rs_1("fecha").Value.ToString()), DateFormat.ShortDate)
+                        fecha_apertura = FormatDateTime(CDate(Rs_1("fecha").Value.ToString()), DateFormat.ShortDate)
 
                         If Val(Rs_1("apertura").Value.ToString()) = 0 Then
                             Rs_2 = New ADODB.Recordset

@@ -7,7 +7,7 @@ Partial Module control
     Friend thread_busca_falla As Thread
     Friend thread_inactividad As Thread
     Friend thread_elim_ap_cie As Thread
-    Private threa_busca_falto_dlg As Thread
+    Private thread_busca_falto_dlg As Thread
     Private busca_falto_dlg_array(8) As String
 
     ''' <summary>
