@@ -149,7 +149,6 @@ Module Receiber_SIA_Ixdalin
                 Dim returnData As String
                 Dim remoto As String
                 remoto = RemoteIpEndPoint.Address.ToString
-                Dim bits_return As New BitArray(receiveBytes)
                 ' ASCII decoding turns bytes above 127 into "?".
                 returnData = Encoding.ASCII.GetString(receiveBytes)
 
@@ -194,7 +193,6 @@ Module Receiber_SIA_Ixdalin
                     Dim dataToSend() As Byte
 
                     IpDestino = Net.IPAddress.Parse(remoto)
-                    dataToSend = New Byte() {}
 
                     Dim Response, str_crc, str_longitud As String
 

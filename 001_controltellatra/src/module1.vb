@@ -172,7 +172,6 @@ Module Module1
         Try
             Existe_acc = False
             Dim Rd As Recordset, Lista() As String, n As Integer
-            Rd = New Recordset
             Rd = dbs_his_dat.OpenSchema(SchemaEnum.adSchemaTables)
             If Not Rd.EOF Then
                 ' adClipString joins the fields of each schema row with tabs. Each piece is then

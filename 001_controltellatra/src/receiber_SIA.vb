@@ -112,8 +112,6 @@ Module receiber_SIA
     ''' new thread. If that thread cannot be started, the listener is restarted.
     ''' </summary>
     Private Sub handleServerIncomingData(ByVal Sock As Integer, ByRef Data As String)
-        Dim tram As Object
-        tram = ""
 
         If Data.Length > 0 Then
 

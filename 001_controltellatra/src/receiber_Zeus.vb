@@ -62,8 +62,6 @@ Module receiber_zeus
 
     Private Sub handleServerIncomingData(ByVal Sock As Integer, ByRef Data As String)
 
-        Dim tram_ack As Object = ""
-
         If Data.Length > 0 Then
             Try
                 ' Sock travels as a string in this array and is turned back into a number in
@@ -134,7 +132,6 @@ Module receiber_zeus
 
     Private Sub procesa_evento(ByVal valores As Object)
         Dim tram As String = ""
-        Dim trama As Object = ""
         Dim tram_dat_zeus As String
         Try
             If Len(valores) > 0 Then
