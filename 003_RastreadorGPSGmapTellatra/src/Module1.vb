@@ -15,9 +15,9 @@ Module Module1
     ''' Reads server, port, user and password from the current row of server_rst, which must be open
     ''' and on a row. On failure it shows the error and returns False.
     ''' </summary>
-    Public Function carga_db(conecction As ADODB.Connection, db_file As String) As Boolean
+    Public Function carga_db(connection As ADODB.Connection, db_file As String) As Boolean
         Try
-            conecction.Open("Driver={mysql odbc 5.1 driver}; Server=" & server_rst!campo_srv & "; PORT=" & server_rst!campo_port & "; Database=" & db_file & "; UID=" & server_rst!campo_usr & "; PWD=" & server_rst!campo_psw)
+            connection.Open("Driver={mysql odbc 5.1 driver}; Server=" & server_rst!campo_srv & "; PORT=" & server_rst!campo_port & "; Database=" & db_file & "; UID=" & server_rst!campo_usr & "; PWD=" & server_rst!campo_psw)
             Return True
         Catch ex As Exception
             carga_db = False
