@@ -37,7 +37,6 @@ Module Module1
 
         Try
 
-            RD = New ADODB.Recordset
             RD = dbs_his_dat.OpenSchema(SchemaEnum.adSchemaTables)
             If RD.EOF = False Then
                 SetStr = Split(RD.GetString(), vbTab)
@@ -102,13 +101,11 @@ Module Module1
     End Function
     Public Function obten_cta(texto As String) As String
         Try
-            Dim cuenta As String
             Dim obten_cta1 As Integer
             obten_cta1 = InStr(texto, "|")
             ' With no "|", InStr returns 0 and the first four characters are taken. "X|1234(AB)"
             ' gives "1234".
-            cuenta = Mid(texto, obten_cta1 + 1, 4)
-            obten_cta = cuenta
+            obten_cta = Mid(texto, obten_cta1 + 1, 4)
         Catch ex As Exception
             Err.Clear()
         End Try
@@ -117,7 +114,6 @@ Module Module1
         Try
 
 
-            Dim id_disp As String
             Dim obten_id_1 As Integer
             Dim obten_id_2 As Integer
             Dim obten_id_3 As Integer
@@ -126,8 +122,7 @@ Module Module1
             obten_id_3 = InStr(obten_id_1, texto, ")")
             ' For "X|1234(AB)", "|" is at 2, "(" at 7 and ")" at 10, so Mid(texto, 8, 2) gives
             ' "AB". A missing "|" or ")" raises an error and the function returns Nothing.
-            id_disp = Mid(texto, obten_id_2 + 1, obten_id_3 - (obten_id_2 + 1))
-            obten_id_disp = id_disp
+            obten_id_disp = Mid(texto, obten_id_2 + 1, obten_id_3 - (obten_id_2 + 1))
         Catch ex As Exception
             Err.Clear()
         End Try
