@@ -101,11 +101,11 @@ Module Module1
     End Function
     Public Function obten_cta(texto As String) As String
         Try
-            Dim obten_cta1 As Integer
-            obten_cta1 = InStr(texto, "|")
+            Dim pos_barra As Integer
+            pos_barra = InStr(texto, "|")
             ' With no "|", InStr returns 0 and the first four characters are taken. "X|1234(AB)"
             ' gives "1234".
-            obten_cta = Mid(texto, obten_cta1 + 1, 4)
+            obten_cta = Mid(texto, pos_barra + 1, 4)
         Catch ex As Exception
             Err.Clear()
         End Try
@@ -114,15 +114,15 @@ Module Module1
         Try
 
 
-            Dim obten_id_1 As Integer
-            Dim obten_id_2 As Integer
-            Dim obten_id_3 As Integer
-            obten_id_1 = InStr(texto, "|")
-            obten_id_2 = InStr(obten_id_1, texto, "(")
-            obten_id_3 = InStr(obten_id_1, texto, ")")
+            Dim pos_barra As Integer
+            Dim pos_abre As Integer
+            Dim pos_cierra As Integer
+            pos_barra = InStr(texto, "|")
+            pos_abre = InStr(pos_barra, texto, "(")
+            pos_cierra = InStr(pos_barra, texto, ")")
             ' For "X|1234(AB)", "|" is at 2, "(" at 7 and ")" at 10, so Mid(texto, 8, 2) gives
             ' "AB". A missing "|" or ")" raises an error and the function returns Nothing.
-            obten_id_disp = Mid(texto, obten_id_2 + 1, obten_id_3 - (obten_id_2 + 1))
+            obten_id_disp = Mid(texto, pos_abre + 1, pos_cierra - (pos_abre + 1))
         Catch ex As Exception
             Err.Clear()
         End Try
