@@ -8,7 +8,7 @@ Public Class Frm_cuentas
 
 
     Private Sub Frm_cuentas_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        lengua.gj_frm_cuentas()
+        lengua.lgj_frm_cuentas()
 
         rst_accesoweb = New ADODB.Recordset
         rst_accesoweb.Open("select * from accesso_php", dbs, 2, 1)

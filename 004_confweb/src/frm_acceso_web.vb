@@ -251,7 +251,7 @@ Public Class frm_acceso_web
     End Sub
 
 
-    Private Sub frm_correos_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Private Sub frm_acceso_web_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         rst_web = Nothing
         rst_tipos = Nothing
         rst_tipos_sms = Nothing

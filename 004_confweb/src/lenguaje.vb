@@ -20,7 +20,7 @@ Public Class lenguaje
             Frm_pri.ColumnHeader10.Text = "Comments"
         End If
     End Sub
-    Sub gj_frm_cuentas()
+    Sub lgj_frm_cuentas()
         If idioma = "English" Then
             Frm_cuentas.Text = "Web Access Accounts"
             Frm_cuentas.SalirToolStripMenuItem.Text = "Exit"
