@@ -4,7 +4,7 @@ Public Class frm_acceso_web
 
     Dim rst_web As New ADODB.Recordset
     Dim rst_tipos As New ADODB.Recordset
-    Dim rst_tipos_sms As New ADODB.Recordset
+    Dim rst_web_tipo As New ADODB.Recordset
     ''' <summary>
     ''' Label1 keeps the user id that every later query filters on; Label2 only shows the name.
     ''' </summary>
@@ -171,11 +171,11 @@ Public Class frm_acceso_web
                             If Me.ListView2.Items.Item(e.Index).Checked = False Then
 
                                 'agregar tipo
-                                rst_tipos_sms = New ADODB.Recordset
+                                rst_web_tipo = New ADODB.Recordset
                                 ' The lookup comes before the insert so that ticking a category
                                 ' that is already stored does not add a second row.
-                                rst_tipos_sms.Open(crear_comando("select * from web_tipo where cuenta_mst = ? and id_usr = ? and tipo = ?", Me.ListView1.FocusedItem.Text, Me.Label1.Text, Me.ListView2.Items.Item(e.Index).Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
-                                If rst_tipos_sms.EOF Then
+                                rst_web_tipo.Open(crear_comando("select * from web_tipo where cuenta_mst = ? and id_usr = ? and tipo = ?", Me.ListView1.FocusedItem.Text, Me.Label1.Text, Me.ListView2.Items.Item(e.Index).Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+                                If rst_web_tipo.EOF Then
                                     crear_comando("insert into web_tipo(id_usr,cuenta_mst,tipo) values (?,?,?)", Me.Label1.Text, Me.ListView1.FocusedItem.Text, Me.ListView2.Items.Item(e.Index).Text).Execute()
 
                                 End If
@@ -207,13 +207,13 @@ Public Class frm_acceso_web
             End If
         End If
     End Sub
-    Private Sub actualiza_lv2(ByVal cuenta As String, ByVal id_sms As Long)
+    Private Sub actualiza_lv2(ByVal id_usr As String, ByVal id_web_conf As Long)
         Try
 
-            rst_tipos_sms = New ADODB.Recordset
+            rst_web_tipo = New ADODB.Recordset
             ' Every category is listed, and only the ones granted to the focused account for this
             ' user get ticked.
-            rst_tipos_sms.Open(crear_comando("select * from web_tipo where cuenta_mst = ? and id_usr = ?", Me.ListView1.FocusedItem.Text, Me.Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
+            rst_web_tipo.Open(crear_comando("select * from web_tipo where cuenta_mst = ? and id_usr = ?", Me.ListView1.FocusedItem.Text, Me.Label1.Text), , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             Me.ListView2.Items.Clear()
             rst_tipos = New ADODB.Recordset
             rst_tipos.Open("select * from tipos  order by nombre asc", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -223,23 +223,23 @@ Public Class frm_acceso_web
 
                 ' Requery rewinds the granted rows for each category, so the work is categories
                 ' times granted rows.
-                rst_tipos_sms.Requery()
-                Do While rst_tipos_sms.EOF = False
-                    If rst_tipos_sms.Fields("tipo").Value.ToString = rst_tipos.Fields("nombre").Value.ToString Then
+                rst_web_tipo.Requery()
+                Do While rst_web_tipo.EOF = False
+                    If rst_web_tipo.Fields("tipo").Value.ToString = rst_tipos.Fields("nombre").Value.ToString Then
                         ' Setting Checked from code raises ItemCheck too. The flag makes that one
                         ' event skip the database. The handler then resets it to 0, so each
                         ' assignment silences exactly one event.
                         val_check = 1
                         item.Checked = True
                     End If
-                    rst_tipos_sms.MoveNext()
+                    rst_web_tipo.MoveNext()
                 Loop
                 item = Nothing
 
                 rst_tipos.MoveNext()
             Loop
             rst_tipos.Close()
-            rst_tipos_sms.Close()
+            rst_web_tipo.Close()
         Catch ex As Exception
             MsgBox(ex.Message)
             Err.Clear()
@@ -254,7 +254,7 @@ Public Class frm_acceso_web
     Private Sub frm_acceso_web_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
         rst_web = Nothing
         rst_tipos = Nothing
-        rst_tipos_sms = Nothing
+        rst_web_tipo = Nothing
     End Sub
 
     Private Sub TextBox1_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged
