@@ -11,7 +11,7 @@ Public Class Frm_cuentas
         lengua.lgj_frm_cuentas()
 
         rst_accesoweb = New ADODB.Recordset
-        rst_accesoweb.Open("select * from accesso_php", dbs, 2, 1)
+        rst_accesoweb.Open("select * from accesso_php", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         actualiza_lv1()
     End Sub
 

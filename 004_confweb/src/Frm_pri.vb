@@ -5,7 +5,7 @@ Public Class Frm_pri
             Dim base_datos As String = Environ("appdata") & "\tellatra\server.dll"
             serv_cn = New ADODB.Connection
             serv_cn.Open("Provider = Microsoft.Jet.OLEDB.4.0; data source=" & base_datos & ";Jet OLEDB:Database Password=YOUR_DB_PASSWORD")
-            server_rst.Open("select * from serv_com", serv_cn, 2, 3)
+            server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             ' If lenguaje is null or empty, idioma keeps whatever value it already had.
             If Not IsDBNull(server_rst.Fields("lenguaje").Value) Then
                 If server_rst.Fields("lenguaje").Value.ToString <> "" Then
@@ -61,7 +61,7 @@ Public Class Frm_pri
         Dim idu_acclis As Long
         ListView1.Items.Clear()
         Try
-            rst_look_acclist.Open("select * from accesso_php", dbs, 2, 1)
+            rst_look_acclist.Open("select * from accesso_php", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             While Not rst_look_acclist.EOF
                 idu_acclis = rst_look_acclist.Fields("id").Value
                 ' Placeholder rows are deleted here rather than listed, whatever their other
