@@ -86,7 +86,7 @@ Public Class Frm_cuentas
         Try
             If ListView1.Items.Count > 0 AndAlso ListView1.SelectedItems.Count > 0 Then
                 If idioma = "English" Then
-                    If e.ClickedItem.Text.ToString = "Delete Register" Then
+                    If e.ClickedItem.Text = "Delete Register" Then
 
                         r = MsgBox("You Want to Delete Register", MsgBoxStyle.YesNo, "Delete Register")
                         If r = vbYes Then
@@ -94,7 +94,7 @@ Public Class Frm_cuentas
                         End If
                     End If
                 Else
-                    If e.ClickedItem.Text.ToString = "Eliminar Registro" Then
+                    If e.ClickedItem.Text = "Eliminar Registro" Then
                         r = MsgBox("Desdea Borrar el Registro", MsgBoxStyle.YesNo, "Eliminar Registro")
                         If r = vbYes Then
                             borrar_registro(ListView1.FocusedItem.Text)
