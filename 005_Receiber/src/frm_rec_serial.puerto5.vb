@@ -71,7 +71,7 @@ edwin5:
                             ' port, even when the frame was rejected.
                             contador_serial5 = 0
                         End If
-                    Catch ex2 As Exception
+                    Catch ex As Exception
                         ' A frame not stored is not acknowledged, so the panel sends it again.
                         errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
                         Err.Clear()
@@ -110,7 +110,7 @@ fbi_5:
                             End If
                             contador_serial5 = 0
                         End If
-                    Catch ex9 As Exception
+                    Catch ex As Exception
                         Err.Clear()
                         conf_puerto5()
                     End Try
@@ -142,7 +142,7 @@ edwin5_d65005:
                             SerialPort5.Write(Chr(6))
                             contador_serial5 = 0
                         End If
-                    Catch ex10 As Exception
+                    Catch ex As Exception
                         errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
                         Err.Clear()
                         conf_puerto5()
@@ -200,7 +200,7 @@ sia_5:
                             SerialPort5.Write(trama_sia1(data5))
                             contador_serial5 = 0
                         End If
-                    Catch ex13 As Exception
+                    Catch ex As Exception
                         errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
                         Err.Clear()
                         conf_puerto5()
@@ -232,7 +232,7 @@ ademco_5:
                             SerialPort5.Write(Chr(6))
                             contador_serial5 = 0
                         End If
-                    Catch ex14 As Exception
+                    Catch ex As Exception
                         errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
                         Err.Clear()
                         conf_puerto5()
@@ -243,21 +243,21 @@ ademco_5:
                         If SerialPort5.BytesToRead() > 0 Then
                             data5 = ""
                             'Chiede n caratteri in attesa di ricevere il carattere 13
-                            Dim byte_565 As String
+                            Dim caracter As String
                             Do Until False
                                 For int_inc = 1 To 21
                                     ' Double quotes become '*' and single quotes and '{' are
                                     ' dropped as each character is read, so this profile stores no
                                     ' quote characters at all.
-                                    byte_565 = Chr(SerialPort5.ReadChar())
-                                    If byte_565 = Chr(34) Then
-                                        byte_565 = "*"
-                                    ElseIf byte_565 = Chr(39) Then
-                                        byte_565 = ""
-                                    ElseIf byte_565 = Chr(123) Then
-                                        byte_565 = ""
+                                    caracter = Chr(SerialPort5.ReadChar())
+                                    If caracter = Chr(34) Then
+                                        caracter = "*"
+                                    ElseIf caracter = Chr(39) Then
+                                        caracter = ""
+                                    ElseIf caracter = Chr(123) Then
+                                        caracter = ""
                                     End If
-                                    data5 = data5 & byte_565
+                                    data5 = data5 & caracter
                                     'Si  fermato sul CR
                                     If InStr(data5, Chr(13)) > 0 Then Exit For
                                     If Len(data5) > 500 Then GoTo silent_5
@@ -292,7 +292,7 @@ silent_5:
                             SerialPort5.Write(Chr(6))
                             contador_serial5 = 0
                         End If
-                    Catch ex14 As Exception
+                    Catch ex As Exception
                         errors_log(Err.Description.ToString, "Receiber - frm_rec_serial - Serial_port5_Datareceibed")
                         Err.Clear()
                         conf_puerto5()

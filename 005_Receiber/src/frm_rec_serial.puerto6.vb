@@ -9,7 +9,7 @@ Partial Public Class frm_rec_serial
 
     Private Sub SerialPort6_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort6.DataReceived
         Try
-            Dim trama6, code_r6 As String
+            Dim trama6, caracter As String
             Dim i As Integer
 
             ' The pause lets more of the frame reach the buffer before reading starts, so one
@@ -224,17 +224,17 @@ porfa:
                                 trama6 = ""
                                 Do
                                     For i = 1 To 21
-                                        code_r6 = Chr(SerialPort6.ReadChar)
+                                        caracter = Chr(SerialPort6.ReadChar)
                                         ' A double quote becomes "*", and apostrophes and "{" are
                                         ' dropped before the character is added to the frame.
-                                        If code_r6 = Chr(34) Then
-                                            code_r6 = "*"
-                                        ElseIf code_r6 = Chr(39) Then
-                                            code_r6 = ""
-                                        ElseIf code_r6 = Chr(123) Then
-                                            code_r6 = ""
+                                        If caracter = Chr(34) Then
+                                            caracter = "*"
+                                        ElseIf caracter = Chr(39) Then
+                                            caracter = ""
+                                        ElseIf caracter = Chr(123) Then
+                                            caracter = ""
                                         End If
-                                        trama6 = trama6 & code_r6
+                                        trama6 = trama6 & caracter
                                         If InStr(trama6, Chr(13)) > 0 Then Exit For
                                         If Len(trama6) > 500 Then
                                             GoTo porfa5
@@ -309,25 +309,24 @@ porfa5:
     ''' </summary>
     Private Function heart_b(ByVal code1) As Boolean
 
-        Dim cod_r12 As String
+        Dim trama As String
         Dim Numero2 As Integer
         Dim Numero1 As Integer = 0
-        cod_r12 = ""
-        cod_r12 = code1
+        trama = code1
 
-        If InStr(cod_r12, "*") <> 0 Then
-            Numero1 = InStr(cod_r12, "*")
+        If InStr(trama, "*") <> 0 Then
+            Numero1 = InStr(trama, "*")
             Numero2 = Numero1 + 10
             Do
-                If Mid(cod_r12, Numero1 + 1, 4) = "0000" And Numero1 = Numero2 Then
+                If Mid(trama, Numero1 + 1, 4) = "0000" And Numero1 = Numero2 Then
                     heart_b = True
                     Exit Function
                 End If
                 Numero1 = Numero1 + 1
                 ' Each new search starts one character after the previous star, so the loop always
                 ' moves forward and ends.
-                If InStr(Numero1, cod_r12, "*") = 0 Then Exit Do
-                Numero1 = InStr(Numero1, cod_r12, "*")
+                If InStr(Numero1, trama, "*") = 0 Then Exit Do
+                Numero1 = InStr(Numero1, trama, "*")
             Loop
             heart_b = False
         End If

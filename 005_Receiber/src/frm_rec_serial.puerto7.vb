@@ -53,10 +53,10 @@ Partial Public Class frm_rec_serial
                                     If InStr(trama, Chr(20)) > 0 Then Exit For
                                     ' Text longer than 500 characters stops the read, and the text
                                     ' so far still goes to validation.
-                                    If Len(trama) > 500 Then GoTo 15
+                                    If Len(trama) > 500 Then GoTo surgard_7
                                 Next i
                             Loop Until InStr(trama, Chr(20)) > 0
-15:
+surgard_7:
 
                             If valida_code(trama) = True Then
                                 ' Type codes written per format: 1 surgard, 3 fbi, 5 d6500, 7 SIA,
@@ -64,7 +64,7 @@ Partial Public Class frm_rec_serial
                                 inserta_trama_serial7(trama, 1)
                                 ' The display is updated on its own thread, so this handler does
                                 ' not wait for it.
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.Escribe_lb_SERIAL)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(trama)
                             End If
                             ' The surgard acknowledgement is sent whether or not the message
@@ -93,14 +93,14 @@ Partial Public Class frm_rec_serial
                                 For i = 1 To 21
                                     trama = trama & Chr(SerialPort7.ReadChar)
                                     If InStr(trama, Chr(13)) > 0 Then Exit For
-                                    If Len(trama) > 500 Then GoTo 16
+                                    If Len(trama) > 500 Then GoTo fbi_7
                                 Next i
                             Loop Until InStr(trama, Chr(13)) > 0
-16:
+fbi_7:
 
                             If valida_code(trama) = True Then
                                 inserta_trama_serial7(trama, 3)
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.Escribe_lb_SERIAL)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(trama)
                             End If
                             ' This branch never sends an acknowledgement, even inside its
@@ -124,14 +124,14 @@ Partial Public Class frm_rec_serial
                                 For i = 1 To 21
                                     trama = trama & Chr(SerialPort7.ReadChar)
                                     If InStr(trama, Chr(20)) > 0 Then Exit For
-                                    If Len(trama) > 500 Then GoTo 17
+                                    If Len(trama) > 500 Then GoTo d6500_7
                                 Next i
                             Loop Until InStr(trama, Chr(20)) > 0
-17:
+d6500_7:
 
                             If valida_code(trama) = True Then
                                 inserta_trama_serial7(trama, 5)
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.Escribe_lb_SERIAL)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(trama)
                                 ' d6500 is acknowledged only when the message validates.
                                 SerialPort7.Write(Chr(6))
@@ -158,7 +158,7 @@ Partial Public Class frm_rec_serial
                                     trama = trama & Chr(SerialPort7.ReadChar)
                                     ' SIA messages end with Chr(19) instead of Chr(20) or Chr(13).
                                     If InStr(trama, Chr(19)) > 0 Then Exit For
-                                    If Len(trama) > 500 Then GoTo 18
+                                    If Len(trama) > 500 Then GoTo sia_7
                                 Next i
                             Loop Until InStr(trama, Chr(19)) > 0
                             ' A message recognised by trama_sia gets the reply from trama_sia1. It
@@ -173,11 +173,11 @@ Partial Public Class frm_rec_serial
                                 If contador > 10 Then dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" & "@" & "','" & 7 & "','" & "S7" & "')") : contador = 0
                                 Exit Sub
                             End If
-18:
+sia_7:
 
                             If valida_code(trama) = True Then
                                 inserta_trama_serial7(trama, 7)
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.Escribe_lb_SERIAL)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(trama)
 
                             End If
@@ -204,13 +204,13 @@ Partial Public Class frm_rec_serial
                                 For i = 1 To 21
                                     trama = trama & Chr(SerialPort7.ReadChar)
                                     If InStr(trama, Chr(13)) > 0 Then Exit For
-                                    If Len(trama) > 500 Then GoTo 19
+                                    If Len(trama) > 500 Then GoTo ademco_7
                                 Next i
                             Loop Until InStr(trama, Chr(13)) > 0
-19:
+ademco_7:
                             If valida_code(trama) = True Then
                                 inserta_trama_serial7(trama, 2)
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.Escribe_lb_SERIAL)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(trama)
 
                             End If
@@ -245,7 +245,7 @@ Partial Public Class frm_rec_serial
                                     End If
                                     trama = trama & letra
                                     If InStr(trama, Chr(13)) > 0 Then Exit For
-                                    If Len(trama) > 500 Then GoTo 20
+                                    If Len(trama) > 500 Then GoTo silent_7
                                 Next i
                             Loop Until InStr(trama, Chr(13)) > 0
                             If heart_b(trama) Then
@@ -256,10 +256,10 @@ Partial Public Class frm_rec_serial
                                 If contador > 10 Then dbs.Execute("insert into receiber_serial (trama,tipo,canal) values ('" & "@" & "','" & 4 & "','" & "S7" & "')") : contador = 0
                                 Exit Sub
                             End If
-20:
+silent_7:
                             If valida_code(trama) = True Then
                                 inserta_trama_serial7(trama, 4)
-                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.Escribe_lb_SERIAL)
+                                thread_escribe_lb_SERIAL = New Threading.Thread(AddressOf Me.escribe_lb_SERIAL)
                                 thread_escribe_lb_SERIAL.Start(trama)
                             End If
                             SerialPort7.Write(Chr(6))
