@@ -259,9 +259,8 @@ Module Module1
     ''' </summary>
     Public Function cuenta_deshabilita(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal us_zn As String, ByVal canal As String, ByVal receptor As String, ByVal linea As String) As Boolean
         rst_ctadesh = New ADODB.Recordset
-        ' The Command already carries its connection, so the connection argument is left empty. 2
-        ' and 1 are adOpenDynamic and adLockReadOnly.
-        rst_ctadesh.Open(comando_sql(dbs, "select * from deshabilitada where cuenta_mst = ?", cuenta), , 2, 1)
+        ' The Command already carries its connection, so the connection argument is left empty.
+        rst_ctadesh.Open(comando_sql(dbs, "select * from deshabilitada where cuenta_mst = ?", cuenta), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
         If rst_ctadesh.EOF = False Then
             Call cuenta_desh(cuenta, num_part, codigo, us_zn, canal, receptor, linea)
             rst_ctadesh.Close()
@@ -282,7 +281,7 @@ Module Module1
     Private Function cuenta_desh(ByVal cuenta As String, ByVal num_part As String, ByVal codigo As String, ByVal us_zn As String, ByVal canal As String, ByVal receptor As String, ByVal linea As String) As Boolean
         Dim rst_cta_deshabilitada As New ADODB.Recordset
         Try
-            rst_cta_deshabilitada.Open(comando_sql(dbs, "select * from particiones where cuenta_mst = ? and num_part = ?", cuenta, num_part), , 2, 1)
+            rst_cta_deshabilitada.Open(comando_sql(dbs, "select * from particiones where cuenta_mst = ? and num_part = ?", cuenta, num_part), , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_cta_deshabilitada.EOF = False Then
                 If idioma = "English" Then
                     If hist_dat(cuenta, num_part, codigo, "ACCOUNT DISABLED", "9", "ACCOUNT DISABLED", rst_cta_deshabilitada.Fields("nom_cuenta").Value.ToString, rst_cta_deshabilitada.Fields("particion").Value.ToString, TimeOfDay, _
@@ -480,7 +479,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE IP 1 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -489,10 +488,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    ' The second argument receives the records-affected count; 1 is adCmdText.
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE IP 1 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE IP 1 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION IP 1" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION IP 1" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -513,7 +511,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE INTERNET RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -522,9 +520,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE INTERNET RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE INTERNET RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION INTERNET" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION INTERNET" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
 
                 End If
             End If
@@ -547,7 +545,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE SERIES 1 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -556,9 +554,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 1 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 1 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 1" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 1" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -583,7 +581,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE SERIES 2 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -592,9 +590,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 2 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 2 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 2" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 2" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -616,7 +614,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE SERIES 3 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -625,9 +623,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 3 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 3 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 3" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 3" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -649,7 +647,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE SERIES 4 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -658,9 +656,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 4 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 4 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 4" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 4" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -682,7 +680,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE SERIES 5 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -691,9 +689,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 5 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 5 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 5" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 5" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -716,7 +714,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE SERIES 6 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -725,9 +723,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 6 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 6 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 6" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 6" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -749,7 +747,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE SERIES 7 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -758,9 +756,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 7 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 7 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 7" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 7" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -782,7 +780,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE SERIES 8 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -791,9 +789,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 8 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE SERIES 8 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 8" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION SERIAL 8" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -815,7 +813,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE GPRS RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -824,9 +822,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE GPRS RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE GPRS RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION GPRS" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION GPRS" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -847,7 +845,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE IP 2 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -856,9 +854,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE IP 2 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE IP 2 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION IP 2" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION IP 2" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -880,7 +878,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE IP 3 RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -889,9 +887,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE IP 3 RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE IP 3 RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION IP 3" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION IP 3" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -912,7 +910,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "','" & "FAILURE RISCO RECEPTION PORT" & "',?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, rst_particiones.Fields("num_part").Value.ToString).Execute()
@@ -921,9 +919,9 @@ creadb:
                 End If
             Else
                 If idioma = "English" Then
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE RISCO RECEPTION PORT" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','MONITORING SYSTEM','RECEIVER','FAILURE RECEPTION PORT','" & "1" & "','FPRI" & "','FAILURE RISCO RECEPTION PORT" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 Else
-                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION RISCO" & "','001','0','','','01','000')", RecordTypeEnum.adSimpleRecord, 1)
+                    dbs.Execute("INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "','SISTEMA DE MONITOREO','RECEPTOR','FALLA DE PUERTO DE RECEPCION','" & "1" & "','FPRI" & "','FALLA DE PUERTO DE RECEPCION RISCO" & "','001','0','','','01','000')", , CommandTypeEnum.adCmdText)
                 End If
             End If
             rst_particiones.Close()
@@ -946,7 +944,7 @@ creadb:
         Try
 
 
-            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, 2, 1)
+            rst_particiones.Open("select * from particiones where cuenta_mst = '0000' and num_part = '001'", dbs, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockReadOnly)
             If rst_particiones.EOF = False Then
                 If idioma = "English" Then
                     comando_sql(dbs, "INSERT INTO temporales (fecha,hora,cuenta_mst,nom_cuenta,particion,tipo,prioridad,codigo,descripcion,num_part,color,estado,procedimiento,receptor,linea) VALUES('" & Format(Now, "dd/MM/yyyy") & "','" & Format(Now, "HH:mm:ss") & "','" & "0000" & "',?,?,'" & "FAILURE RECEPTION PORT" & "','" & "1" & "','" & "FPRI" & "',?,?,'0','','','01','000')", rst_particiones.Fields("nom_cuenta").Value.ToString, rst_particiones.Fields("particion").Value.ToString, "FAILURE " & puerto & " RECEPTION PORT", rst_particiones.Fields("num_part").Value.ToString).Execute()
