@@ -226,7 +226,6 @@ Module Module1
     Public Function Existe(ByVal dbs_his_dat As ADODB.Connection, ByVal La_Tabla As String) As Boolean
         Try
             Dim RsSchema As ADODB.Recordset, i As Integer, ArrSchema() As String
-            RsSchema = New ADODB.Recordset
             RsSchema = dbs_his_dat.OpenSchema(SchemaEnum.adSchemaTables)
 
             If Not RsSchema.EOF Then
@@ -382,7 +381,6 @@ creadb:
                 Call base_datver()
                 GoTo creadb
             End Try
-            opr = ""
             If idioma = "English" Then
                 opr = "Automatic Control System"
             Else
@@ -1004,10 +1002,8 @@ creadb:
     ''' </summary>
     Public Function valida_code(ByVal trama As String) As Boolean
         Dim counter As Integer
-        Dim Num1 As Integer
         Try
             For counter = 1 To trama.Length
-                Num1 = Asc(Mid(trama, counter, 1))
                 If Char.IsLetterOrDigit(Mid(trama, counter, 1)) = True Then
                 ElseIf Mid(trama, counter, 1) = Chr(34) Then
                 ElseIf Mid(trama, counter, 1) = "#" Then

@@ -281,7 +281,7 @@ silent_7:
             ' The error text is shown with the date and time on its own thread. It is also written
             ' to the error log.
             thread_escribe_lb_SERIAL.Start(FormatDateTime(Now, DateFormat.ShortDate) & " " & FormatDateTime(Now, DateFormat.LongTime) & " " & ex.Message)
-            errors_log(ex.Message.ToString, "Receiber - " & "frm_rec_serial" & " - " & "Serial_port7_Datareceibed")
+            errors_log(ex.Message, "Receiber - " & "frm_rec_serial" & " - " & "Serial_port7_Datareceibed")
             Err.Clear()
          End Try
     End Sub

@@ -274,7 +274,7 @@ valida_silent3:
             contador_serial3 += 1
             thread_escribe_lb_SERIAL = New System.Threading.Thread(AddressOf Me.escribe_lb_SERIAL)
             thread_escribe_lb_SERIAL.Start(FormatDateTime(Now, DateFormat.ShortDate) & " " & FormatDateTime(Now, DateFormat.LongTime) & " " & ex.Message)
-            errors_log(ex.Message.ToString, "Receiber - frm_rec_serial - Serial_port3_Datareceibed")
+            errors_log(ex.Message, "Receiber - frm_rec_serial - Serial_port3_Datareceibed")
 
             Err.Clear()
         End Try
