@@ -982,11 +982,11 @@ creadb:
             End If
 
             Dim Archivo As String = Environ("appdata") & "\tellatra\hst_receiber\" & canal & " - " & Format(Now, "ddMMyyyy") & ".txt"
-            Dim Lector As New StreamWriter(Archivo, True)
+            Dim Escritor As New StreamWriter(Archivo, True)
             ' The timestamp uses the short date and long time formats of the current culture, so
             ' its shape changes with machine settings.
-            Lector.WriteLine(FormatDateTime(Now, DateFormat.ShortDate) & " " & FormatDateTime(Now, DateFormat.LongTime) & " " & text)
-            Lector.Close()
+            Escritor.WriteLine(FormatDateTime(Now, DateFormat.ShortDate) & " " & FormatDateTime(Now, DateFormat.LongTime) & " " & text)
+            Escritor.Close()
             escribe_archivo = True
         Catch ex As Exception
             Err.Clear()
