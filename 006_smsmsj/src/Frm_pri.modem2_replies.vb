@@ -13,9 +13,9 @@ Partial Public Class Frm_pri
     Private Sub SerialPort2_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort2.DataReceived
         Dim mensage2 As String
         Dim val_err As Integer
-        Dim pi As Integer
+        Dim pos_err As Integer
         Dim val_err2 As Integer
-        Dim pi2 As Integer
+        Dim pos_err2 As Integer
         Try
 
             ' Counts every DataReceived event, including empty reads and reads that fail further
@@ -44,9 +44,9 @@ Partial Public Class Frm_pri
             mensage2 = Strings.Left(mensage2, InStrRev(mensage2, vbLf)).Trim()
             If InStr(mensage2, "+CME ERROR:") > 0 Then
 
-                ' InStr is 1-based. The search for ":" starts at the prefix itself, so pi is the
+                ' InStr is 1-based. The search for ":" starts at the prefix itself, so pos_err is the
                 ' colon that ends "+CME ERROR:", not an earlier colon elsewhere in the read.
-                pi = InStr(InStr(mensage2, "+CME ERROR:"), mensage2, ":")
+                pos_err = InStr(InStr(mensage2, "+CME ERROR:"), mensage2, ":")
 
                 ' Val reads the leading number from at most four characters after the colon and
                 ' skips spaces. For example, in "+CME ERROR: 772" the colon is character 11, so
@@ -55,7 +55,7 @@ Partial Public Class Frm_pri
                 ' worded error, gives 0 and therefore takes the code 0 branch below, which resets
                 ' the modem twice. Val returns a Double, which is narrowed to Integer on
                 ' assignment.
-                val_err = Val(Mid(mensage2, pi + 1, 4))
+                val_err = Val(Mid(mensage2, pos_err + 1, 4))
                 ' Only codes 0, 1, 13, 15, 22 and 30 call reset_modem; every other listed code is
                 ' only recorded and listed. A code missing from this chain writes no history row
                 ' and appears only through the raw list entry at the end.
@@ -285,15 +285,15 @@ Partial Public Class Frm_pri
             End If
 
             ' This is a separate If rather than an ElseIf, so a read that holds both prefixes is
-            ' handled by both blocks. pi2 is the colon that ends "+CMS ERROR:", so each block
+            ' handled by both blocks. pos_err2 is the colon that ends "+CMS ERROR:", so each block
             ' parses its own code.
             If InStr(mensage2, "+CMS ERROR:") > 0 Then
 
-                pi2 = InStr(InStr(mensage2, "+CMS ERROR:"), mensage2, ":")
+                pos_err2 = InStr(InStr(mensage2, "+CMS ERROR:"), mensage2, ":")
 
                 ' The +CMS codes handled here go up to 538, three digits, so with the leading
                 ' space they fit in the four characters Mid takes.
-                val_err2 = Val(Mid(mensage2, pi2 + 1, 4))
+                val_err2 = Val(Mid(mensage2, pos_err2 + 1, 4))
                 ' No +CMS code resets the modem; these branches only record and list. The history
                 ' text says "Red Celular" here instead of "Modem", which keeps the two code
                 ' families apart where their numbers overlap. For example, +CME 30 is logged as

@@ -15,13 +15,13 @@ Partial Public Class Frm_pri
     ''' </summary>
     Private Sub SerialPort4_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort4.DataReceived
         ' data_mdm2 holds the trimmed text of one read. Both blocks search it, and it is listed at
-        ' the end. The v1 and v2 pairs keep the colon position and the parsed code separately for
-        ' the CME and the CMS blocks.
+        ' the end. The pos_err/err_int and pos_err2/err_int2 pairs keep the colon position and the
+        ' parsed code separately for the CME and the CMS blocks.
         Dim data_mdm2 As String
-        Dim v1 As Integer
-        Dim v2 As Integer
-        Dim v1_cms As Integer
-        Dim v2_cms As Integer
+        Dim pos_err As Integer
+        Dim err_int As Integer
+        Dim pos_err2 As Integer
+        Dim err_int2 As Integer
         Try
 
             ' contador4 lives outside this method, so it keeps its count across events. It is the
@@ -53,7 +53,7 @@ Partial Public Class Frm_pri
             If InStr(data_mdm2, "+CME ERROR:") > 0 Then
                 ' The code is read after the colon of "+CME ERROR:": the search starts at the
                 ' prefix, so an earlier reply line with its own colon in the same read is passed.
-                v1 = InStr(InStr(data_mdm2, "+CME ERROR:"), data_mdm2, ":", CompareMethod.Binary)
+                pos_err = InStr(InStr(data_mdm2, "+CME ERROR:"), data_mdm2, ":", CompareMethod.Binary)
                 ' Four characters after the colon are handed to Val, and the result is converted
                 ' to Integer. For "+CME ERROR: 10" the colon is at position 11, so Mid(…, 12, 4)
                 ' gives " 10" and Val gives 10. Val drops the leading space and stops at the first
@@ -61,12 +61,12 @@ Partial Public Class Frm_pri
                 ' a trailing "OK". The window counts the space, so at most three digits are read,
                 ' and 772 is the widest code that fits. If the modem reports the error as words
                 ' instead of a number, Val returns 0, and the reply goes down the code 0 branch.
-                v2 = Val(Mid(data_mdm2, v1 + 1, 4))
+                err_int = Val(Mid(data_mdm2, pos_err + 1, 4))
                 ' A code with no matching Case writes no history row and no described list entry.
                 ' The reply still reaches the general list line at the end of the Try. To record a
                 ' new code, add its own Case, with the database text first and the list text
                 ' second.
-                Select Case v2
+                Select Case err_int
                     Case 0
                         ' The history row takes the modem label, the date as yyyy-MM-dd, the time
                         ' from FormatDateTime ShortTime, which is 24-hour hours and minutes with
@@ -277,17 +277,17 @@ Partial Public Class Frm_pri
             ' This check does not depend on the CME block above, and no Else joins them. If one
             ' read holds both prefixes, both blocks run, each with the code after its own prefix.
             If InStr(data_mdm2, "+CMS ERROR:") > 0 Then
-                v1_cms = InStr(InStr(data_mdm2, "+CMS ERROR:"), data_mdm2, ":", CompareMethod.Binary)
+                pos_err2 = InStr(InStr(data_mdm2, "+CMS ERROR:"), data_mdm2, ":", CompareMethod.Binary)
                 ' The parse is the same as in the CME block and has the same limits. The code must
                 ' follow the colon of the prefix, only three digits fit after the space, and
                 ' text that is not a number reads as 0. There is no Case 0 in the CMS table, so a
                 ' CMS reply with an unreadable code writes no history row.
-                v2_cms = Val(Mid(data_mdm2, v1_cms + 1, 4))
+                err_int2 = Val(Mid(data_mdm2, pos_err2 + 1, 4))
                 ' CME and CMS numbers are separate code spaces, and the same number means
                 ' something else in each table. For example, 10 is "SIM not inserted" in the CME
                 ' table and "Call bared" here. Moving a case between the two Select blocks changes
                 ' what gets recorded.
-                Select Case v2_cms
+                Select Case err_int2
                     Case 1
                         ' Network-side errors are stored with the description prefix "Error - Red
                         ' Celular -" so they can be told apart from the "Error - Modem -" rows
