@@ -271,14 +271,14 @@ Partial Public Class Frm_pri
     Private Sub puerto_2()
         Try
             While 1
-                Dim no_modem_config As String = ""
+                Dim num_sms As String = ""
                 Try
                     rst_sms_conf.Requery()
                     If Not rst_sms_conf.EOF Then
                         ' When conf_puerto2 returns False, the queue is not read and the "not
                         ' configured" line is added on every pass.
                         If conf_puerto2(rst_sms_conf) Then
-                            Dim ID_tiene As Double
+                            Dim id As Double
                             Dim cuenta As String
                             Dim nombre_cuenta As String
                             Dim part_cuenta As String
@@ -301,7 +301,7 @@ Partial Public Class Frm_pri
                                 ' id is read as text and converted to Double implicitly under
                                 ' Option Strict Off. The delete commands pass it as adDouble to
                                 ' match.
-                                ID_tiene = rst_sms_msj2.Fields("id").Value.ToString
+                                id = rst_sms_msj2.Fields("id").Value.ToString
 
                                 ' A row whose cuenta is "@" is the placeholder that an empty pass
                                 ' inserts. It is deleted, and the pass restarts without sending or
@@ -310,7 +310,7 @@ Partial Public Class Frm_pri
                                     Dim cmd_borrar_vacio As New ADODB.Command
                                     cmd_borrar_vacio.ActiveConnection = dbs
                                     cmd_borrar_vacio.CommandText = "delete from sms_msj_2 where id = ?"
-                                    cmd_borrar_vacio.Parameters.Append(cmd_borrar_vacio.CreateParameter("id", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, ID_tiene))
+                                    cmd_borrar_vacio.Parameters.Append(cmd_borrar_vacio.CreateParameter("id", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, id))
                                     cmd_borrar_vacio.Execute()
                                     rst_sms_msj2.Close()
                                     Continue While
@@ -337,7 +337,7 @@ Partial Public Class Frm_pri
                                 ' most once. A failed send is not retried, and the result of
                                 ' enviar_msg_2 is not checked.
                                 cmd_borrar.CommandText = "delete from sms_msj_2 where id = ?"
-                                cmd_borrar.Parameters.Append(cmd_borrar.CreateParameter("id", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, ID_tiene))
+                                cmd_borrar.Parameters.Append(cmd_borrar.CreateParameter("id", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, id))
                                 cmd_borrar.Execute()
 
                                 contador = 0
@@ -346,15 +346,15 @@ Partial Public Class Frm_pri
                                 ' empty number before " - ".
                                 If Not IsDBNull(rst_sms_msj2.Fields("num_sms1").Value) Then
                                     If rst_sms_msj2.Fields("num_sms1").Value.ToString <> "" Then
-                                        no_modem_config = rst_sms_msj2.Fields("num_sms1").Value.ToString
+                                        num_sms = rst_sms_msj2.Fields("num_sms1").Value.ToString
                                         enviar_msg_2(rst_sms_msj2.Fields("num_sms1").Value.ToString, valida_textbox(datos))
                                     End If
                                 End If
 
                                 ' History and list entries are written whether or not a message
                                 ' went out.
-                                carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), no_modem_config & " - " & datos)
-                                agrega_lb(Format(Now, "yyyy-MM-dd") & " " & FormatDateTime(Now, DateFormat.ShortTime) & " " & no_modem_config & " - " & datos, "Módem 2")
+                                carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), num_sms & " - " & datos)
+                                agrega_lb(Format(Now, "yyyy-MM-dd") & " " & FormatDateTime(Now, DateFormat.ShortTime) & " " & num_sms & " - " & datos, "Módem 2")
                             Else
                                 ' With an empty queue a placeholder row is inserted. The next pass
                                 ' finds and deletes it, so while idle the loop alternates insert
@@ -392,12 +392,12 @@ Partial Public Class Frm_pri
     Private Sub puerto_3()
         Try
             While 1
-                Dim no_modem_config As String = ""
+                Dim num_sms As String = ""
                 Try
                     rst_sms_conf.Requery()
                     If Not rst_sms_conf.EOF Then
                         If conf_puerto3(rst_sms_conf) Then
-                            Dim ID_tiene As Double
+                            Dim id As Double
                             Dim cuenta As String
                             Dim nombre_cuenta As String
                             Dim part_cuenta As String
@@ -415,7 +415,7 @@ Partial Public Class Frm_pri
 
                             If Not rst_sms_msj3.EOF Then
                                 rst_sms_msj3.MoveFirst()
-                                ID_tiene = rst_sms_msj3.Fields("id").Value.ToString
+                                id = rst_sms_msj3.Fields("id").Value.ToString
 
                                 ' The "@" placeholder is handled as in puerto_2: it is deleted,
                                 ' and the pass restarts without sending.
@@ -423,7 +423,7 @@ Partial Public Class Frm_pri
                                     Dim cmd_borrar_vacio As New ADODB.Command
                                     cmd_borrar_vacio.ActiveConnection = dbs
                                     cmd_borrar_vacio.CommandText = "delete from sms_msj_3 where id = ?"
-                                    cmd_borrar_vacio.Parameters.Append(cmd_borrar_vacio.CreateParameter("id", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, ID_tiene))
+                                    cmd_borrar_vacio.Parameters.Append(cmd_borrar_vacio.CreateParameter("id", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, id))
                                     cmd_borrar_vacio.Execute()
                                     rst_sms_msj3.Close()
                                     Continue While
@@ -445,19 +445,19 @@ Partial Public Class Frm_pri
                                 ' As in puerto_2, the row is deleted before the send, so a failed
                                 ' send is not retried.
                                 cmd_borrar.CommandText = "delete from sms_msj_3 where id = ?"
-                                cmd_borrar.Parameters.Append(cmd_borrar.CreateParameter("id", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, ID_tiene))
+                                cmd_borrar.Parameters.Append(cmd_borrar.CreateParameter("id", ADODB.DataTypeEnum.adDouble, ADODB.ParameterDirectionEnum.adParamInput, 0, id))
                                 cmd_borrar.Execute()
 
                                 contador = 0
                                 If Not IsDBNull(rst_sms_msj3.Fields("num_sms1").Value) Then
                                     If rst_sms_msj3.Fields("num_sms1").Value.ToString <> "" Then
-                                        no_modem_config = rst_sms_msj3.Fields("num_sms1").Value.ToString
+                                        num_sms = rst_sms_msj3.Fields("num_sms1").Value.ToString
                                         enviar_msg_3(rst_sms_msj3.Fields("num_sms1").Value.ToString, valida_textbox(datos))
                                     End If
                                 End If
 
-                                carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), no_modem_config & " - " & datos)
-                                agrega_lb(Format(Now, "yyyy-MM-dd") & " " & FormatDateTime(Now, DateFormat.ShortTime) & " " & no_modem_config & " - " & datos, "Módem 3")
+                                carga_hst_db("Módem 3", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, DateFormat.ShortTime), num_sms & " - " & datos)
+                                agrega_lb(Format(Now, "yyyy-MM-dd") & " " & FormatDateTime(Now, DateFormat.ShortTime) & " " & num_sms & " - " & datos, "Módem 3")
                             Else
                                 ' Same idle placeholder cycle as puerto_2, on sms_msj_3.
                                 dbs.Execute("insert into sms_msj_3(cuenta)values('@')")
