@@ -347,7 +347,7 @@ Partial Public Class Frm_pri
     Private Function enviar_msg_7(ByVal numero As String, ByVal txtSMS As String) As Boolean
         enviar_msg_7 = False
         ' SendSMS takes an array of recipients, so the single number is wrapped in one.
-        Dim punbbt() As String = {numero}
+        Dim numeros() As String = {numero}
         Dim MiAplicacion As JustRemotePhone.RemotePhoneService.Application = New JustRemotePhone.RemotePhoneService.Application("JustPhone")
         Try
             Dim IID As System.Guid
@@ -361,7 +361,7 @@ Partial Public Class Frm_pri
             While Now <= finishDateTime
                 System.Windows.Forms.Application.DoEvents()
             End While
-            MiAplicacion.Phone.SendSMS(punbbt, txtSMS, IID)
+            MiAplicacion.Phone.SendSMS(numeros, txtSMS, IID)
             MiAplicacion.BeginDisconnect()
             enviar_msg_7 = True
             PictureBox19.Image = My.Resources.verde_off

@@ -135,9 +135,9 @@ Partial Public Class Frm_pri
         Try
             ' The configuration database is a Jet file in the user's roaming application data
             ' folder.
-            Dim directorio_imagen As String = Environ("appdata") & "\tellatra\server.dll"
+            Dim base_datos As String = Environ("appdata") & "\tellatra\server.dll"
             serv_cn = New Connection
-            serv_cn.Open("Provider = Microsoft.Jet.OLEDB.4.0; data source=" & directorio_imagen & ";Jet OLEDB:Database Password=" & "DB_PASSWORD")
+            serv_cn.Open("Provider = Microsoft.Jet.OLEDB.4.0; data source=" & base_datos & ";Jet OLEDB:Database Password=" & "DB_PASSWORD")
             ' Cursor type 2 is dynamic and lock type 3 is optimistic, so this recordset can be
             ' updated.
             server_rst.Open("select * from serv_com", serv_cn, 2, 3)
