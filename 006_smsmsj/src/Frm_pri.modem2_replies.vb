@@ -73,14 +73,14 @@ Partial Public Class Frm_pri
                     agrega_lb(mensage2, "Phone failure - Módem 2")
                     ' Code 0 is the only code that calls reset_modem twice; the second call starts
                     ' as soon as the first returns.
-                    Call reset_modem(CInt(2))
-                    Call reset_modem(CInt(2))
+                    Call reset_modem(2)
+                    Call reset_modem(2)
 
 
                 ElseIf val_err = 1 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - No connection to phone")
                     agrega_lb(mensage2, "No connection to phone - Módem 2")
-                    Call reset_modem(CInt(2))
+                    Call reset_modem(2)
 
                 ElseIf val_err = 2 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error -Modem -  Phone adapter link reserved")
@@ -118,7 +118,7 @@ Partial Public Class Frm_pri
                 ElseIf val_err = 13 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - SIM failure")
                     agrega_lb(mensage2, "SIM failure - Módem 2")
-                    Call reset_modem(CInt(2))
+                    Call reset_modem(2)
 
                 ElseIf val_err = 14 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - SIM busy")
@@ -126,7 +126,7 @@ Partial Public Class Frm_pri
                 ElseIf val_err = 15 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - SIM wrong")
                     agrega_lb(mensage2, "SIM wrong - Módem 2")
-                    Call reset_modem(CInt(2))
+                    Call reset_modem(2)
 
                 ElseIf val_err = 16 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Incorrect password")
@@ -147,7 +147,7 @@ Partial Public Class Frm_pri
                 ElseIf val_err = 22 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Not found")
                     agrega_lb(mensage2, "Not found - Módem 2")
-                    Call reset_modem(CInt(2))
+                    Call reset_modem(2)
 
                 ElseIf val_err = 23 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Memory failure")
@@ -167,7 +167,7 @@ Partial Public Class Frm_pri
                 ElseIf val_err = 30 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - No network service")
                     agrega_lb(mensage2, "No network service - Módem 2")
-                    Call reset_modem(CInt(2))
+                    Call reset_modem(2)
 
                 ElseIf val_err = 31 Then
                     carga_hst_db("Módem 2", Format(Now, "yyyy-MM-dd"), FormatDateTime(Now, vbShortTime), "Error - Modem - Network timeout")

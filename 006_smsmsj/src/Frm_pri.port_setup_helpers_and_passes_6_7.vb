@@ -193,7 +193,7 @@ Partial Public Class Frm_pri
         Dim num_sms As String = ""
         Dim mesj As String
         Dim id As Double
-        rst.Open("select * from sms_msj_" & n, dbs, 2, 1)
+        rst.Open("select * from sms_msj_" & n, dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
         If rst.EOF = False Then
             rst.MoveFirst()
             id = rst.Fields("id").Value.ToString

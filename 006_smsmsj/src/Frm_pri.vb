@@ -140,7 +140,7 @@ Partial Public Class Frm_pri
             serv_cn.Open("Provider = Microsoft.Jet.OLEDB.4.0; data source=" & base_datos & ";Jet OLEDB:Database Password=" & "DB_PASSWORD")
             ' Cursor type 2 is dynamic and lock type 3 is optimistic, so this recordset can be
             ' updated.
-            server_rst.Open("select * from serv_com", serv_cn, 2, 3)
+            server_rst.Open("select * from serv_com", serv_cn, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
             ' telefono becomes True only when the field text is exactly "True". This code never
             ' sets it back to False.
             If Not IsDBNull(server_rst.Fields("justphone").Value) Then
@@ -214,7 +214,7 @@ Partial Public Class Frm_pri
             base_datver()
             ' Cursor type 2 is dynamic and lock type 1 is read-only. Every sender thread shares
             ' this one recordset and requeries it on each pass.
-            rst_sms_conf.Open("select * from sms_conf", dbs, 2, 1)
+            rst_sms_conf.Open("select * from sms_conf", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
             ' Each sender is independent: it starts only when its own puerto_confN check passes,
             ' so one unconfigured port does not block the others.
             If puerto_conf1(rst_sms_conf) Then
@@ -303,7 +303,7 @@ Partial Public Class Frm_pri
                         ' every pass.
                         If conf_puerto1(rst_sms_conf) Then
                             rst_sms_msj1 = New Recordset
-                            rst_sms_msj1.Open("select * from sms_msj_1", dbs, 2, 1)
+                            rst_sms_msj1.Open("select * from sms_msj_1", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                             If rst_sms_msj1.EOF = False Then
                                 rst_sms_msj1.MoveFirst()
                                 ' Only the first row is handled on each pass. The remaining rows
@@ -399,7 +399,7 @@ Partial Public Class Frm_pri
                             ' conf_puerto check like the modems.
                             If script1 <> "" Then
                                 rst_sms_msj5 = New Recordset
-                                rst_sms_msj5.Open("select * from sms_msj_5", dbs, 2, 1)
+                                rst_sms_msj5.Open("select * from sms_msj_5", dbs, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockReadOnly)
                                 If rst_sms_msj5.EOF = False Then
                                     rst_sms_msj5.MoveFirst()
                                     ' Only the first row is handled on each pass, as for the modem
