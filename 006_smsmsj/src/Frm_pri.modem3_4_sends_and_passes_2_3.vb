@@ -47,11 +47,11 @@ Partial Public Class Frm_pri
                     ' Drops the prompt and the send result so they do not pile up in the input
                     ' buffer ahead of the next command.
                     SerialPort3.DiscardInBuffer()
-                    Dim segundos As Double = 1.1574074074074073E-05
-                    Dim dias As Double = 6
+                    Dim intervalOfTimeSeg As Double = 1.1574074074074073E-05
+                    Dim intervalOfTimeNum As Double = 6
                     ' The deadline is about 6 seconds from now (6 s plus 1.16e-05 s). This gives
                     ' the modem time to finish before the next AT+CMGS.
-                    Dim tiempofinal As Date = Now.AddSeconds(segundos).AddSeconds(dias)
+                    Dim tiempofinal As Date = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                     PictureBox7.Image = My.Resources.verde_on
 
                     ' A busy wait that keeps pumping window messages. The form stays responsive
@@ -67,7 +67,7 @@ Partial Public Class Frm_pri
                     SerialPort3.Write(Strings.Left(msg_2, 150) & Chr(26))
                     Thread.Sleep(1000)
                     SerialPort3.DiscardInBuffer()
-                    tiempofinal = Now.AddSeconds(segundos).AddSeconds(dias)
+                    tiempofinal = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                     PictureBox7.Image = My.Resources.verde_on
 
                     While Now <= tiempofinal
@@ -81,7 +81,7 @@ Partial Public Class Frm_pri
                     SerialPort3.Write(msg_3 & Chr(26))
                     Thread.Sleep(1000)
                     SerialPort3.DiscardInBuffer()
-                    tiempofinal = Now.AddSeconds(segundos).AddSeconds(dias)
+                    tiempofinal = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                     PictureBox7.Image = My.Resources.verde_on
 
                     While Now <= tiempofinal
@@ -95,9 +95,9 @@ Partial Public Class Frm_pri
                     SerialPort3.Write(msg_1 & Chr(26))
                     Thread.Sleep(1000)
                     SerialPort3.DiscardInBuffer()
-                    Dim segundos As Double = 1.1574074074074073E-05
-                    Dim dias As Double = 6
-                    Dim tiempofinal As Date = Now.AddSeconds(segundos).AddSeconds(dias)
+                    Dim intervalOfTimeSeg As Double = 1.1574074074074073E-05
+                    Dim intervalOfTimeNum As Double = 6
+                    Dim tiempofinal As Date = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                     PictureBox7.Image = My.Resources.verde_on
 
                     While Now <= tiempofinal
@@ -111,7 +111,7 @@ Partial Public Class Frm_pri
                     SerialPort3.Write(msg_2 & Chr(26))
                     Thread.Sleep(1000)
                     SerialPort3.DiscardInBuffer()
-                    tiempofinal = Now.AddSeconds(segundos).AddSeconds(dias)
+                    tiempofinal = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                     PictureBox7.Image = My.Resources.verde_on
 
                     While Now <= tiempofinal
@@ -128,9 +128,9 @@ Partial Public Class Frm_pri
                 Thread.Sleep(1000)
                 SerialPort3.DiscardInBuffer()
 
-                Dim segundos As Double = 1.1574074074074073E-05
-                Dim dias As Double = 6
-                Dim tiempofinal As Date = Now.AddSeconds(segundos).AddSeconds(dias)
+                Dim intervalOfTimeSeg As Double = 1.1574074074074073E-05
+                Dim intervalOfTimeNum As Double = 6
+                Dim tiempofinal As Date = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                 PictureBox7.Image = My.Resources.verde_on
 
                 While Now <= tiempofinal
@@ -169,9 +169,9 @@ Partial Public Class Frm_pri
                     SerialPort4.Write(msg_1 & Chr(26))
                     Thread.Sleep(1000)
                     SerialPort4.DiscardInBuffer()
-                    Dim segundos As Double = 1.1574074074074073E-05
-                    Dim dias As Double = 6
-                    Dim tiempofinal As Date = Now.AddSeconds(segundos).AddSeconds(dias)
+                    Dim intervalOfTimeSeg As Double = 1.1574074074074073E-05
+                    Dim intervalOfTimeNum As Double = 6
+                    Dim tiempofinal As Date = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                     PictureBox10.Image = My.Resources.verde_on
 
                     While Now <= tiempofinal
@@ -184,7 +184,7 @@ Partial Public Class Frm_pri
                     SerialPort4.Write(Strings.Left(msg_2, 150) & Chr(26))
                     Thread.Sleep(1000)
                     SerialPort4.DiscardInBuffer()
-                    tiempofinal = Now.AddSeconds(segundos).AddSeconds(dias)
+                    tiempofinal = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                     PictureBox10.Image = My.Resources.verde_on
 
                     While Now <= tiempofinal
@@ -197,7 +197,7 @@ Partial Public Class Frm_pri
                     SerialPort4.Write(msg_3 & Chr(26))
                     Thread.Sleep(1000)
                     SerialPort4.DiscardInBuffer()
-                    tiempofinal = Now.AddSeconds(segundos).AddSeconds(dias)
+                    tiempofinal = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                     PictureBox10.Image = My.Resources.verde_on
 
                     While Now <= tiempofinal
@@ -210,9 +210,9 @@ Partial Public Class Frm_pri
                     SerialPort4.Write(msg_1 & Chr(26))
                     Thread.Sleep(1000)
                     SerialPort4.DiscardInBuffer()
-                    Dim segundos As Double = 1.1574074074074073E-05
-                    Dim dias As Double = 6
-                    Dim tiempofinal As Date = Now.AddSeconds(segundos).AddSeconds(dias)
+                    Dim intervalOfTimeSeg As Double = 1.1574074074074073E-05
+                    Dim intervalOfTimeNum As Double = 6
+                    Dim tiempofinal As Date = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                     PictureBox10.Image = My.Resources.verde_on
 
                     While Now <= tiempofinal
@@ -225,7 +225,7 @@ Partial Public Class Frm_pri
                     SerialPort4.Write(msg_2 & Chr(26))
                     Thread.Sleep(1000)
                     SerialPort4.DiscardInBuffer()
-                    tiempofinal = Now.AddSeconds(segundos).AddSeconds(dias)
+                    tiempofinal = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                     PictureBox10.Image = My.Resources.verde_on
 
                     While Now <= tiempofinal
@@ -240,9 +240,9 @@ Partial Public Class Frm_pri
                 Thread.Sleep(1000)
                 SerialPort4.DiscardInBuffer()
 
-                Dim segundos As Double = 1.1574074074074073E-05
-                Dim dias As Double = 6
-                Dim tiempofinal As Date = Now.AddSeconds(segundos).AddSeconds(dias)
+                Dim intervalOfTimeSeg As Double = 1.1574074074074073E-05
+                Dim intervalOfTimeNum As Double = 6
+                Dim tiempofinal As Date = Now.AddSeconds(intervalOfTimeSeg).AddSeconds(intervalOfTimeNum)
                 PictureBox10.Image = My.Resources.verde_on
 
                 While Now <= tiempofinal
