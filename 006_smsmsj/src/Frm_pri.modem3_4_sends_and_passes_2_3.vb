@@ -281,11 +281,11 @@ Partial Public Class Frm_pri
                             Dim id As Double
                             Dim cuenta As String
                             Dim nombre_cuenta As String
-                            Dim part_cuenta As String
+                            Dim num_part As String
                             Dim descr_cuenta As String
                             Dim fec_cuenta As String
                             Dim hr_cuenta As String
-                            Dim part_cuentapart As String
+                            Dim particion As String
                             Dim tipo As String
                             Dim url As String
                             Dim datos As String
@@ -317,8 +317,8 @@ Partial Public Class Frm_pri
                                 End If
                                 cuenta = valida_textbox(rst_sms_msj2.Fields("cuenta").Value.ToString)
                                 nombre_cuenta = valida_textbox(rst_sms_msj2.Fields("nom_cuenta").Value.ToString)
-                                part_cuenta = valida_textbox(rst_sms_msj2.Fields("num_part").Value.ToString)
-                                part_cuentapart = valida_textbox(rst_sms_msj2.Fields("particion").Value.ToString)
+                                num_part = valida_textbox(rst_sms_msj2.Fields("num_part").Value.ToString)
+                                particion = valida_textbox(rst_sms_msj2.Fields("particion").Value.ToString)
                                 tipo = valida_textbox(rst_sms_msj2.Fields("tipo").Value.ToString)
                                 descr_cuenta = valida_textbox(rst_sms_msj2.Fields("descripcion").Value.ToString)
                                 fec_cuenta = valida_textbox(rst_sms_msj2.Fields("fecha").Value.ToString)
@@ -329,7 +329,7 @@ Partial Public Class Frm_pri
                                 ' account - name, partition number - partition, tipo, descripcion
                                 ' and url. The length after valida_textbox decides how many
                                 ' messages the send splits into.
-                                datos = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & Chr(13) & Chr(10) & fec_cuenta & " - " & hr_cuenta & " " & Chr(13) & Chr(10) & cuenta & " - " & nombre_cuenta & " " & Chr(13) & Chr(10) & part_cuenta & " - " & part_cuentapart & " " & Chr(13) & Chr(10) & tipo & " " & Chr(13) & Chr(10) & descr_cuenta & " " & Chr(13) & Chr(10) & url
+                                datos = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & Chr(13) & Chr(10) & fec_cuenta & " - " & hr_cuenta & " " & Chr(13) & Chr(10) & cuenta & " - " & nombre_cuenta & " " & Chr(13) & Chr(10) & num_part & " - " & particion & " " & Chr(13) & Chr(10) & tipo & " " & Chr(13) & Chr(10) & descr_cuenta & " " & Chr(13) & Chr(10) & url
 
                                 Dim cmd_borrar As New ADODB.Command
                                 cmd_borrar.ActiveConnection = dbs
@@ -400,12 +400,12 @@ Partial Public Class Frm_pri
                             Dim id As Double
                             Dim cuenta As String
                             Dim nombre_cuenta As String
-                            Dim part_cuenta As String
+                            Dim num_part As String
                             Dim descr_cuenta As String
                             Dim fec_cuenta As String
                             Dim hr_cuenta As String
                             Dim tipo As String
-                            Dim part_cuentapart As String
+                            Dim particion As String
                             Dim url As String
                             Dim datos As String
                             Dim contador As Integer
@@ -430,15 +430,15 @@ Partial Public Class Frm_pri
                                 End If
                                 cuenta = valida_textbox(rst_sms_msj3.Fields("cuenta").Value.ToString)
                                 nombre_cuenta = valida_textbox(rst_sms_msj3.Fields("nom_cuenta").Value.ToString)
-                                part_cuenta = valida_textbox(rst_sms_msj3.Fields("num_part").Value.ToString)
-                                part_cuentapart = valida_textbox(rst_sms_msj3.Fields("particion").Value.ToString)
+                                num_part = valida_textbox(rst_sms_msj3.Fields("num_part").Value.ToString)
+                                particion = valida_textbox(rst_sms_msj3.Fields("particion").Value.ToString)
                                 tipo = valida_textbox(rst_sms_msj3.Fields("tipo").Value.ToString)
                                 descr_cuenta = valida_textbox(rst_sms_msj3.Fields("descripcion").Value.ToString)
                                 fec_cuenta = valida_textbox(rst_sms_msj3.Fields("fecha").Value.ToString)
                                 hr_cuenta = valida_textbox(rst_sms_msj3.Fields("hora").Value.ToString)
                                 url = valida_textbox(rst_sms_msj3.Fields("url").Value.ToString)
 
-                                datos = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & Chr(13) & Chr(10) & fec_cuenta & " - " & hr_cuenta & " " & Chr(13) & Chr(10) & cuenta & " - " & nombre_cuenta & " " & Chr(13) & Chr(10) & part_cuenta & " - " & part_cuentapart & " " & Chr(13) & Chr(10) & tipo & " " & Chr(13) & Chr(10) & descr_cuenta & " " & Chr(13) & Chr(10) & url
+                                datos = "ALERTA DE - " & rst_sms_conf.Fields("empresa").Value.ToString & " " & Chr(13) & Chr(10) & fec_cuenta & " - " & hr_cuenta & " " & Chr(13) & Chr(10) & cuenta & " - " & nombre_cuenta & " " & Chr(13) & Chr(10) & num_part & " - " & particion & " " & Chr(13) & Chr(10) & tipo & " " & Chr(13) & Chr(10) & descr_cuenta & " " & Chr(13) & Chr(10) & url
 
                                 Dim cmd_borrar As New ADODB.Command
                                 cmd_borrar.ActiveConnection = dbs
