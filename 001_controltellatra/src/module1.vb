@@ -135,12 +135,12 @@ Module Module1
         End Try
     End Sub
     '
-    Public Function carga_db(ByVal conecction As Connection, ByVal db_file As String) As Boolean
+    Public Function carga_db(ByVal connection As Connection, ByVal db_file As String) As Boolean
         Try
             ' Builds the ODBC string from the current row of server_rst. base_dat must already
             ' have opened that recordset, or the field reads throw and this returns False after
             ' logging.
-            conecction.Open("Driver={mysql odbc 5.1 driver}; Server=" & server_rst.Fields("campo_srv").Value & "; PORT=" & server_rst.Fields("campo_port").Value & "; Database=" & db_file & "; UID=" & server_rst.Fields("campo_usr").Value & "; PWD=" & server_rst.Fields("campo_psw").Value)
+            connection.Open("Driver={mysql odbc 5.1 driver}; Server=" & server_rst.Fields("campo_srv").Value & "; PORT=" & server_rst.Fields("campo_port").Value & "; Database=" & db_file & "; UID=" & server_rst.Fields("campo_usr").Value & "; PWD=" & server_rst.Fields("campo_psw").Value)
             carga_db = True
             Exit Function
         Catch ex As Exception

@@ -87,10 +87,10 @@ Module Module1
     ''' row. Returns False on any failure, and logs it unless the database is errors_log itself,
     ''' which errors_log opens through here.
     ''' </summary>
-    Public Function carga_db(ByVal conecction As ADODB.Connection, ByVal db_file As String) As Boolean
+    Public Function carga_db(ByVal connection As ADODB.Connection, ByVal db_file As String) As Boolean
 
         Try
-            conecction.Open("Driver={mysql odbc 5.1 driver}; Server=" & server_rst.Fields("campo_srv").Value & "; PORT=" & server_rst.Fields("campo_port").Value & "; Database=" & db_file & "; UID=" & server_rst.Fields("campo_usr").Value & "; PWD=" & server_rst.Fields("campo_psw").Value)
+            connection.Open("Driver={mysql odbc 5.1 driver}; Server=" & server_rst.Fields("campo_srv").Value & "; PORT=" & server_rst.Fields("campo_port").Value & "; Database=" & db_file & "; UID=" & server_rst.Fields("campo_usr").Value & "; PWD=" & server_rst.Fields("campo_psw").Value)
             carga_db = True
         Catch ex As Exception
             carga_db = False
