@@ -118,31 +118,6 @@ Partial Public Class Frm_pri
     End Sub
 #End Region
 
-    ''' <summary>
-    ''' Replaces every space with "+", e.g. "hola mundo" gives "hola+mundo". An empty or Nothing
-    ''' input returns Nothing.
-    ''' </summary>
-    Public Function borra_space(ByVal texto As String) As String
-        Dim k As String
-        Dim n As Integer
-        Dim t As Integer
-
-        t = Len(texto)
-
-        For n = 1 To t
-
-            If Mid(texto, n, 1) = " " Then
-
-                k += "+"
-
-            Else
-
-                k += Mid(texto, n, 1)
-            End If
-        Next
-        borra_space = k
-    End Function
-
 
     Private Sub HistoriaToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles HistoriaToolStripMenuItem.Click
         My.Forms.frm_sms.TopLevel = True
